@@ -1,0 +1,159 @@
+' Stand-in for the grid control behind Table.Grid (namespace C1.Win.C1FlexGrid): styles,
+' rows and columns the project's code sets, and its enums. The vendor's grid is not rebuilt.
+Imports System.Drawing
+Imports SWF = System.Windows.Forms
+
+Namespace C1.Win.C1FlexGrid
+
+    Public Enum BorderStyleEnum
+        None
+        Flat
+        [Double]
+        Raised
+        Inset
+        Groove
+        Fillet
+        Dotted
+    End Enum
+
+    Public Enum BorderDirEnum
+        Both
+        Horizontal
+        Vertical
+    End Enum
+
+    Public Enum AggregateEnum
+        None
+        Clear
+        Sum
+        Percent
+        Count
+        Average
+        Max
+        Min
+    End Enum
+
+    Public Class CellBorder
+        Public Property Style As BorderStyleEnum = BorderStyleEnum.Flat
+        Public Property Color As Color = Color.Gray
+        Public Property Width As Integer = 1
+        Public Property Direction As BorderDirEnum = BorderDirEnum.Both
+    End Class
+
+    Public Class CellStyle
+        Public Property Name As String
+        Public Property BackColor As Color = Color.White
+        Public Property ForeColor As Color = Color.Black
+        Public Property Font As Font
+        Public ReadOnly Property Border As New CellBorder()
+    End Class
+
+    Public Class CellStyleCollection
+        Private ReadOnly _styles As New Dictionary(Of String, CellStyle)(StringComparer.OrdinalIgnoreCase)
+
+        Default Public ReadOnly Property Item(name As String) As CellStyle
+            Get
+                If Not _styles.ContainsKey(name) Then Return Add(name)
+                Return _styles(name)
+            End Get
+        End Property
+
+        Public Function Add(name As String) As CellStyle
+            _styles(name) = New CellStyle() With {.Name = name}
+            Return _styles(name)
+        End Function
+
+        Public ReadOnly Property Normal As CellStyle
+            Get
+                Return Item("Normal")
+            End Get
+        End Property
+
+        Public ReadOnly Property EmptyArea As CellStyle
+            Get
+                Return Item("EmptyArea")
+            End Get
+        End Property
+    End Class
+
+    Public Class GridRow
+        Public Property Height As Integer = -1
+        Public Property HeightDisplay As Integer = 24
+        Public Property Top As Integer
+    End Class
+
+    Public Class GridCol
+        Public Property Width As Integer = -1
+        Public Property Visible As Boolean = True
+        Public Property Style As CellStyle
+    End Class
+
+    Public Class GridRowCollection
+        Inherits List(Of GridRow)
+        Public Shadows Property Count As Integer
+            Get
+                Return MyBase.Count
+            End Get
+            Set(value As Integer)
+                While MyBase.Count < value
+                    Add(New GridRow())
+                End While
+                If MyBase.Count > value Then RemoveRange(value, MyBase.Count - value)
+            End Set
+        End Property
+    End Class
+
+    Public Class GridColCollection
+        Inherits List(Of GridCol)
+        Public Property Frozen As Integer
+        Public Property DefaultSize As Integer = 80
+        Public Shadows Property Count As Integer
+            Get
+                Return MyBase.Count
+            End Get
+            Set(value As Integer)
+                While MyBase.Count < value
+                    Add(New GridCol())
+                End While
+                If MyBase.Count > value Then RemoveRange(value, MyBase.Count - value)
+            End Set
+        End Property
+    End Class
+
+    Namespace Util.BaseControls
+        Public Enum BorderStyleEnum
+            None
+            FixedSingle
+            Fixed3D
+            Light3D
+        End Enum
+    End Namespace
+
+    Public Class C1FlexGrid
+        Inherits SWF.Control
+        Public ReadOnly Property Styles As New CellStyleCollection()
+        Public ReadOnly Property Rows As New GridRowCollection()
+        Public ReadOnly Property Cols As New GridColCollection()
+        Public Property BorderStyle As Util.BaseControls.BorderStyleEnum
+        Public Property ScrollBars As SWF.ScrollBars = SWF.ScrollBars.Both
+        Public Property ScrollPosition As Point
+        Private ReadOnly _cells As New Dictionary(Of Point, Object)
+        Private ReadOnly _cellStyles As New Dictionary(Of Point, CellStyle)
+
+        Default Public Property Item(row As Integer, col As Integer) As Object
+            Get
+                Dim value As Object = Nothing
+                _cells.TryGetValue(New Point(col, row), value)
+                Return value
+            End Get
+            Set(value As Object)
+                _cells(New Point(col, row)) = value
+            End Set
+        End Property
+
+        Public Sub SetCellStyle(row As Integer, col As Integer, style As CellStyle)
+            _cellStyles(New Point(col, row)) = style
+        End Sub
+    End Class
+
+End Namespace

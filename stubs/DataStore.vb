@@ -1,0 +1,91 @@
+' Stand-in for the host program's outer data sources (namespace Foxtable): with no Jet
+' provider here, a data source is the DataSet XML file named in its connection string, with
+' the extension .xml. Every stored table keys its rows on _Identify.
+Namespace Foxtable
+
+    Public NotInheritable Class DataStore
+        Private Shared ReadOnly _sources As New Dictionary(Of String, Data.DataSet)(StringComparer.OrdinalIgnoreCase)
+        Private Shared ReadOnly _files As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>The .xml file that stands for the data source file a connection string names.</summary>
+        Public Shared Function FileOf(connectionString As String) As String
+            Dim source = Text.RegularExpressions.Regex.Match(connectionString, "Data Source=([^;]+)", Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If Not source.Success Then Throw New ArgumentException("No data source in " & connectionString)
+            Return IO.Path.ChangeExtension(source.Groups(1).Value.Trim(), ".xml")
+        End Function
+
+        ''' <summary>Opens a data source and returns its tables.</summary>
+        Public Shared Function Open(name As String, connectionString As String) As Data.DataSet
+            Dim file As String = FileOf(connectionString)
+            Dim dataSet As New Data.DataSet(name)
+            dataSet.ReadXml(file, Data.XmlReadMode.ReadSchema)
+            dataSet.AcceptChanges()
+            _sources(name) = dataSet
+            _files(name) = file
+            Return dataSet
+        End Function
+
+        ''' <summary>Runs "select * from {table} [where filter]" on a data source.</summary>
+        Public Shared Function Query(sourceName As String, sql As String) As DataTable
+            Dim parts = Text.RegularExpressions.Regex.Match(sql, "^\s*select\s+\*\s+from\s+\{([^}]+)\}(?:\s+where\s+(.+))?\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase Or Text.RegularExpressions.RegexOptions.Singleline)
+            If Not parts.Success Then Throw New NotSupportedException("Only select * from {table} is run: " & sql)
+            Dim stored = _sources(sourceName).Tables(parts.Groups(1).Value)
+            Dim result = stored.Clone()
+            For Each row In stored.Select(parts.Groups(2).Value)
+                result.ImportRow(row)
+            Next
+            Return New DataTable(result)
+        End Function
+
+        ''' <summary>Writes one changed row of a table into its store, and the store to its file.</summary>
+        Friend Shared Sub Write(table As DataTable, row As Data.DataRow)
+            Dim store = table.Store
+            If row.RowState = Data.DataRowState.Deleted Then
+                Dim stored = store.Rows.Find(row("_Identify", Data.DataRowVersion.Original))
+                If stored IsNot Nothing Then stored.Delete()
+            Else
+                Dim stored = If(IsDBNull(row("_Identify")), Nothing, store.Rows.Find(row("_Identify")))
+                If stored Is Nothing Then
+                    stored = store.NewRow()
+                    For Each column As Data.DataColumn In row.Table.Columns
+                        If column.ColumnName <> "_Identify" Then stored(column.ColumnName) = row(column)
+                    Next
+                    store.Rows.Add(stored)
+                    row("_Identify") = stored("_Identify")
+                Else
+                    stored.ItemArray = row.ItemArray
+                End If
+            End If
+            store.AcceptChanges()
+            store.DataSet.WriteXml(_files(store.DataSet.DataSetName), Data.XmlWriteMode.WriteSchema)
+        End Sub
+    End Class
+
+    ''' <summary>The host's small input dialogs; a run or test may answer them instead.</summary>
+    Public NotInheritable Class Dialogs
+        ''' <summary>Answers for the next dialogs, in order; Nothing in the queue cancels one.</summary>
+        Public Shared ReadOnly Answers As New Queue(Of String)
+
+        Public Shared Function Ask(title As String, prompt As String, value As String, password As Boolean) As String
+            If Answers.Count > 0 Then Return Answers.Dequeue()
+            Using form As New Windows.Forms.Form() With {.Text = title, .Width = 320, .Height = 140, .StartPosition = Windows.Forms.FormStartPosition.CenterScreen}
+                Dim label As New Windows.Forms.Label() With {.Text = prompt, .Left = 10, .Top = 10, .Width = 290}
+                Dim box As New Windows.Forms.TextBox() With {.Text = value, .Left = 10, .Top = 35, .Width = 290, .UseSystemPasswordChar = password}
+                Dim ok As New Windows.Forms.Button() With {.Text = "确定", .Left = 140, .Top = 65, .DialogResult = Windows.Forms.DialogResult.OK}
+                Dim cancel As New Windows.Forms.Button() With {.Text = "取消", .Left = 225, .Top = 65, .DialogResult = Windows.Forms.DialogResult.Cancel}
+                form.Controls.AddRange({label, box, ok, cancel})
+                form.AcceptButton = ok
+                form.CancelButton = cancel
+                Return If(form.ShowDialog() = Windows.Forms.DialogResult.OK, box.Text, Nothing)
+            End Using
+        End Function
+    End Class
+
+End Namespace
+
+''' <summary>Stand-in for the pinyin converter GetPY calls; it has no dictionary, so it knows no character and GetPY keeps the character.</summary>
+Public NotInheritable Class chs2py
+    Public Shared Function convert(ch As Char) As String
+        Return ""
+    End Function
+End Class

@@ -1,0 +1,101 @@
+' Stand-in for the host program's project registries (namespace Foxtable): forms by name,
+' global functions called by name, and the project's variables.
+Imports System.Reflection
+
+Namespace Foxtable
+
+    Public Class FormCollection
+        Implements IEnumerable(Of WinForm.Form)
+        Private ReadOnly _items As New Dictionary(Of String, WinForm.Form)(StringComparer.OrdinalIgnoreCase)
+
+        Default Public ReadOnly Property Item(name As String) As WinForm.Form
+            Get
+                Dim form As WinForm.Form = Nothing
+                If _items.TryGetValue(name, form) Then Return form
+                Throw New ArgumentException("No form named " & name)
+            End Get
+        End Property
+
+        Public Function Contains(name As String) As Boolean
+            Return _items.ContainsKey(name)
+        End Function
+
+        Public Sub Add(form As WinForm.Form)
+            _items(form.Name) = form
+        End Sub
+
+        Public Sub Clear()
+            _items.Clear()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of WinForm.Form) Implements IEnumerable(Of WinForm.Form).GetEnumerator
+            Return _items.Values.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+    ''' <summary>The project's global functions: each takes its arguments as one Args() array.</summary>
+    Public Class FunctionCollection
+        Private ReadOnly _items As New Dictionary(Of String, MethodInfo)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>Registers every function of a module that takes an Args() array.</summary>
+        Public Sub Register(moduleType As Type)
+            For Each method In moduleType.GetMethods(BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+                Dim parameters = method.GetParameters()
+                If parameters.Length = 1 AndAlso parameters(0).ParameterType Is GetType(Object()) Then _items(method.Name) = method
+            Next
+        End Sub
+
+        Public Function Contains(name As String) As Boolean
+            Return _items.ContainsKey(name)
+        End Function
+
+        Public Function Execute(name As String, ParamArray args() As Object) As Object
+            Dim method As MethodInfo = Nothing
+            If Not _items.TryGetValue(name, method) Then Throw New ArgumentException("No function named " & name)
+            Try
+                Return method.Invoke(Nothing, New Object() {args})
+            Catch ex As TargetInvocationException
+                Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+                Throw
+            End Try
+        End Function
+    End Class
+
+    ''' <summary>The project's variables, kept for the session.</summary>
+    Public Class VarCollection
+        Private ReadOnly _items As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+
+        Default Public Property Item(name As String) As Object
+            Get
+                Dim value As Object = Nothing
+                _items.TryGetValue(name, value)
+                Return value
+            End Get
+            Set(value As Object)
+                _items(name) = value
+            End Set
+        End Property
+
+        Public Property Var(name As String) As Object
+            Get
+                Return Item(name)
+            End Get
+            Set(value As Object)
+                Item(name) = value
+            End Set
+        End Property
+
+        Public Sub Add(name As String, type As Type, value As Object)
+            _items(name) = value
+        End Sub
+
+        Public Function Contains(name As String) As Boolean
+            Return _items.ContainsKey(name)
+        End Function
+    End Class
+
+End Namespace

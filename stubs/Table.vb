@@ -1,0 +1,383 @@
+' Stand-in for the host program's grid tables (namespace Foxtable): a Table shows a DataTable
+' through a DataView, so its Filter and Sort are ADO.NET's, and its Grid is the grid control.
+Namespace Foxtable
+
+    Public Class TableCollection
+        Implements IEnumerable(Of Table)
+        Private ReadOnly _items As New Dictionary(Of String, Table)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>A form's table by name, or the main table of a data table of that name.</summary>
+        Default Public ReadOnly Property Item(name As String) As Table
+            Get
+                Dim table As Table = Nothing
+                If _items.TryGetValue(name, table) Then Return table
+                If OO_00oOO.DataTables.Contains(name) Then
+                    table = New Table(name, OO_00oOO.DataTables(name))
+                    _items(name) = table
+                    Return table
+                End If
+                Throw New ArgumentException("No table named " & name)
+            End Get
+        End Property
+
+        Public Function Contains(name As String) As Boolean
+            Return _items.ContainsKey(name) OrElse OO_00oOO.DataTables.Contains(name)
+        End Function
+
+        Public Sub Add(table As Table)
+            _items(table.Name) = table
+        End Sub
+
+        Public Sub Clear()
+            _items.Clear()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
+            Return _items.Values.GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Table
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property Grid As New C1.Win.C1FlexGrid.C1FlexGrid()
+        Public ReadOnly Property SubtotalGroups As New List(Of SubtotalGroup)
+        Public Property AllowEdit As Boolean = True
+        Public Property DefaultRowHeight As Integer = 24
+        Public Property ExtendLastCol As Boolean
+        Public Property Position As Integer = -1
+        ''' <summary>The form that holds this table; Nothing for a main table.</summary>
+        Public Property Form As WinForm.Form
+        Private _dataTable As DataTable
+        Private _view As Data.DataView
+        Private _rows As List(Of Row) = New List(Of Row)
+
+        Public Sub New(name As String, Optional table As DataTable = Nothing)
+            Me.Name = name
+            If table IsNot Nothing Then Bind(table)
+        End Sub
+
+        Public ReadOnly Property DataTable As DataTable
+            Get
+                Return _dataTable
+            End Get
+        End Property
+
+        ''' <summary>A built table: it takes this table's name and DataTables(name) reaches it.</summary>
+        Public Property DataSource As DataTable
+            Get
+                Return _dataTable
+            End Get
+            Set(value As DataTable)
+                value.BaseTable.TableName = Name
+                OO_00oOO.DataTables.Add(value)
+                Bind(value)
+            End Set
+        End Property
+
+        Private Sub Bind(table As DataTable)
+            _dataTable = table
+            _view = New Data.DataView(table.BaseTable)
+            AddHandler table.BaseTable.RowChanged, Sub() RefreshRows()
+            AddHandler table.BaseTable.RowDeleted, Sub() RefreshRows()
+            AddHandler table.BaseTable.TableCleared, Sub() RefreshRows()
+            RefreshRows()
+            Position = If(_rows.Count > 0, 0, -1)
+        End Sub
+
+        Private Sub RefreshRows()
+            _rows = _view.Cast(Of Data.DataRowView).Select(Function(v, i) New Row(Me, _dataTable.Wrap(v.Row), i)).ToList()
+            If Position >= _rows.Count Then Position = _rows.Count - 1
+        End Sub
+
+        Public Property Filter As String
+            Get
+                Return _view.RowFilter
+            End Get
+            Set(value As String)
+                _view.RowFilter = value
+                RefreshRows()
+            End Set
+        End Property
+
+        Public Property Sort As String
+            Get
+                Return _view.Sort
+            End Get
+            Set(value As String)
+                _view.Sort = value
+                RefreshRows()
+            End Set
+        End Property
+
+        Public ReadOnly Property Rows As List(Of Row)
+            Get
+                Return _rows
+            End Get
+        End Property
+
+        Public ReadOnly Property Cols As New ColCollection(Me)
+
+        Public ReadOnly Property Current As Row
+            Get
+                Return If(Position >= 0 AndAlso Position < _rows.Count, _rows(Position), Nothing)
+            End Get
+        End Property
+
+        Public Function AddNew(Optional count As Integer = 1) As Row
+            Dim row = _dataTable.AddNew(count)
+            Dim index = _rows.FindIndex(Function(r) r.DataRow Is row)
+            Position = index
+            Return Current
+        End Function
+
+        ''' <summary>The index of the first shown row that the filter selects, or -1.</summary>
+        Public Function FindRow(filter As String) As Integer
+            Dim matches = _dataTable.BaseTable.Select(filter)
+            Return _rows.FindIndex(Function(r) matches.Contains(r.DataRow.BaseRow))
+        End Function
+
+        Public Sub [Select](row As Integer, col As Integer)
+            Position = row
+        End Sub
+
+        Public Sub StartEditing()
+            Editing = True
+        End Sub
+
+        ''' <summary>True once a cell click has started editing.</summary>
+        Public Property Editing As Boolean
+
+        ''' <summary>Shows the named columns, in that order, with their widths ("name|width|name|width...").</summary>
+        Public Sub SetColVisibleWidth(spec As String)
+            Dim parts = spec.Split("|"c)
+            For Each col In Cols
+                col.Visible = False
+            Next
+            For i As Integer = 0 To parts.Length - 2 Step 2
+                If Cols.Contains(parts(i)) Then
+                    Cols(parts(i)).Visible = True
+                    Cols(parts(i)).Width = CInt(parts(i + 1))
+                End If
+            Next
+        End Sub
+
+        Public Sub SetHeaderRowHeight(ParamArray heights() As Integer)
+            HeaderRowHeights = heights
+        End Sub
+
+        Public Property HeaderRowHeights As Integer()
+
+        Public Sub SetHeaderCellBackColor(column As String, color As Drawing.Color, row As Integer)
+            Cols(column).HeaderBackColor = color
+        End Sub
+
+        Public Function Compute(expression As String, Optional filter As String = "") As Object
+            Return _dataTable.Compute(expression, filter)
+        End Function
+
+        ''' <summary>Adds subtotal rows for each SubtotalGroup: GroupOn "*" gives one total row over all rows.</summary>
+        Public Sub Subtotal(Optional keep As Boolean = False)
+            RefreshRows()
+            For Each group In SubtotalGroups
+                Dim columns = group.TotalOn.Split({"|"c, ","c}, StringSplitOptions.RemoveEmptyEntries)
+                Dim keys = If(group.GroupOn = "*", New List(Of String) From {"*"}, _rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r(group.GroupOn))).Distinct().ToList())
+                For Each key In keys
+                    Dim members = _rows.Where(Function(r) Not r.IsGroup AndAlso (key = "*" OrElse CStr(r(group.GroupOn)) = key)).ToList()
+                    Dim total As New Row(Me, Nothing, 0)
+                    total.Values(If(group.GroupOn = "*", "Caption", group.GroupOn)) = If(group.GroupOn = "*", group.Caption, key & " " & group.Caption)
+                    For Each column In columns
+                        total.Values(column.Trim()) = members.Sum(Function(r) CDbl(If(r(column.Trim()), 0)))
+                    Next
+                    Dim at = If(GroupAboveData, _rows.IndexOf(members.FirstOrDefault()), _rows.IndexOf(members.LastOrDefault()) + 1)
+                    _rows.Insert(Math.Max(at, 0), total)
+                Next
+            Next
+            For i As Integer = 0 To _rows.Count - 1
+                _rows(i).Index = i
+            Next
+        End Sub
+
+        Public Sub StopRedraw()
+        End Sub
+
+        Public Sub ResumeRedraw()
+        End Sub
+
+        Public Property ToolTip As String = ""
+
+        Public Sub ShowToolTip(text As String, Optional row As Row = Nothing, Optional col As Col = Nothing, Optional duration As Integer = 0)
+            ToolTip = text
+        End Sub
+
+        Public Sub HideToolTip()
+            ToolTip = ""
+        End Sub
+
+        Public ReadOnly Property MergeCols As New List(Of String)
+        Public Property MergeMode As Integer
+        Public Property MergeSort As String
+        Public Property AllowMerge As Boolean
+        Public Property GrandTotal As Boolean
+        Public Property GroupAboveData As Boolean
+        Public Property TreeVisible As Boolean
+        Public Property SpillNode As Boolean
+        Public Property Font As Drawing.Font
+        Public Property AllowClickSort As Boolean = True
+        Public Property AllowResizeColumn As Boolean = True
+        Public Property ListMode As Boolean
+        Public Property EnterKeyActionDown As Boolean
+        Public Property TabKeyActionDown As Boolean
+        Public Property UseVisualStyle As Boolean
+        Public Property Theme As Object
+        Public Property FocusRect As Boolean = True
+
+        Public Sub Refresh()
+            RefreshRows()
+        End Sub
+
+        Friend Sub MoveRow(row As Row, index As Integer)
+            If index < 0 OrElse index >= _rows.Count Then Return
+            _rows.Remove(row)
+            _rows.Insert(index, row)
+            For i As Integer = 0 To _rows.Count - 1
+                _rows(i).Index = i
+            Next
+            Position = index
+        End Sub
+    End Class
+
+    Public Class Row
+        Public ReadOnly Property Table As Table
+        Public ReadOnly Property DataRow As DataRow
+        Public Property Index As Integer
+        ''' <summary>A subtotal row's own values; a data row keeps its values in its DataRow.</summary>
+        Public ReadOnly Property Values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+
+        Friend Sub New(table As Table, row As DataRow, index As Integer)
+            Me.Table = table
+            DataRow = row
+            Me.Index = index
+        End Sub
+
+        Default Public Property Item(column As String) As Object
+            Get
+                If DataRow IsNot Nothing Then Return DataRow(column)
+                Return If(Values.ContainsKey(column), Values(column), Nothing)
+            End Get
+            Set(value As Object)
+                If DataRow Is Nothing Then Values(column) = value Else DataRow(column) = value
+            End Set
+        End Property
+
+        Public ReadOnly Property IsGroup As Boolean
+            Get
+                Return DataRow Is Nothing
+            End Get
+        End Property
+
+        ''' <summary>Moves the row to another place in the shown rows.</summary>
+        Public Sub Move(index As Integer)
+            Table.MoveRow(Me, index)
+        End Sub
+
+        Public Function IsNull(column As String) As Boolean
+            Return DataRow.IsNull(column)
+        End Function
+
+        ''' <summary>Takes the row out of the table without deleting it from the store.</summary>
+        Public Sub Remove()
+            Dim base = DataRow.BaseRow
+            If base.RowState = Data.DataRowState.Added Then base.Delete() Else base.Table.Rows.Remove(base)
+        End Sub
+
+        Public Sub Delete()
+            DataRow.Delete()
+        End Sub
+
+        Public Sub Save()
+            DataRow.Save()
+        End Sub
+    End Class
+
+    Public Class ColCollection
+        Implements IEnumerable(Of Col)
+        Private ReadOnly _table As Table
+        Private ReadOnly _cols As New Dictionary(Of String, Col)(StringComparer.OrdinalIgnoreCase)
+
+        Friend Sub New(table As Table)
+            _table = table
+        End Sub
+
+        Default Public ReadOnly Property Item(name As String) As Col
+            Get
+                Dim col As Col = Nothing
+                If Not _cols.TryGetValue(name, col) Then
+                    col = New Col(_table, name)
+                    _cols(name) = col
+                End If
+                Return col
+            End Get
+        End Property
+
+        Public Function Contains(name As String) As Boolean
+            Return _table.DataTable IsNot Nothing AndAlso _table.DataTable.DataCols.Contains(name)
+        End Function
+
+        Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
+            Return _table.DataTable.BaseTable.Columns.Cast(Of Data.DataColumn).Select(Function(c) Item(c.ColumnName)).GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Col
+        Public ReadOnly Property Table As Table
+        Public ReadOnly Property Name As String
+        Public Property ComboList As String = ""
+        Public Property DataMap As IDictionary
+        Public Property AllowDirectType As Boolean = True
+        Public Property AllowEdit As Boolean = True
+        Public Property Visible As Boolean = True
+        Public Property Width As Integer = 80
+        Public Property TextAlign As TextAlignEnum
+        Public Property TextAlignFixed As TextAlignEnum
+        Public Property GrandTotal As Boolean
+        Public Property HeaderBackColor As Drawing.Color
+
+        Public ReadOnly Property DataCol As DataCol
+            Get
+                Return Table.DataTable.DataCols(Name)
+            End Get
+        End Property
+
+        Friend Sub New(table As Table, name As String)
+            Me.Table = table
+            Me.Name = name
+        End Sub
+
+        Public Property Caption As String
+            Get
+                Return Table.DataTable.BaseTable.Columns(Name).Caption
+            End Get
+            Set(value As String)
+                Table.DataTable.BaseTable.Columns(Name).Caption = value
+            End Set
+        End Property
+    End Class
+
+    ''' <summary>A subtotal level of a Table: group on a column, total the named columns.</summary>
+    Public Class SubtotalGroup
+        Public Property GroupOn As String
+        Public Property TotalOn As String
+        Public Property Caption As String
+        Public Property Level As Integer
+        Public Property Aggregate As C1.Win.C1FlexGrid.AggregateEnum = C1.Win.C1FlexGrid.AggregateEnum.Sum
+    End Class
+
+End Namespace
