@@ -53,7 +53,6 @@ Namespace Foxtable
         Public Property Store As System.Data.DataTable
         Public Property LoadFilter As String = ""
         Public Event DataColChanged As Action(Of DataColEventArgs)
-        Public Event RowSaving As Action(Of DataRowEventArgs)
         Private ReadOnly _rows As New Dictionary(Of System.Data.DataRow, DataRow)()
 
         Public Sub New(table As System.Data.DataTable)
@@ -184,7 +183,7 @@ Namespace Foxtable
 
         Friend Sub SaveRow(row As System.Data.DataRow)
             If row.RowState = Data.DataRowState.Unchanged OrElse row.RowState = Data.DataRowState.Detached Then Return
-            If row.RowState <> Data.DataRowState.Deleted Then RaiseEvent RowSaving(New DataRowEventArgs(Me, Wrap(row)))
+            If row.RowState <> Data.DataRowState.Deleted Then Project.RaiseEvent_("BeforeSaveDataRow", New DataRowEventArgs(Me, Wrap(row)))
             If Store IsNot Nothing Then DataStore.Write(Me, row)
             row.AcceptChanges()
         End Sub

@@ -204,7 +204,6 @@ Namespace Foxtable
         Inherits EventArgs
         Public Property DataTable As DataTable
         Public Property DataRow As DataRow
-        Public Property Cancel As Boolean
         Public Sub New(table As DataTable, row As DataRow)
             DataTable = table
             DataRow = row

@@ -201,6 +201,13 @@ Namespace Foxtable
             Next
         End Sub
 
+        ''' <summary>Right-click: True when the context menu shows, after the project event had its say.</summary>
+        Public Function ShowContextMenu() As Boolean
+            Dim e As New BeforeShowContextMenuEventArgs(Me)
+            Project.RaiseEvent_("BeforeShowContextMenu", e)
+            Return Not e.Cancel
+        End Function
+
         Public Sub StopRedraw()
         End Sub
 

@@ -1,0 +1,48 @@
+' Stand-in for the host program's opening of a project (namespace Foxtable): it reads the
+' project file, lets the project events set each data source's connection, loads the tables,
+' and finds the global functions and project events by name in the part assemblies.
+Imports System.Reflection
+
+Namespace Foxtable
+
+    Public NotInheritable Class Project
+        Private Shared _events As Type
+
+        ''' <summary>Opens the project in the folder, in place of any open one.</summary>
+        Public Shared Sub Open(folder As String)
+            OO_00oOO.ProjectPath = IO.Path.GetFullPath(folder)
+            OO_00oOO.DataTables.Clear()
+            OO_00oOO.Tables.Clear()
+            OO_00oOO.Forms.Clear()
+            Dim definition As New Xml.XmlDocument()
+            definition.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Project.xml"))
+            Dim root = definition.DocumentElement
+            _events = PartModule(root.SelectSingleNode("Events").Attributes("Part").Value)
+            OO_00oOO.Functions.Register(PartModule(root.SelectSingleNode("Functions").Attributes("Part").Value))
+            For Each source As Xml.XmlElement In root.SelectNodes("DataSource")
+                Dim e As New BeforeConnectOuterDataSourceEventArgs(source.GetAttribute("Name"), source.GetAttribute("ConnectionString"), OO_00oOO.ProjectPath)
+                RaiseEvent_("BeforeConnectOuterDataSource", e)
+                For Each stored As Data.DataTable In DataStore.Open(e.Name, e.ConnectionString).Tables
+                    Dim loaded = stored.Clone()
+                    loaded.Columns("_Identify").AutoIncrementSeed = -1
+                    loaded.Columns("_Identify").AutoIncrementStep = -1
+                    Dim table As New DataTable(loaded) With {.Store = stored}
+                    table.Load()
+                    OO_00oOO.DataTables.Add(table)
+                Next
+            Next
+        End Sub
+
+        ''' <summary>The UserCode module of a part assembly.</summary>
+        Public Shared Function PartModule(part As String) As Type
+            Return Assembly.Load(part).GetType("UserCode", True)
+        End Function
+
+        ''' <summary>Runs the project event of that name, where the events part has one.</summary>
+        Public Shared Sub RaiseEvent_(name As String, e As EventArgs)
+            Dim handler = _events?.GetMethod(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+            If handler IsNot Nothing Then handler.Invoke(Nothing, {e})
+        End Sub
+    End Class
+
+End Namespace
