@@ -67,6 +67,31 @@ Namespace Foxtable
         ''' <summary>Answers for the next dialogs, in order; Nothing in the queue cancels one.</summary>
         Public Shared ReadOnly Answers As New Queue(Of String)
 
+        ''' <summary>The text of every message box shown while Watch runs, in order.</summary>
+        Public Shared ReadOnly Shown As New List(Of String)
+        Private Shared _timer As Windows.Forms.Timer
+
+        ''' <summary>Answers the message boxes that come up on this thread: each is recorded in Shown and
+        ''' closed with the button named by the next answer ("Yes", "No", ...), or its first button.</summary>
+        Public Shared Sub Watch()
+            If _timer IsNot Nothing Then Return
+            _timer = New Windows.Forms.Timer() With {.Interval = 50}
+            AddHandler _timer.Tick, Sub() AnswerOpenMessageBox()
+            _timer.Start()
+        End Sub
+
+        Private Shared Sub AnswerOpenMessageBox()
+            For Each form As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+                Dim textField = form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                If textField Is Nothing OrElse Not form.Visible Then Continue For
+                Shown.Add(CStr(textField.GetValue(form)))
+                Dim buttons = form.Controls.OfType(Of Windows.Forms.Button)().ToList()
+                Dim wanted As String = If(Answers.Count > 0, Answers.Dequeue(), Nothing)
+                Dim button = If(buttons.FirstOrDefault(Function(b) b.Text.Replace("&", "") = wanted), buttons.FirstOrDefault())
+                button?.PerformClick()
+            Next
+        End Sub
+
         Public Shared Function Ask(title As String, prompt As String, value As String, password As Boolean) As String
             If Answers.Count > 0 Then Return Answers.Dequeue()
             Using form As New Windows.Forms.Form() With {.Text = title, .Width = 320, .Height = 140, .StartPosition = Windows.Forms.FormStartPosition.CenterScreen}

@@ -71,8 +71,10 @@ Namespace Foxtable
         ''' <summary>True when a TCP connection to the host and port opens within the timeout.</summary>
         Public Function TryConnectHost(host As String, Optional port As Integer = 80, Optional timeout As Integer = 1000) As Boolean
             Try
+                Dim mapped = NetworkInfo.MapAddress(host).Split(":"c)
+                If mapped.Length > 1 Then port = CInt(mapped(1))
                 Using client As New Net.Sockets.TcpClient()
-                    Return client.ConnectAsync(host, port).Wait(timeout) AndAlso client.Connected
+                    Return client.ConnectAsync(mapped(0), port).Wait(timeout) AndAlso client.Connected
                 End Using
             Catch ex As Exception
                 Return False

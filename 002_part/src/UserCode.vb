@@ -18,16 +18,16 @@ End Function
 
 
 ''解决项目日期计算问题
-Function AmOwEW3Y5k1t4dGK7(ByVal Args() As Object) As Object
+Function _Dates(ByVal Args() As Object) As Object
 
   Dim Item
 
   Item = Args(0) '输入项
   Select Case Item
     Case "本月头"
-      AmOwEW3Y5k1t4dGK7 = New DateTime(Date.Today.Year, Date.Today.Month, 1)
+      _Dates = New DateTime(Date.Today.Year, Date.Today.Month, 1)
     Case "本月尾"
-      AmOwEW3Y5k1t4dGK7 = New DateTime(Date.Today.Year, Date.Today.Month, DateTime.DaysInMonth(Date.Today.Year, Date.Today.Month))
+      _Dates = New DateTime(Date.Today.Year, Date.Today.Month, DateTime.DaysInMonth(Date.Today.Year, Date.Today.Month))
   End Select
 
 End Function
@@ -66,7 +66,7 @@ Function AWQv40R0rF6nD4gl7(ByVal Args() As Object)
 End Function
 
 
-Function A0ZSUPM5B0Wfa7FTe(ByVal Args() As Object)
+Function _Process(ByVal Args() As Object)
   Dim P As New Foxtable.Process
   P.File = Args(0)
   If Args.Count > 1 Then
@@ -78,7 +78,7 @@ End Function
 
 
 ''数据库连接，自定义SQL指令（带查询）
-Function A4OpXhc9Qbo8TIPVY(ByVal Args() As Object)
+Function _SQLCommand(ByVal Args() As Object)
   Dim ConnStr As String = Args(0)
   Dim SQL As String = Args(1)
   Dim Ques As String = Args(2)
@@ -122,7 +122,7 @@ End Function
 
 
 '功能：自动生成ID号函数
-Function A6H6YxFySonGV48Nw(ByVal Args() As Object)
+Function GenerateID(ByVal Args() As Object)
   Dim tabName = Args(0)
 
   Select Case tabName
@@ -150,7 +150,7 @@ Function A6H6YxFySonGV48Nw(ByVal Args() As Object)
   End Select
 End Function
 
-Function AeE12aaq4V4JHG4ya(ByVal Args() As Object)
+Function GrounpTree(ByVal Args() As Object)
   '获取树状结构节点函数
   ' *****把所有节点一直展开；此函数外面需要调用函数
   '*****第一个参数为树节点；第二个参数为数据表名称
@@ -173,7 +173,7 @@ End Function
 '版本：1.1.0
 'Args(0)=帮助文件名称，Args(1)=是否打开标记
 '更新文件，包括帮助
-Function AjSULIpYQTor8iwIN(ByVal Args() As Object)
+Function OpenHelpFile(ByVal Args() As Object)
   Dim mydir As String = ProjectPath & "help\"
   Dim Files As String = Args(0)
   If Not IsInsideFolder(mydir, Files) Then
@@ -262,7 +262,7 @@ Function AidwjClwV8WgrU1qd(ByVal Args() As Object)
 End Function
 
 '统计欠费房间数
-Function AoPAyKgrH6rN7EIgq(ByVal Args() As Object)
+Function TJ_qianfei(ByVal Args() As Object)
   Dim mylist As New List(Of Foxtable.DataRow)
   Dim mytime As Date
   Dim myrentinfor As Foxtable.DataRow
@@ -313,7 +313,7 @@ Function AoPAyKgrH6rN7EIgq(ByVal Args() As Object)
 End Function
 
 
-Function A4h8oBy18BP3kLt72(ByVal Args() As Object)
+Function Tosite(ByVal Args() As Object)
   Dim P As New Foxtable.Process
   If Args(0) = "" Then
     P.File = "http://lorvedex.com"
@@ -325,7 +325,7 @@ Function A4h8oBy18BP3kLt72(ByVal Args() As Object)
 End Function
 
 '加载网页函数:禁用右键菜单、脚本错误提示和滚动条
-Function AMuLgLGoniJiTbe8G(ByVal Args() As Object)
+Function web(ByVal Args() As Object)
   Dim WebBrowser As Foxtable.WinForm.WebBrowser = Args(0)
   Dim B As System.Windows.Forms.WebBrowser = WebBrowser.BaseControl
   B.ScriptErrorsSuppressed = True
@@ -370,7 +370,7 @@ Function AXIMN4Gy2cOlf5yVY(ByVal Args() As Object)
 End Function
 
 
-Function AjAde2EEIzDVxmYAr(ByVal Args() As Object)
+Function DrawCellButton(ByVal Args() As Object)
   Dim e = Args(0) '数据绘制事件参数
 
   If e.Row.IsGroup = True Then '如果当前行是分组行直接退出
@@ -407,7 +407,7 @@ End Function
 
 '表格自定义函数
 '版本:1.1.0
-Function AqtX0dZ48a7c2TXcf(ByVal Args() As Object)
+Function DrowTable(ByVal Args() As Object)
   '调整表格控件格式
   Dim T As Table = Tables(Args(0))
 
@@ -478,7 +478,7 @@ Function AiPLTFGslLXyYO8V9(ByVal Args() As Object) 'args(0)=房间ID
   Return Mystr
 End Function
 
-Function A3YBWBmBUZSuy6cpG(ByVal Args() As Object)
+Function TopicLinkICO(ByVal Args() As Object)
 
   Dim MyBar As Foxtable.WinForm.TopicBar = Args(0)
   Dim MyLink As WinForm.TopicLink = Args(1) '被点击的对象
