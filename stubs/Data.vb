@@ -4,40 +4,10 @@
 Namespace Foxtable
 
     Public Class DataTableCollection
-        Implements IEnumerable(Of DataTable)
-        Private ReadOnly _items As New Dictionary(Of String, DataTable)(StringComparer.OrdinalIgnoreCase)
-
-        Default Public ReadOnly Property Item(name As String) As DataTable
-            Get
-                Dim table As DataTable = Nothing
-                If _items.TryGetValue(name, table) Then Return table
-                Throw New ArgumentException("No table named " & name)
-            End Get
-        End Property
-
-        Public Function Contains(name As String) As Boolean
-            Return _items.ContainsKey(name)
-        End Function
-
-        Public Sub Add(table As DataTable)
-            _items(table.Name) = table
+        Inherits NamedCollection(Of DataTable)
+        Public Sub New()
+            MyBase.New("table", Function(t) t.Name)
         End Sub
-
-        Public Sub Remove(name As String)
-            _items.Remove(name)
-        End Sub
-
-        Public Sub Clear()
-            _items.Clear()
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of DataTable) Implements IEnumerable(Of DataTable).GetEnumerator
-            Return _items.Values.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     ''' <summary>Which project events a table raises.</summary>

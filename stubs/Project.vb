@@ -4,37 +4,52 @@ Imports System.Reflection
 
 Namespace Foxtable
 
-    Public Class FormCollection
-        Implements IEnumerable(Of WinForm.Form)
-        Private ReadOnly _items As New Dictionary(Of String, WinForm.Form)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>Items found by their name, ignoring case.</summary>
+    Public Class NamedCollection(Of T)
+        Implements IEnumerable(Of T)
+        Protected ReadOnly Items As New Dictionary(Of String, T)(StringComparer.OrdinalIgnoreCase)
+        Private ReadOnly _kind As String
+        Private ReadOnly _name As Func(Of T, String)
 
-        Default Public ReadOnly Property Item(name As String) As WinForm.Form
+        Public Sub New(kind As String, name As Func(Of T, String))
+            _kind = kind
+            _name = name
+        End Sub
+
+        Default Public ReadOnly Property Item(name As String) As T
             Get
-                Dim form As WinForm.Form = Nothing
-                If _items.TryGetValue(name, form) Then Return form
-                Throw New ArgumentException("No form named " & name)
+                Dim found As T = Nothing
+                If Items.TryGetValue(name, found) Then Return found
+                Throw New ArgumentException("No " & _kind & " named " & name)
             End Get
         End Property
 
         Public Function Contains(name As String) As Boolean
-            Return _items.ContainsKey(name)
+            Return Items.ContainsKey(name)
         End Function
 
-        Public Sub Add(form As WinForm.Form)
-            _items(form.Name) = form
+        Public Sub Add(item As T)
+            Items(_name(item)) = item
         End Sub
 
         Public Sub Clear()
-            _items.Clear()
+            Items.Clear()
         End Sub
 
-        Public Function GetEnumerator() As IEnumerator(Of WinForm.Form) Implements IEnumerable(Of WinForm.Form).GetEnumerator
-            Return _items.Values.GetEnumerator()
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return Items.Values.GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return GetEnumerator()
         End Function
+    End Class
+
+    Public Class FormCollection
+        Inherits NamedCollection(Of WinForm.Form)
+        Public Sub New()
+            MyBase.New("form", Function(f) f.Name)
+        End Sub
     End Class
 
     ''' <summary>The project's global functions: each takes its arguments as one Args() array.</summary>
