@@ -16,7 +16,7 @@ Namespace Foxtable
             _name = name
         End Sub
 
-        Default Public ReadOnly Property Item(name As String) As T
+        Default Public Overridable ReadOnly Property Item(name As String) As T
             Get
                 Dim found As T = Nothing
                 If Items.TryGetValue(name, found) Then Return found
@@ -24,7 +24,7 @@ Namespace Foxtable
             End Get
         End Property
 
-        Public Function Contains(name As String) As Boolean
+        Public Overridable Function Contains(name As String) As Boolean
             Return Items.ContainsKey(name)
         End Function
 

@@ -3,41 +3,21 @@
 Namespace Foxtable
 
     Public Class TableCollection
-        Implements IEnumerable(Of Table)
-        Private ReadOnly _items As New Dictionary(Of String, Table)(StringComparer.OrdinalIgnoreCase)
+        Inherits NamedCollection(Of Table)
+        Public Sub New()
+            MyBase.New("table", Function(t) t.Name)
+        End Sub
 
         ''' <summary>A form's table by name, or the main table of a data table of that name.</summary>
-        Default Public ReadOnly Property Item(name As String) As Table
+        Default Public Overrides ReadOnly Property Item(name As String) As Table
             Get
-                Dim table As Table = Nothing
-                If _items.TryGetValue(name, table) Then Return table
-                If OO_00oOO.DataTables.Contains(name) Then
-                    table = New Table(name, OO_00oOO.DataTables(name))
-                    _items(name) = table
-                    Return table
-                End If
-                Throw New ArgumentException("No table named " & name)
+                If Not Items.ContainsKey(name) AndAlso OO_00oOO.DataTables.Contains(name) Then Add(New Table(name, OO_00oOO.DataTables(name)))
+                Return MyBase.Item(name)
             End Get
         End Property
 
-        Public Function Contains(name As String) As Boolean
-            Return _items.ContainsKey(name) OrElse OO_00oOO.DataTables.Contains(name)
-        End Function
-
-        Public Sub Add(table As Table)
-            _items(table.Name) = table
-        End Sub
-
-        Public Sub Clear()
-            _items.Clear()
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
-            Return _items.Values.GetEnumerator()
-        End Function
-
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
+        Public Overrides Function Contains(name As String) As Boolean
+            Return MyBase.Contains(name) OrElse OO_00oOO.DataTables.Contains(name)
         End Function
     End Class
 
