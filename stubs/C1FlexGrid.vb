@@ -154,6 +154,14 @@ Namespace C1.Win.C1FlexGrid
         Public Sub SetCellStyle(row As Integer, col As Integer, style As CellStyle)
             _cellStyles(New Point(col, row)) = style
         End Sub
+
+        ''' <summary>The table this grid shows, which paints its cells.</summary>
+        Friend Property Owner As Foxtable.Table
+
+        Protected Overrides Sub OnPaint(e As SWF.PaintEventArgs)
+            MyBase.OnPaint(e)
+            Owner?.Paint(e.Graphics)
+        End Sub
     End Class
 
 End Namespace

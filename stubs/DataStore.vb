@@ -92,8 +92,13 @@ Namespace Foxtable
             Next
         End Sub
 
+        ''' <summary>Shows an input dialog; a queued answer fills it, and while Watch runs an unanswered one is cancelled.</summary>
         Public Shared Function Ask(title As String, prompt As String, value As String, password As Boolean) As String
-            If Answers.Count > 0 Then Return Answers.Dequeue()
+            If Answers.Count > 0 OrElse _timer IsNot Nothing Then
+                Dim answer = If(Answers.Count > 0, Answers.Dequeue(), Nothing)
+                Shown.Add(prompt & " <- " & If(answer, "(cancelled)"))
+                Return answer
+            End If
             Using form As New Windows.Forms.Form() With {.Text = title, .Width = 320, .Height = 140, .StartPosition = Windows.Forms.FormStartPosition.CenterScreen}
                 Dim label As New Windows.Forms.Label() With {.Text = prompt, .Left = 10, .Top = 10, .Width = 290}
                 Dim box As New Windows.Forms.TextBox() With {.Text = value, .Left = 10, .Top = 35, .Width = 290, .UseSystemPasswordChar = password}

@@ -32,6 +32,11 @@ Namespace Foxtable
             Items(_name(item)) = item
         End Sub
 
+        ''' <summary>Adds the item under another name too.</summary>
+        Public Sub Add(name As String, item As T)
+            Items(name) = item
+        End Sub
+
         Public Sub Clear()
             Items.Clear()
         End Sub

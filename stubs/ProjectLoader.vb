@@ -13,6 +13,9 @@ Namespace Foxtable
             OO_00oOO.ProjectPath = IO.Path.GetFullPath(folder)
             OO_00oOO.DataTables.Clear()
             OO_00oOO.Tables.Clear()
+            For Each shown In OO_00oOO.Forms
+                shown.BaseForm.Dispose()
+            Next
             OO_00oOO.Forms.Clear()
             Dim definition As New Xml.XmlDocument()
             definition.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Project.xml"))
@@ -31,11 +34,27 @@ Namespace Foxtable
                     OO_00oOO.DataTables.Add(table)
                 Next
             Next
+            For Each file In IO.Directory.GetFiles(IO.Path.Combine(OO_00oOO.ProjectPath, "Forms"), "*.xml")
+                OO_00oOO.Forms.Add(FormLoader.Load(file))
+            Next
         End Sub
 
         ''' <summary>The UserCode module of a part assembly.</summary>
         Public Shared Function PartModule(part As String) As Type
             Return Assembly.Load(part).GetType("UserCode", True)
+        End Function
+
+        ''' <summary>The method of that name in a part's UserCode, as an event handler.</summary>
+        Public Shared Function Handler(part As String, name As String) As Action(Of EventArgs)
+            Dim method = PartModule(part).GetMethod(name, BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.Static)
+            If method Is Nothing Then Throw New MissingMethodException(part, name)
+            Return Sub(e)
+                       Try
+                           method.Invoke(Nothing, {e})
+                       Catch ex As TargetInvocationException
+                           Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+                       End Try
+                   End Sub
         End Function
 
         ''' <summary>Runs the project event of that name, where the events part has one.</summary>

@@ -35,9 +35,17 @@ Namespace Foxtable
         Private _view As Data.DataView
         Private _rows As List(Of Row) = New List(Of Row)
 
+        ''' <summary>The table events bound to this table's part, by event name.</summary>
+        Public ReadOnly Handlers As New WinForm.HandlerList()
+
         Public Sub New(name As String, Optional table As DataTable = Nothing)
             Me.Name = name
+            Grid.Owner = Me
             If table IsNot Nothing Then Bind(table)
+        End Sub
+
+        Public Sub Raise(eventName As String, e As EventArgs)
+            Handlers.Raise(eventName, e)
         End Sub
 
         Public ReadOnly Property DataTable As DataTable
@@ -64,6 +72,7 @@ Namespace Foxtable
             AddHandler table.BaseTable.RowChanged, Sub() RefreshRows()
             AddHandler table.BaseTable.RowDeleted, Sub() RefreshRows()
             AddHandler table.BaseTable.TableCleared, Sub() RefreshRows()
+            AddHandler table.DataColChanged, Sub(e) Raise("DataColChanged", e)
             RefreshRows()
             Position = If(_rows.Count > 0, 0, -1)
         End Sub
@@ -71,6 +80,30 @@ Namespace Foxtable
         Private Sub RefreshRows()
             _rows = _view.Cast(Of Data.DataRowView).Select(Function(v, i) New Row(Me, _dataTable.Wrap(v.Row), i)).ToList()
             If Position >= _rows.Count Then Position = _rows.Count - 1
+            Grid.Invalidate()
+        End Sub
+
+        ''' <summary>Paints the header and the shown rows; DrawCell may draw a cell or change its text.</summary>
+        Friend Sub Paint(graphics As Drawing.Graphics)
+            If _dataTable Is Nothing Then Return
+            Dim shown = Cols.Where(Function(c) c.Visible).ToList()
+            Dim x = 0
+            For Each col In shown
+                graphics.FillRectangle(Drawing.SystemBrushes.Control, x, 0, col.Width, DefaultRowHeight)
+                graphics.DrawString(col.Caption, Grid.Font, Drawing.Brushes.Black, x + 2, 4)
+                x += col.Width
+            Next
+            For Each row In _rows.ToList()
+                Dim y = (row.Index + 1) * DefaultRowHeight
+                x = 0
+                For Each col In shown
+                    Dim e As New DrawCellEventArgs(Me, row, col, graphics, New Drawing.Rectangle(x, y, col.Width, DefaultRowHeight), If(row(col.Name), "").ToString())
+                    Raise("DrawCell", e)
+                    If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, x + 2, y + 4)
+                    graphics.DrawRectangle(Drawing.Pens.LightGray, x, y, col.Width, DefaultRowHeight)
+                    x += col.Width
+                Next
+            Next
         End Sub
 
         Public Property Filter As String

@@ -9,12 +9,14 @@ Namespace Foxtable.WinForm
     Public Class Control
         Public ReadOnly BaseControl As SWF.Control
         ''' <summary>The handlers bound to this control, by event name.</summary>
-        Public ReadOnly Handlers As New Dictionary(Of String, List(Of Action(Of EventArgs)))(StringComparer.OrdinalIgnoreCase)
+        Public ReadOnly Handlers As New HandlerList()
         Public Property Form As Form
         Public Property Tag As Object
 
         Public Sub New(base As SWF.Control)
             BaseControl = base
+            AddHandler base.Enter, Sub() Raise("Enter")
+            AddHandler base.Leave, Sub() Raise("Leave")
         End Sub
 
         Public Property Name As String
@@ -35,9 +37,10 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
+        ''' <summary>The text; Nothing while it is empty.</summary>
         Public Overridable Property Value As Object
             Get
-                Return Text
+                Return If(Text = "", Nothing, Text)
             End Get
             Set(value As Object)
                 Text = If(value Is Nothing, "", value.ToString())
@@ -116,18 +119,9 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Public Sub Bind(eventName As String, handler As Action(Of EventArgs))
-            If Not Handlers.ContainsKey(eventName) Then Handlers(eventName) = New List(Of Action(Of EventArgs))
-            Handlers(eventName).Add(handler)
-        End Sub
-
         ''' <summary>Runs the handlers bound to the event.</summary>
         Public Sub Raise(eventName As String, Optional e As EventArgs = Nothing)
-            Dim list As List(Of Action(Of EventArgs)) = Nothing
-            If Not Handlers.TryGetValue(eventName, list) Then Return
-            For Each handler In list.ToList()
-                handler(If(e, New ControlEventArgs(Form, Me)))
-            Next
+            Handlers.Raise(eventName, If(e, New ControlEventArgs(Form, Me)))
         End Sub
 
         Public Sub PerformClick()
@@ -281,6 +275,16 @@ Namespace Foxtable.WinForm
                 Return Box.SelectedItem
             End Get
         End Property
+        ''' <summary>The text, or Nothing while empty; a value from the list selects that item.</summary>
+        Public Overrides Property Value As Object
+            Get
+                Return If(Text = "", Nothing, Text)
+            End Get
+            Set(value As Object)
+                Dim text = If(value Is Nothing, "", value.ToString())
+                If Box.Items.Contains(text) Then Box.SelectedItem = text Else Me.Text = text
+            End Set
+        End Property
     End Class
 
     Public Class NumericComboBox
@@ -292,7 +296,7 @@ Namespace Foxtable.WinForm
         Public Overrides Property Value As Object
             Get
                 Dim number As Double
-                Return If(Double.TryParse(Text, number), number, 0.0)
+                Return If(Double.TryParse(Text, number), CObj(number), Nothing)
             End Get
             Set(value As Object)
                 Text = If(value Is Nothing, "", CDbl(value).ToString())
@@ -439,6 +443,27 @@ Namespace Foxtable.WinForm
             End Get
         End Property
         Public Property ShowTabs As Boolean = True
+        ''' <summary>The selected page's index.</summary>
+        Public Overrides Property Value As Object
+            Get
+                Return SelectedIndex
+            End Get
+            Set(value As Object)
+                SelectedIndex = CInt(value)
+            End Set
+        End Property
+        ''' <summary>The page titles, "first|second|..."; setting them makes the pages.</summary>
+        Public Property Pages As String
+            Get
+                Return String.Join("|", TabPages.Cast(Of SWF.TabPage).Select(Function(p) p.Text))
+            End Get
+            Set(value As String)
+                TabPages.Clear()
+                For Each title In value.Split("|"c)
+                    TabPages.Add(title)
+                Next
+            End Set
+        End Property
     End Class
 
     Public Class WebBrowser
@@ -472,8 +497,12 @@ Namespace Foxtable.WinForm
 
     Public Class Form
         Public ReadOnly BaseForm As New SWF.Form()
-        Public ReadOnly Handlers As New Dictionary(Of String, List(Of Action(Of EventArgs)))(StringComparer.OrdinalIgnoreCase)
+        Public ReadOnly Handlers As New HandlerList()
         Public ReadOnly Property Controls As New ControlCollection(Me)
+
+        Public Sub New()
+            AddHandler BaseForm.Resize, Sub() Raise("Resize")
+        End Sub
         Public Property TimerInterval As Integer
         Public Property TimerEnabled As Boolean
         ''' <summary>The drop-down box that opened this form, while it is open as a drop-down.</summary>
@@ -512,12 +541,9 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
+        ''' <summary>Runs the form's handlers of the event; they take form or control arguments.</summary>
         Public Sub Raise(eventName As String)
-            Dim list As List(Of Action(Of EventArgs)) = Nothing
-            If Not Handlers.TryGetValue(eventName, list) Then Return
-            For Each handler In list.ToList()
-                handler(New FormEventArgs(Me))
-            Next
+            Handlers.Raise(eventName, New ControlEventArgs(Me, Me))
         End Sub
 
         ''' <summary>Opens the form, at the given place where one is given.</summary>
@@ -540,6 +566,27 @@ Namespace Foxtable.WinForm
             Raise("BeforeClose")
             BaseForm.Hide()
             Raise("AfterClose")
+        End Sub
+    End Class
+
+    ''' <summary>The handlers bound to a control, form or table, by event name.</summary>
+    Public Class HandlerList
+        Inherits Dictionary(Of String, List(Of Action(Of EventArgs)))
+        Public Sub New()
+            MyBase.New(StringComparer.OrdinalIgnoreCase)
+        End Sub
+
+        Public Sub Bind(eventName As String, handler As Action(Of EventArgs))
+            If Not ContainsKey(eventName) Then Me(eventName) = New List(Of Action(Of EventArgs))
+            Me(eventName).Add(handler)
+        End Sub
+
+        Public Sub Raise(eventName As String, e As EventArgs)
+            Dim list As List(Of Action(Of EventArgs)) = Nothing
+            If Not TryGetValue(eventName, list) Then Return
+            For Each handler In list.ToList()
+                handler(e)
+            Next
         End Sub
     End Class
 

@@ -1,4 +1,5 @@
-' Opens a copy of the project's folder (its project file and data), as the start does.
+' Opens a copy of the project's folder (its project file, forms and data), as the start does,
+' and performs a user's actions through the start.
 Public Module TestProject
     Public ReadOnly Property RepositoryFolder As String
         Get
@@ -10,12 +11,27 @@ Public Module TestProject
         End Get
     End Property
 
-    ''' <summary>Copies the project into a new temporary folder and opens it there.</summary>
+    ''' <summary>Copies the project into a new temporary folder and opens it there; message boxes are answered.</summary>
     Public Function OpenCopy() As String
         Dim folder = IO.Path.Combine(IO.Path.GetTempPath(), "rental-" & Guid.NewGuid().ToString("N"))
-        FileIO.FileSystem.CopyDirectory(IO.Path.Combine(RepositoryFolder, "Source"), IO.Path.Combine(folder, "Source"))
+        For Each part In {"Source", "Forms"}
+            FileIO.FileSystem.CopyDirectory(IO.Path.Combine(RepositoryFolder, part), IO.Path.Combine(folder, part))
+        Next
         IO.File.Copy(IO.Path.Combine(RepositoryFolder, "Project.xml"), IO.Path.Combine(folder, "Project.xml"))
         Foxtable.Project.Open(folder)
+        Foxtable.Dialogs.Answers.Clear()
+        Foxtable.Dialogs.Shown.Clear()
+        Foxtable.Dialogs.Watch()
         Return folder
+    End Function
+
+    ''' <summary>Performs the start's actions, one a line, and returns the dialogs' texts they showed.</summary>
+    Public Function Act(ParamArray lines() As String) As List(Of String)
+        Foxtable.Dialogs.Shown.Clear()
+        For Each line In lines
+            Start.Perform(line)
+            Windows.Forms.Application.DoEvents()
+        Next
+        Return Foxtable.Dialogs.Shown.ToList()
     End Function
 End Module

@@ -1,0 +1,110 @@
+' The start: opens the project in the folder it is given (default: the current folder) and performs
+' a user's actions read from standard input, one a line, printing what the user would see.
+'   open F | close F                 open or close a form
+'   set F.C value                    set a control's value (its change events run)
+'   click F.C                        press a button
+'   event F.C Name | event F Name    raise another bound event of a control or form
+'   node F.Tree name                 select a tree node by name
+'   cell T row col | dclick T row col   click or double-click a table cell
+'   edit T row col value             change a cell's value
+'   answer text                      the answer to the next dialog (a button, a text, a path)
+'   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
+Public Module Start
+    <STAThread>
+    Sub Main(args As String())
+        Console.OutputEncoding = New Text.UTF8Encoding(False)
+        Project.Open(If(args.Length > 0, args(0), "."))
+        Dialogs.Watch()
+        Dim line = Console.ReadLine()
+        Do Until line Is Nothing
+            If line.Trim() <> "" AndAlso Not line.StartsWith("#") Then
+                Console.WriteLine("> " & line)
+                Try
+                    Perform(line)
+                Catch ex As Exception
+                    Console.WriteLine("error: " & ex.Message)
+                End Try
+                Windows.Forms.Application.DoEvents()
+                For Each message In Dialogs.Shown
+                    Console.WriteLine("[dialog] " & message)
+                Next
+                Dialogs.Shown.Clear()
+            End If
+            line = Console.ReadLine()
+        Loop
+    End Sub
+
+    ''' <summary>Performs one action line.</summary>
+    Public Sub Perform(line As String)
+        Dim words = line.Trim().Split({" "c}, 4)
+        Select Case words(0)
+            Case "open" : Forms(words(1)).Open()
+            Case "close" : Forms(words(1)).Close()
+            Case "set" : Control(words(1)).Value = Join(words.Skip(2).ToArray())
+            Case "click" : Control(words(1)).PerformClick()
+            Case "event"
+                If words(1).Contains(".") Then Control(words(1)).Raise(words(2)) Else Forms(words(1)).Raise(words(2))
+            Case "node" : Control(words(1)).SelectedNode = FindNode(Control(words(1)).Nodes, Join(words.Skip(2).ToArray()))
+            Case "cell", "dclick"
+                Dim table = Tables(words(1))
+                table.Position = CInt(words(2))
+                table.Raise(If(words(0) = "cell", "Click", "DoubleClick"), New CellClickEventArgs(table, table.Rows(CInt(words(2))), table.Cols(words(3))))
+            Case "edit"
+                Dim rest = words(3).Split({" "c}, 2)
+                Tables(words(1)).Rows(CInt(words(2)))(rest(0)) = rest(1)
+            Case "answer" : Dialogs.Answers.Enqueue(If(words.Length > 1, Join(words.Skip(1).ToArray()), ""))
+            Case "show" : Show(If(Tables.Contains(words(1)), Tables(words(1)), New Table(words(1), DataTables(words(1)))))
+            Case "get" : Console.WriteLine(Control(words(1)).Value)
+            Case "snap"
+                Dim form = Forms(words(1)).BaseForm
+                Using picture As New Drawing.Bitmap(form.ClientSize.Width, form.ClientSize.Height), graphics = Drawing.Graphics.FromImage(picture)
+                    Paint(form, graphics)
+                    picture.Save(words(2))
+                End Using
+            Case Else : Console.WriteLine("unknown action " & words(0))
+        End Select
+    End Sub
+
+    ''' <summary>Paints a control and, over it, its visible children, each at its place.</summary>
+    Private Sub Paint(control As Windows.Forms.Control, graphics As Drawing.Graphics)
+        Dim area As New Drawing.Rectangle(0, 0, control.Width, control.Height)
+        Dim state = graphics.Save()
+        graphics.SetClip(area, Drawing.Drawing2D.CombineMode.Intersect)
+        For Each name In {"OnPaintBackground", "OnPaintInternal", "OnPaint"}
+            Dim method = GetType(Windows.Forms.Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            method?.Invoke(control, {New Windows.Forms.PaintEventArgs(graphics, area)})
+        Next
+        For Each child As Windows.Forms.Control In control.Controls.Cast(Of Windows.Forms.Control).Reverse()
+            If Not child.Visible Then Continue For
+            Dim inner = graphics.Save()
+            graphics.TranslateTransform(child.Left, child.Top)
+            Paint(child, graphics)
+            graphics.Restore(inner)
+        Next
+        graphics.Restore(state)
+    End Sub
+
+    ''' <summary>A control by "form.control".</summary>
+    Private Function Control(path As String) As Object
+        Dim names = path.Split({"."c}, 2)
+        Return Forms(names(0)).Controls(names(1))
+    End Function
+
+    Private Function FindNode(nodes As WinForm.TreeNodeCollection, name As String) As WinForm.TreeNode
+        For Each node In nodes
+            If node.Name = name OrElse node.Text = name Then Return node
+            Dim found = FindNode(node.Nodes, name)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>Prints the shown columns and rows of a table, tab-separated.</summary>
+    Private Sub Show(table As Table)
+        Dim shown = table.Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
+        Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) c.Name)))
+        For Each row In table.Rows
+            Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) If(row(c.Name), "").ToString())))
+        Next
+    End Sub
+End Module
