@@ -9,6 +9,9 @@
 '   edit T row col value             change a cell's value
 '   answer text                      the answer to the next dialog (a button, a text, a path)
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
+'   get F.C Property                 print another property of a control (e.g. Error)
+'   add T col=value col=value ...    add a row to a data table (the data a run starts from)
+'   hover T row col                  point at a table cell (MouseEnterCell) and print its tooltip
 Public Module Start
     <STAThread>
     Sub Main(args As String())
@@ -54,7 +57,16 @@ Public Module Start
                 Tables(words(1)).Rows(CInt(words(2)))(rest(0)) = rest(1)
             Case "answer" : Dialogs.Answers.Enqueue(If(words.Length > 1, Join(words.Skip(1).ToArray()), ""))
             Case "show" : Show(If(Tables.Contains(words(1)), Tables(words(1)), New Table(words(1), DataTables(words(1)))))
-            Case "get" : Console.WriteLine(Control(words(1)).Value)
+            Case "get" : Console.WriteLine(If(words.Length > 2, CallByName(Control(words(1)), words(2), CallType.Get), Control(words(1)).Value))
+            Case "add"
+                Dim row = DataTables(words(1)).AddNew()
+                For Each pair In line.Trim().Split(" "c).Skip(2)
+                    row(pair.Split("="c)(0)) = pair.Split({"="c}, 2)(1)
+                Next
+            Case "hover"
+                Dim table = Tables(words(1))
+                table.Raise("MouseEnterCell", New RowColEventArgs(table, table.Rows(CInt(words(2))), table.Cols(words(3))))
+                Console.WriteLine(table.ToolTip)
             Case "snap"
                 Dim form = Forms(words(1)).BaseForm
                 Using picture As New Drawing.Bitmap(form.ClientSize.Width, form.ClientSize.Height), graphics = Drawing.Graphics.FromImage(picture)

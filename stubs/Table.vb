@@ -98,7 +98,11 @@ Namespace Foxtable
                 x = 0
                 For Each col In shown
                     Dim e As New DrawCellEventArgs(Me, row, col, graphics, New Drawing.Rectangle(x, y, col.Width, DefaultRowHeight), If(row(col.Name), "").ToString())
-                    Raise("DrawCell", e)
+                    Try
+                        Raise("DrawCell", e)
+                    Catch ex As Exception
+                        Console.Error.WriteLine("DrawCell " & Name & "." & col.Name & ": " & ex.Message)
+                    End Try
                     If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, x + 2, y + 4)
                     graphics.DrawRectangle(Drawing.Pens.LightGray, x, y, col.Width, DefaultRowHeight)
                     x += col.Width
