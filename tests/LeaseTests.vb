@@ -174,6 +174,12 @@ Public Class LeaseTests
             "set 集中式楼房.Num_lcNum 1", "set 集中式楼房.TabControl 1", "set 集中式楼房.Num_fjNum 1", "click 集中式楼房.btnAdd",
             "click 出租管理.刷新关联树", "node 出租管理.TreeView1 101")
         Assert.Equal("东区 A栋 第1层 101", Forms("出租管理").Controls("biaoti").Text)
+        Dim tree = Forms("出租管理").Controls("TreeView1")
+        tree.CheckBoxes = True
+        tree.Nodes(0).Checked = True
+        Assert.True(tree.Nodes(0).Nodes(0).Nodes(0).Nodes(0).Checked)
+        Act("node 出租管理.TreeView1 A栋")
+        Assert.Equal("全部房屋", Forms("出租管理").Controls("biaoti").Text)
     End Sub
 
     <Fact>
@@ -181,6 +187,7 @@ Public Class LeaseTests
         Act("open 出租管理", "set 出租管理.TabControl1 2")
         Dim form = Forms("出租管理")
         Assert.Equal(Date.Today.AddDays(-90), form.Controls("ht_Date_开始").Value)
+        Assert.Equal("3个月内", form.Controls("ht_Com_日期快选").Value)
         Assert.False(form.Controls("ht_TopicBar3").Pages("业主合同").Visible)
         Act("add 出租管理_ht_Table2 CustName=张三 RentType=租客 RentStatus=逾期", "add 出租管理_ht_Table2 CustName=李四 RentType=租客 RentStatus=新签",
             "add 出租管理_ht_Table2 CustName=王五 RentType=业主 RentStatus=逾期", "set 出租管理.ht_TopicBar3 租客合同:逾期合同")
@@ -191,13 +198,19 @@ Public Class LeaseTests
         Act("set 出租管理.ht_Com_日期快选 7天内")
         Assert.Equal(Date.Today.AddDays(-7), form.Controls("ht_Date_开始").Value)
         Assert.Contains("王五", Printed("click 出租管理.ht_btn_打印"))
+        Act("dclick 出租管理_ht_Table2 0 CustName")
+        Assert.True(Forms("账单管理").Opened)
+        Act("close 账单管理", "set 出租管理.切换模式 图标模式", "click 出租管理.隐藏管理标签页")
+        Assert.Equal("", Functions.Execute("Config", "切换模式", "", 2))
+        Assert.Equal("True", Functions.Execute("Config", "隐藏管理标签页", "", 2))
+        Assert.Equal(0, form.Controls("TabControl1").SelectedIndex)
         Act("set 出租管理.TabControl1 4")
         Assert.Equal(Date.Today.AddMonths(-12), form.Controls("kh_Date_开始").Value)
         Act("add 出租管理_kh_Table CustName=张三", "set 出租管理.custype 租客管理", "dclick 出租管理_kh_Table 0 CustName")
         Assert.True(Forms("入住登记").Opened)
         Act("set 出租管理.custype 业主管理", "dclick 出租管理_kh_Table 0 CustName")
         Assert.True(Forms("业主信息").Opened)
-        Act("set 出租管理.TabControl1 1", "add tb_Bill Serial=B1 CostType=用量计费", "open 出租管理", "dclick 出租管理_zd_Table 0 Subtotal")
+        Act("close 账单管理", "set 出租管理.TabControl1 1", "add tb_Bill Serial=B1 CostType=用量计费", "open 出租管理", "dclick 出租管理_zd_Table 0 Subtotal")
         Assert.True(Forms("账单管理").Opened)
     End Sub
 
