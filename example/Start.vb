@@ -3,7 +3,8 @@
 '   open F | close F                 open or close a form
 '   set F.C value                    set a control's value (its change events run)
 '   click F.C                        press a button
-'   event F.C Name | event F Name    raise another bound event of a control or form
+'   event F.C Name [text] | event F Name   raise another bound event of a control or form (a tree's: of its selected node, text = the edited node text)
+'   click F.DropDownBox              opens the drop-down
 '   node F.Tree name                 select a tree node by name
 '   cell T row col | dclick T row col   click or double-click a table cell
 '   edit T row col value             change a cell's value
@@ -41,9 +42,18 @@ Public Module Start
             Case "open" : Forms(words(1)).Open()
             Case "close" : Forms(words(1)).Close()
             Case "set" : Control(words(1)).Value = Join(words.Skip(2).ToArray())
-            Case "click" : Control(words(1)).PerformClick()
+            Case "click"
+                If TypeOf Control(words(1)) Is WinForm.DropDownBox Then Control(words(1)).OpenDropDown() Else Control(words(1)).PerformClick()
             Case "event"
-                If words(1).Contains(".") Then Control(words(1)).Raise(words(2)) Else Forms(words(1)).Raise(words(2))
+                If Not words(1).Contains(".") Then
+                    Forms(words(1)).Raise(words(2))
+                ElseIf TypeOf Control(words(1)) Is WinForm.TreeView Then
+                    ' A tree's event is about its selected node; the text after the event name is an edited node's new text.
+                    Dim tree As WinForm.TreeView = Control(words(1))
+                    tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), Nothing)))
+                Else
+                    Control(words(1)).Raise(words(2))
+                End If
             Case "node" : Control(words(1)).SelectedNode = FindNode(Control(words(1)).Nodes, Join(words.Skip(2).ToArray()))
             Case "cell", "dclick"
                 Dim table = Tables(words(1))

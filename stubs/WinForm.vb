@@ -17,6 +17,7 @@ Namespace Foxtable.WinForm
             BaseControl = base
             AddHandler base.Enter, Sub() Raise("Enter")
             AddHandler base.Leave, Sub() Raise("Leave")
+            AddHandler base.DoubleClick, Sub() Raise("DoubleClick")
         End Sub
 
         Public Property Name As String

@@ -14,6 +14,20 @@ Namespace Foxtable.WinForm
             Nodes = New TreeNodeCollection(Tree.Nodes)
             AddHandler Tree.AfterSelect, Sub(s, e) Raise("AfterSelect", New TreeViewEventArgs(Form, Me, TreeNode.Of(e.Node)))
             AddHandler Tree.AfterCheck, Sub(s, e) Raise("NodeCheckChanged", New TreeViewEventArgs(Form, Me, TreeNode.Of(e.Node)))
+            AddHandler Tree.NodeMouseDoubleClick, Sub(s, e) Raise("NodeMouseDoubleClick", New TreeViewEventArgs(Form, Me, TreeNode.Of(e.Node)))
+            AddHandler Tree.AfterLabelEdit, Sub(s, e) Raise("AfterLabelEdit", New TreeNodeEditEventArgs(Form, Me, TreeNode.Of(e.Node), e.Label))
+        End Sub
+        Public Property LabelEdit As Boolean
+            Get
+                Return Tree.LabelEdit
+            End Get
+            Set(value As Boolean)
+                Tree.LabelEdit = value
+            End Set
+        End Property
+        ''' <summary>Starts editing the selected node's text.</summary>
+        Public Sub BeginEdit()
+            Tree.SelectedNode?.BeginEdit()
         End Sub
         Public ReadOnly Property Tree As SWF.TreeView
             Get
