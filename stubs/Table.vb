@@ -86,7 +86,7 @@ Namespace Foxtable
         ''' <summary>Paints the header and the shown rows; DrawCell may draw a cell or change its text.</summary>
         Friend Sub Paint(graphics As Drawing.Graphics)
             If _dataTable Is Nothing Then Return
-            Dim shown = Cols.Where(Function(c) c.Visible).ToList()
+            Dim shown = Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
             Dim x = 0
             For Each col In shown
                 graphics.FillRectangle(Drawing.SystemBrushes.Control, x, 0, col.Width, DefaultRowHeight)
@@ -99,7 +99,7 @@ Namespace Foxtable
                 For Each col In shown
                     Dim e As New DrawCellEventArgs(Me, row, col, graphics, New Drawing.Rectangle(x, y, col.Width, DefaultRowHeight), If(row(col.Name), "").ToString())
                     Raise("DrawCell", e)
-                    If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, x + 2, y + 4)
+                    If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, New Drawing.RectangleF(x + 2, y + 4, col.Width - 4, DefaultRowHeight - 4))
                     graphics.DrawRectangle(Drawing.Pens.LightGray, x, y, col.Width, DefaultRowHeight)
                     x += col.Width
                 Next
