@@ -9,6 +9,9 @@
 '   edit T row col value             change a cell's value
 '   answer text                      the answer to the next dialog (a button, a text, a path)
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
+'   add T col=value|col=value        add a data row made for the run (today, today-3: dates from today)
+'   item F.C name                    click a link of a topic bar or an item of a menu strip
+'   host name address                point a host name at this machine (e.g. 127.0.0.1:9)
 Public Module Start
     <STAThread>
     Sub Main(args As String())
@@ -61,6 +64,20 @@ Public Module Start
                     Paint(form, graphics)
                     picture.Save(words(2))
                 End Using
+            Case "add"
+                Dim row = DataTables(words(1)).AddNew()
+                For Each pair In Join(words.Skip(2).ToArray()).Split("|"c).Select(Function(p) p.Split({"="c}, 2))
+                    Dim days = Text.RegularExpressions.Regex.Match(pair(1), "^today([+-]\d+)?$")
+                    row(pair(0)) = If(days.Success, CObj(Date.Today.AddDays(Val(days.Groups(1).Value))), pair(1))
+                Next
+            Case "item"
+                Dim holder = Control(words(1))
+                If TypeOf holder Is WinForm.TopicBar Then
+                    holder.Raise("LinkClick", New TopicLinkEventArgs(holder.Form, holder, Nothing, New WinForm.TopicLink With {.Name = words(2)}))
+                Else
+                    holder.Raise("Click", New StripItemEventArgs(holder.Form, holder, New Windows.Forms.ToolStripMenuItem(words(2)) With {.Name = words(2)}))
+                End If
+            Case "host" : NetworkInfo.HostMap(words(1)) = words(2)
             Case Else : Console.WriteLine("unknown action " & words(0))
         End Select
     End Sub

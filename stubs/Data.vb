@@ -76,8 +76,10 @@ Namespace Foxtable
             Return If(found.Length > skip, Wrap(found(skip)), Nothing)
         End Function
 
+        ''' <summary>The aggregate over the rows the filter selects; Nothing when none has a value.</summary>
         Public Function Compute(expression As String, Optional filter As String = "") As Object
-            Return BaseTable.Compute(expression, filter)
+            Dim result = BaseTable.Compute(expression, filter)
+            Return If(IsDBNull(result), Nothing, result)
         End Function
 
         ''' <summary>Sets a column to a value in every row that the filter selects.</summary>

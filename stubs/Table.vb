@@ -201,11 +201,11 @@ Namespace Foxtable
                 For Each key In keys
                     Dim members = _rows.Where(Function(r) Not r.IsGroup AndAlso (key = "*" OrElse CStr(r(group.GroupOn)) = key)).ToList()
                     Dim total As New Row(Me, Nothing, 0)
-                    total.Values(If(group.GroupOn = "*", "Caption", group.GroupOn)) = If(group.GroupOn = "*", group.Caption, key & " " & group.Caption)
+                    total.Values(If(group.GroupOn = "*", "Caption", group.GroupOn)) = If(group.GroupOn = "*", group.Caption, If(group.Caption.Contains("{0}"), String.Format(group.Caption, key), key & " " & group.Caption))
                     For Each column In columns
                         total.Values(column.Trim()) = members.Sum(Function(r) CDbl(If(r(column.Trim()), 0)))
                     Next
-                    Dim at = If(GroupAboveData, _rows.IndexOf(members.FirstOrDefault()), _rows.IndexOf(members.LastOrDefault()) + 1)
+                    Dim at = If(group.GroupOn = "*", If(GroupAboveData, 0, _rows.Count), If(GroupAboveData, _rows.IndexOf(members.FirstOrDefault()), _rows.IndexOf(members.LastOrDefault()) + 1))
                     _rows.Insert(Math.Max(at, 0), total)
                 Next
             Next
@@ -348,6 +348,7 @@ Namespace Foxtable
         End Function
 
         Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
+            If _table.DataTable Is Nothing Then Return Enumerable.Empty(Of Col)().GetEnumerator()
             Return _table.DataTable.BaseTable.Columns.Cast(Of Data.DataColumn).Select(Function(c) Item(c.ColumnName)).GetEnumerator()
         End Function
 

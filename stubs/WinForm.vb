@@ -230,6 +230,14 @@ Namespace Foxtable.WinForm
                 DirectCast(BaseControl, SWF.RadioButton).Checked = value
             End Set
         End Property
+        Public Overrides Property Value As Object
+            Get
+                Return Checked
+            End Get
+            Set(value As Object)
+                Checked = CBool(value)
+            End Set
+        End Property
     End Class
 
     ''' <summary>A drop-down whose items are the host's pipe-separated ComboList.</summary>
@@ -473,7 +481,7 @@ Namespace Foxtable.WinForm
         Public Sub Print()
         End Sub
         Public Sub New()
-            MyBase.New(New SWF.Panel())
+            MyBase.New(New SWF.WebBrowser())
         End Sub
     End Class
 

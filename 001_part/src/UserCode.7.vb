@@ -91,8 +91,8 @@ Partial Module UserCode
         Dim cmbFast_Com_栋号 As ComboBox = e.Form.Controls("Comb_sdlf")
         Dim dro As DataRow = cmbFast_Com_栋号.SelectedItem
         ' One column is added per BookType/CostName pair of the building chosen in Comb_sdlf. The
-        ' ID is compared unquoted, as a number.
-        lis = tb_Bill.GetValues("BookType|CostName", "louID = " & dro.Item("ID"))
+        ' ID is compared as text.
+        lis = tb_Bill.GetValues("BookType|CostName", "louID = '" & dro.Item("ID") & "'")
         Dim dtb As New DataTableBuilder("统计")
         Dim AddCol_zhichu As String '给支出类排序
         With dtb

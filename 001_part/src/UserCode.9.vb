@@ -344,8 +344,8 @@ Partial Public Module UserCode
                 c.DataCol.DefaultValue = "0" '设置默认值避免新增行时自动赋值，劫持自动赋值
                 c.TextAlign = TextAlignEnum.Center  '设置文本为居中
             Next c
-            ' Adds the single row this daily grid displays.
-            .AddNew()
+            ' Adds the two rows this daily grid displays (labels and amounts).
+            .AddNew(2)
         End With
 
 
