@@ -2,9 +2,8 @@
 ' a user's actions read from standard input, one a line, printing what the user would see.
 '   open F | close F                 open or close a form
 '   set F.C value                    set a control's value (its change events run)
-'   click F.C                        press a button
+'   click F.C                        press a button (a drop-down box opens its drop-down)
 '   event F.C Name [text] | event F Name   raise another bound event of a control or form (a tree's: of its selected node, text = the edited node text)
-'   click F.DropDownBox              opens the drop-down
 '   node F.Tree name                 select a tree node by name
 '   cell T row col | dclick T row col   click or double-click a table cell
 '   edit T row col value             change a cell's value
@@ -45,8 +44,7 @@ Public Module Start
             Case "open" : Forms(words(1)).Open()
             Case "close" : Forms(words(1)).Close()
             Case "set" : Control(words(1)).Value = Join(words.Skip(2).ToArray())
-            Case "click"
-                If TypeOf Control(words(1)) Is WinForm.DropDownBox Then Control(words(1)).OpenDropDown() Else Control(words(1)).PerformClick()
+            Case "click" : Control(words(1)).PerformClick()
             Case "event"
                 If Not words(1).Contains(".") Then
                     Forms(words(1)).Raise(words(2))
