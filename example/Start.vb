@@ -8,6 +8,7 @@
 '   cell T row col | dclick T row col   click or double-click a table cell
 '   edit T row col value             change a cell's value
 '   answer text                      the answer to the next dialog (a button, a text, a path)
+'   key Control | key None           hold a modifier key for the next actions, or let it go
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
 Public Module Start
     <STAThread>
@@ -52,6 +53,7 @@ Public Module Start
             Case "edit"
                 Dim rest = words(3).Split({" "c}, 2)
                 Tables(words(1)).Rows(CInt(words(2)))(rest(0)) = rest(1)
+            Case "key" : Keyboard.Held = [Enum].Parse(GetType(Windows.Forms.Keys), words(1))
             Case "answer" : Dialogs.Answers.Enqueue(If(words.Length > 1, Join(words.Skip(1).ToArray()), ""))
             Case "show" : Show(If(Tables.Contains(words(1)), Tables(words(1)), New Table(words(1), DataTables(words(1)))))
             Case "get" : Console.WriteLine(Control(words(1)).Value)

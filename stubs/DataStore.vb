@@ -83,6 +83,7 @@ Namespace Foxtable
         Private Shared Sub AnswerOpenMessageBox()
             For Each form As Windows.Forms.Form In Windows.Forms.Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
                 Dim textField = form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                If textField Is Nothing AndAlso form.Visible Then PathDialogs.Answer(form)
                 If textField Is Nothing OrElse Not form.Visible Then Continue For
                 Shown.Add(CStr(textField.GetValue(form)))
                 Dim buttons = form.Controls.OfType(Of Windows.Forms.Button)().ToList()

@@ -37,7 +37,7 @@ Namespace Foxtable
 
         Public ReadOnly Property ModifierKey As Keys
             Get
-                Return Control.ModifierKeys
+                Return Control.ModifierKeys Or Keyboard.Held
             End Get
         End Property
 

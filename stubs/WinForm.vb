@@ -372,7 +372,7 @@ Namespace Foxtable.WinForm
                 Return Bar.Value
             End Get
             Set(value As Object)
-                Bar.Value = CInt(value)
+                Bar.Value = Math.Max(Bar.Minimum, Math.Min(Bar.Maximum, CInt(value)))
             End Set
         End Property
     End Class
