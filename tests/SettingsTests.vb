@@ -54,6 +54,8 @@ Public Class SettingsTests
         Assert.True(Setting("开启房态图楼房名称", False))
         Assert.Equal("张三", Setting("经手人"))
         Assert.Equal(12, Setting("TableFontSize", 10))
+        Functions.Execute("DrowTable", "房屋设置_Table1")
+        Assert.Equal(12.0F, Tables("房屋设置_Table1").Font.Size)
         Act("set 基本设置.开启分区模式 False")
         Assert.False(Setting("开启分区模式", True))
         ' reminder numbers are kept at 1 or more; 合同逾期 is saved and kept in Vars
