@@ -56,6 +56,7 @@ Public Class SettingsTests
         Assert.Equal(12, Setting("TableFontSize", 10))
         Functions.Execute("DrowTable", "房屋设置_Table1")
         Assert.Equal(12.0F, Tables("房屋设置_Table1").Font.Size)
+        Assert.Equal({"保存成功!"}, Act("click 基本设置.保存"))
         Act("set 基本设置.开启分区模式 False")
         Assert.False(Setting("开启分区模式", True))
         ' reminder numbers are kept at 1 or more; 合同逾期 is saved and kept in Vars
@@ -89,6 +90,7 @@ Public Class SettingsTests
         IO.Directory.CreateDirectory(IO.Path.Combine(folder, "bf_" & Date.Today.AddDays(-29).ToString("yyyy-MM-dd")))
         Dim shown = Act("open 基本设置", "answer " & folder, "click 基本设置.备份路径", "open 数据备份")
         Assert.Equal({"FolderBrowserDialog <- " & folder}, shown)
+        Assert.Equal({"OpenFileDialog <- (cancelled)"}, Act("answer", "click 基本设置.打开备份"))
         Dim zip = IO.Path.Combine(folder, "BackupFile_" & Date.Today.ToString("yyyy-MM-dd") & ".zip")
         Using archive = IO.Compression.ZipFile.OpenRead(zip)
             Assert.Contains(archive.Entries, Function(entry) entry.FullName.Replace("\", "/") = "Data/YFData.xml")
