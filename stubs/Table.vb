@@ -86,7 +86,7 @@ Namespace Foxtable
         ''' <summary>Paints the header and the shown rows; DrawCell may draw a cell or change its text.</summary>
         Friend Sub Paint(graphics As Drawing.Graphics)
             If _dataTable Is Nothing Then Return
-            Dim shown = Cols.Where(Function(c) c.Visible).ToList()
+            Dim shown = Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
             Dim x = 0
             For Each col In shown
                 graphics.FillRectangle(Drawing.SystemBrushes.Control, x, 0, col.Width, DefaultRowHeight)
@@ -103,7 +103,7 @@ Namespace Foxtable
                     Catch ex As Exception
                         Console.Error.WriteLine("DrawCell " & Name & "." & col.Name & ": " & ex.Message)
                     End Try
-                    If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, x + 2, y + 4)
+                    If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, New Drawing.RectangleF(x + 2, y + 4, col.Width - 4, DefaultRowHeight - 4))
                     graphics.DrawRectangle(Drawing.Pens.LightGray, x, y, col.Width, DefaultRowHeight)
                     x += col.Width
                 Next
@@ -205,11 +205,11 @@ Namespace Foxtable
                 For Each key In keys
                     Dim members = _rows.Where(Function(r) Not r.IsGroup AndAlso (key = "*" OrElse CStr(r(group.GroupOn)) = key)).ToList()
                     Dim total As New Row(Me, Nothing, 0)
-                    total.Values(If(group.GroupOn = "*", "Caption", group.GroupOn)) = If(group.GroupOn = "*", group.Caption, key & " " & group.Caption)
+                    total.Values(If(group.GroupOn = "*", "Caption", group.GroupOn)) = If(group.GroupOn = "*", group.Caption, If(group.Caption.Contains("{0}"), String.Format(group.Caption, key), key & " " & group.Caption))
                     For Each column In columns
                         total.Values(column.Trim()) = members.Sum(Function(r) CDbl(If(r(column.Trim()), 0)))
                     Next
-                    Dim at = If(GroupAboveData, _rows.IndexOf(members.FirstOrDefault()), _rows.IndexOf(members.LastOrDefault()) + 1)
+                    Dim at = If(group.GroupOn = "*", If(GroupAboveData, 0, _rows.Count), If(GroupAboveData, _rows.IndexOf(members.FirstOrDefault()), _rows.IndexOf(members.LastOrDefault()) + 1))
                     _rows.Insert(Math.Max(at, 0), total)
                 Next
             Next
@@ -352,6 +352,7 @@ Namespace Foxtable
         End Function
 
         Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
+            If _table.DataTable Is Nothing Then Return Enumerable.Empty(Of Col)().GetEnumerator()
             Return _table.DataTable.BaseTable.Columns.Cast(Of Data.DataColumn).Select(Function(c) Item(c.ColumnName)).GetEnumerator()
         End Function
 

@@ -10,9 +10,9 @@ Public Class LeaseTests
     End Sub
 
     Private Shared Sub Bills()
-        Act("add tb_Bill Serial=B1 CostName=房租 Subtotal=1000 State=正常 Payment=现金 Price=1000 CostUnit=元/月 IsHouston=False IsOK=False",
-            "add tb_Bill Serial=B1 CostName=水费 Subtotal=50 State=正常 Payment=现金 IsHouston=False IsOK=False",
-            "add tb_Bill Serial=B2 CostName=押金 Subtotal=2000 State=正常 Payment=现金 IsHouston=False IsOK=False")
+        Act("add tb_Bill Serial=B1|CostName=房租|Subtotal=1000|State=正常|Payment=现金|Price=1000|CostUnit=元/月|IsHouston=False|IsOK=False",
+            "add tb_Bill Serial=B1|CostName=水费|Subtotal=50|State=正常|Payment=现金|IsHouston=False|IsOK=False",
+            "add tb_Bill Serial=B2|CostName=押金|Subtotal=2000|State=正常|Payment=现金|IsHouston=False|IsOK=False")
     End Sub
 
     Private Shared Function Column(table As String, name As String) As String
@@ -109,11 +109,11 @@ Public Class LeaseTests
     End Sub
 
     Private Shared Sub Rooms()
-        Act("add tb_RoomInfo ID=r1 RoomName=101 IsUseing=True RentalStatus=已租 IsArrears=True CustName=张三 Tips=101张三",
-            "add tb_RoomInfo ID=r2 RoomName=102 IsUseing=True RentalStatus=未租",
-            "add tb_RoomInfo ID=r3 RoomName=103 IsUseing=True RentalStatus=已租 IsArrears=False IsHouston=True FlagType=星标 CustName=O'Neil",
-            "add tb_RoomInfo ID=r4 RoomName=104 IsUseing=True RentalStatus=预定",
-            "add tb_RoomInfo ID=r5 RoomName=105 IsUseing=False RentalStatus=逾期 DZdate=" & Date.Today.AddDays(-3).ToString("yyyy-MM-dd"))
+        Act("add tb_RoomInfo ID=r1|RoomName=101|IsUseing=True|RentalStatus=已租|IsArrears=True|CustName=张三|Tips=101张三",
+            "add tb_RoomInfo ID=r2|RoomName=102|IsUseing=True|RentalStatus=未租",
+            "add tb_RoomInfo ID=r3|RoomName=103|IsUseing=True|RentalStatus=已租|IsArrears=False|IsHouston=True|FlagType=星标|CustName=O'Neil",
+            "add tb_RoomInfo ID=r4|RoomName=104|IsUseing=True|RentalStatus=预定",
+            "add tb_RoomInfo ID=r5|RoomName=105|IsUseing=False|RentalStatus=逾期|DZdate=today-3")
     End Sub
 
     <Fact>
@@ -121,23 +121,22 @@ Public Class LeaseTests
         Act("open 专业租赁服务")
         Assert.Equal({"0", "0", "0", "0", "0", "0%"}, Figures())
         Rooms()
-        Dim day = Function(days As Integer) Date.Today.AddDays(days).ToString("yyyy-MM-dd")
-        Act("add tb_RentManage ID=z1 RoomID=r1 RentStatus=在租 StartDate=" & day(-90) & " EndDate=" & day(-3),
-            "add tb_RentManage ID=z3 RoomID=r3 RentStatus=在租 StartDate=" & day(-90) & " EndDate=" & day(-2),
-            "add tb_RentManage ID=z4 RoomID=r4 RentStatus=预定 StartDate=" & day(-90),
-            "add tb_RoomCost RoomID=r1 CostName=押金 CostType=押金 CostSelect=True",
-            "add tb_RoomCost RoomID=r1 CostName=房租 CostType=按月计费 FeeAging=后收费 CostCycle=1 CostSelect=True",
-            "add tb_RoomCost RoomID=r3 CostName=押金 CostType=押金 CostSelect=True",
-            "add tb_RoomCost RoomID=r4 CostName=押金 CostType=押金 CostSelect=True",
-            "add tb_Bill roomID=r1 rentID=z1 CostName=押金 State=正常",
-            "add tb_Bill roomID=r1 rentID=z1 CostName=房租 State=正常 Enddate=" & day(-62),
+        Act("add tb_RentManage ID=z1|RoomID=r1|RentStatus=在租|StartDate=today-90|EndDate=today-3",
+            "add tb_RentManage ID=z3|RoomID=r3|RentStatus=在租|StartDate=today-90|EndDate=today-2",
+            "add tb_RentManage ID=z4|RoomID=r4|RentStatus=预定|StartDate=today-90",
+            "add tb_RoomCost RoomID=r1|CostName=押金|CostType=押金|CostSelect=True",
+            "add tb_RoomCost RoomID=r1|CostName=房租|CostType=按月计费|FeeAging=后收费|CostCycle=1|CostSelect=True",
+            "add tb_RoomCost RoomID=r3|CostName=押金|CostType=押金|CostSelect=True",
+            "add tb_RoomCost RoomID=r4|CostName=押金|CostType=押金|CostSelect=True",
+            "add tb_Bill roomID=r1|rentID=z1|CostName=押金|State=正常",
+            "add tb_Bill roomID=r1|rentID=z1|CostName=房租|State=正常|Enddate=today-62",
             "open 专业租赁服务")
         Assert.Equal({"4", "2", "1", "2", "1", "50%"}, Figures())
-        Act("add tb_Bill roomID=r3 rentID=z3 CostName=押金 State=作废", "open 专业租赁服务")
+        Act("add tb_Bill roomID=r3|rentID=z3|CostName=押金|State=作废", "open 专业租赁服务")
         Assert.Equal("2", Figures()(3))
-        Act("add tb_Bill roomID=r3 rentID=z3 CostName=押金 State=正常", "open 专业租赁服务")
+        Act("add tb_Bill roomID=r3|rentID=z3|CostName=押金|State=正常", "open 专业租赁服务")
         Assert.Equal("1", Figures()(3))
-        Act("add tb_Bill roomID=r1 rentID=z1 CostName=房租 State=正常 Enddate=" & day(0), "open 专业租赁服务")
+        Act("add tb_Bill roomID=r1|rentID=z1|CostName=房租|State=正常|Enddate=today", "open 专业租赁服务")
         Assert.Equal("0", Figures()(3))
     End Sub
 
@@ -189,8 +188,8 @@ Public Class LeaseTests
         Assert.Equal(Date.Today.AddDays(-90), form.Controls("ht_Date_开始").Value)
         Assert.Equal("3个月内", form.Controls("ht_Com_日期快选").Value)
         Assert.False(form.Controls("ht_TopicBar3").Pages("业主合同").Visible)
-        Act("add 出租管理_ht_Table2 CustName=张三 RentType=租客 RentStatus=逾期", "add 出租管理_ht_Table2 CustName=李四 RentType=租客 RentStatus=新签",
-            "add 出租管理_ht_Table2 CustName=王五 RentType=业主 RentStatus=逾期", "set 出租管理.ht_TopicBar3 租客合同:逾期合同")
+        Act("add 出租管理_ht_Table2 CustName=张三|RentType=租客|RentStatus=逾期", "add 出租管理_ht_Table2 CustName=李四|RentType=租客|RentStatus=新签",
+            "add 出租管理_ht_Table2 CustName=王五|RentType=业主|RentStatus=逾期", "set 出租管理.ht_TopicBar3 租客合同:逾期合同")
         Assert.Equal("张三", Shown("出租管理_ht_Table2", "CustName"))
         Act("set 出租管理.ht_TopicBar3 业主合同:全部合同")
         Assert.Equal("王五", Shown("出租管理_ht_Table2", "CustName"))
@@ -210,7 +209,7 @@ Public Class LeaseTests
         Assert.True(Forms("入住登记").Opened)
         Act("set 出租管理.custype 业主管理", "dclick 出租管理_kh_Table 0 CustName")
         Assert.True(Forms("业主信息").Opened)
-        Act("close 账单管理", "set 出租管理.TabControl1 1", "add tb_Bill Serial=B1 CostType=用量计费", "open 出租管理", "dclick 出租管理_zd_Table 0 Subtotal")
+        Act("close 账单管理", "set 出租管理.TabControl1 1", "add tb_Bill Serial=B1|CostType=用量计费", "open 出租管理", "dclick 出租管理_zd_Table 0 Subtotal")
         Assert.True(Forms("账单管理").Opened)
     End Sub
 
@@ -251,7 +250,7 @@ Public Class LeaseTests
         Act("set 入住登记.联系电话 12812345678", "event 入住登记.联系电话 Validating")
         Assert.Equal("请输入正确的手机号码!", phone.Error)
         Vars("租金") = 1000
-        Act("add 入住登记_租金递增", "add 入住登记_租金递增", "cell 入住登记_租金递增 0 递增比例", "edit 入住登记_租金递增 0 递增比例 0.1",
+        Act("add 入住登记_租金递增 递增后金额=0", "add 入住登记_租金递增 递增后金额=0", "cell 入住登记_租金递增 0 递增比例", "edit 入住登记_租金递增 0 递增比例 0.1",
             "cell 入住登记_租金递增 1 递增比例", "edit 入住登记_租金递增 1 递增比例 0.1")
         Assert.Equal("1100,1210", Shown("入住登记_租金递增", "递增后金额"))
         Act("answer Yes", "click 入住登记.删除递增")
