@@ -173,6 +173,10 @@ Public Class LeaseTests
             "set 集中式楼房.Num_lcNum 1", "set 集中式楼房.TabControl 1", "set 集中式楼房.Num_fjNum 1", "click 集中式楼房.btnAdd",
             "click 出租管理.刷新关联树", "node 出租管理.TreeView1 101")
         Assert.Equal("东区 A栋 第1层 101", Forms("出租管理").Controls("biaoti").Text)
+        Act("open 收入管理", "node 收入管理.TreeView1 A栋")
+        Assert.Equal("东区 A栋", Vars("rms"))
+        Act("open 合同到期汇总", "node 合同到期汇总.TreeView1 第1层")
+        Assert.Equal("东区 A栋 第1层", Vars("rms"))
         Dim tree = Forms("出租管理").Controls("TreeView1")
         tree.CheckBoxes = True
         tree.Nodes(0).Checked = True
