@@ -240,7 +240,7 @@ Partial Public Module UserCode
         e.Form.Controls("上次备份日期").Text = IIf(Functions.Execute("Config", "备份数量", "", 2) = "", "您从未备份数据,请及时备份!", _
                                                           "上次备份时间 : " & Functions.Execute("Config", "备份数量", "", 2))
 
-        Functions.Execute("Config", "备份数量", Now(), 0)
+        Functions.Execute("Config", "备份数量", Now(), 2)
         e.Form.Controls("备份路径").Value = Functions.Execute("Config", "备份路径", ZipPath, 2)
         e.Form.Controls("备份数量").Value = Functions.Execute("Config", "备份数量", 30, 0)
 

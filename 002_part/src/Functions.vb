@@ -27,9 +27,13 @@ Function Config(ByVal Args() As Object) As Object
       Return Row("Value")
     Case Else
       If Row Is Nothing Then Return Args(1)
-      '按默认值的类型返回
+      '按默认值的类型返回，不能转换时原样返回
       If Args(1) Is Nothing OrElse TypeOf Args(1) Is String Then Return Row("Value")
-      Return CTypeDynamic(Row("Value"), Args(1).GetType())
+      Try
+        Return CTypeDynamic(Row("Value"), Args(1).GetType())
+      Catch ex As InvalidCastException
+        Return Row("Value")
+      End Try
   End Select
 End Function
 
