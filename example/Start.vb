@@ -7,6 +7,7 @@
 '   node F.Tree name                 select a tree node by name
 '   cell T row col | dclick T row col   click or double-click a table cell
 '   edit T row col value             change a cell's value
+'   add T col=value col=value ...    add a row with these values to a table no handler fills
 '   answer text                      the answer to the next dialog (a button, a text, a path)
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
 Public Module Start
@@ -52,6 +53,11 @@ Public Module Start
             Case "edit"
                 Dim rest = words(3).Split({" "c}, 2)
                 Tables(words(1)).Rows(CInt(words(2)))(rest(0)) = rest(1)
+            Case "add"
+                Dim row = Tables(words(1)).AddNew()
+                For Each pair In line.Trim().Split(" "c).Skip(2).Select(Function(p) p.Split({"="c}, 2))
+                    row(pair(0)) = pair(1)
+                Next
             Case "answer" : Dialogs.Answers.Enqueue(If(words.Length > 1, Join(words.Skip(1).ToArray()), ""))
             Case "show" : Show(If(Tables.Contains(words(1)), Tables(words(1)), New Table(words(1), DataTables(words(1)))))
             Case "get" : Console.WriteLine(Control(words(1)).Value)

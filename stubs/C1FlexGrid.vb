@@ -160,7 +160,13 @@ Namespace C1.Win.C1FlexGrid
 
         Protected Overrides Sub OnPaint(e As SWF.PaintEventArgs)
             MyBase.OnPaint(e)
-            Owner?.Paint(e.Graphics)
+            ' An error in a DrawCell handler (such as a button image that is missing) leaves the rest
+            ' blank, as in the host; thrown out of a paint message it would break the open forms.
+            Try
+                Owner?.Paint(e.Graphics)
+            Catch ex As Exception
+                Console.Error.WriteLine("DrawCell: " & ex.Message)
+            End Try
         End Sub
     End Class
 

@@ -28,7 +28,11 @@ Namespace Foxtable
         Public Sub New(table As System.Data.DataTable)
             BaseTable = table
             AddHandler table.ColumnChanged, AddressOf OnColumnChanged
+            AddHandler table.ColumnChanging, Sub(s, e) _unchanged = e.Row.RowState <> Data.DataRowState.Detached AndAlso Convert.ToString(e.Row(e.Column), Globalization.CultureInfo.InvariantCulture) = Convert.ToString(e.ProposedValue, Globalization.CultureInfo.InvariantCulture)
         End Sub
+
+        ''' <summary>True while the value being set equals the old one: the host raises DataColChanged only on a change.</summary>
+        Private _unchanged As Boolean
 
         Public ReadOnly Property Name As String
             Get
@@ -166,6 +170,7 @@ Namespace Foxtable
         End Sub
 
         Private Sub OnColumnChanged(sender As Object, e As Data.DataColumnChangeEventArgs)
+            If _unchanged Then Return
             RaiseEvent DataColChanged(New DataColEventArgs(Me, Wrap(e.Row), DataCols(e.Column.ColumnName), e.ProposedValue))
         End Sub
     End Class

@@ -546,11 +546,11 @@ Namespace Foxtable.WinForm
             Handlers.Raise(eventName, New ControlEventArgs(Me, Me))
         End Sub
 
-        ''' <summary>Opens the form, at the given place where one is given.</summary>
+        ''' <summary>Opens the form, at the given place where one is given (Integer.MaxValue: none).</summary>
         Public Sub Open(Optional left As Integer = -1, Optional top As Integer = -1)
             Raise("BeforeOpen")
-            If left <> -1 Then BaseForm.Left = left
-            If top <> -1 Then BaseForm.Top = top
+            If left <> -1 AndAlso left <> Integer.MaxValue Then BaseForm.Left = left
+            If top <> -1 AndAlso top <> Integer.MaxValue Then BaseForm.Top = top
             BaseForm.Show()
             Raise("AfterLoad")
         End Sub

@@ -381,7 +381,7 @@ Public Module UserCode
         Table_CostItem.Save()
 
         ' Clicks 初始化 on 房屋设置 after saving so that form reloads the catalogue.
-        Dim sender1 As WinForm.Button = OO_00oOO.Forms("房屋设置").Controls("初始化")
+        Dim sender1 As WinForm.Button = OO_00oOO.Forms("基础设置").Controls("初始化")
         sender1.PerformClick()
 
         MessageBox.Show("保存成功!")

@@ -1,0 +1,30 @@
+Option Compare Text
+Imports Foxtable
+
+Public Module UserCode
+    '生成费用列表：tree_费用项目中选中的费用项目，每个房间一行
+    '已保存的收费标准取自tb_RoomCost，未保存的取费用项目的值，未启用
+    Public Sub 生成费用列表_Click(ByVal e As Foxtable.ControlEventArgs)
+        Dim Tree As Foxtable.WinForm.TreeView = e.Form.Controls("tree_费用项目")
+        Dim T As Foxtable.Table = Tables(e.Form.Name & "_Table_收费标准")
+        T.DataTable.DataRows.Clear()
+        If Tree.SelectedNode Is Nothing Then Exit Sub
+        Dim Item As Foxtable.DataRow = DataTables("tb_CostItem").Find("ID='" & Tree.SelectedNode.Name & "'")
+        For Each Room As Foxtable.DataRow In DataTables("tb_RoomInfo").Select("IsUseing=1", "RoomName")
+            Dim Cost As Foxtable.DataRow = DataTables("tb_RoomCost").Find("ItemID='" & Item("ID") & "' and RoomID='" & Room("ID") & "'")
+            Dim Floor As Foxtable.DataRow = DataTables("tb_HousGroup").Find("ID='" & Room("GroupID") & "'")
+            Dim R As Foxtable.Row = T.AddNew()
+            R("ID") = If(Cost Is Nothing, Functions.Execute("GenerateID", "房间费用ID"), Cost("ID"))
+            R("roomID") = Room("ID")
+            R("ItemID") = Item("ID")
+            R("CostSelect") = Cost IsNot Nothing AndAlso Cost("CostSelect") = True
+            R("build") = If(Floor Is Nothing, "", Floor("GroupName"))
+            R("roomName") = Room("RoomName")
+            For Each Name As String In {"CostName", "CostPrice", "CostType", "CostUnit", "CostCycle", "Precision", "FeeAging", "CalCost", "Multiple", "CostSort"}
+                R(Name) = If(Cost, Item)(Name)
+            Next
+            R("isChange") = False
+        Next
+        T.Position = 0
+    End Sub
+End Module
