@@ -6,7 +6,7 @@
 '   event F.C Name | event F Name    raise another bound event of a control or form
 '   node F.Tree name                 select a tree node by name
 '   cell T row col | dclick T row col   click or double-click a table cell
-'   edit T row col value             change a cell's value
+'   edit T row col value             type a cell's value (ChangeEdit, then the change)
 '   add T col=value col=value ...    add a row with these values to a table no handler fills
 '   answer text                      the answer to the next dialog (a button, a text, a path)
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
@@ -52,7 +52,9 @@ Public Module Start
                 table.Raise(If(words(0) = "cell", "Click", "DoubleClick"), New CellClickEventArgs(table, table.Rows(CInt(words(2))), table.Cols(words(3))))
             Case "edit"
                 Dim rest = words(3).Split({" "c}, 2)
-                Tables(words(1)).Rows(CInt(words(2)))(rest(0)) = rest(1)
+                Dim table = Tables(words(1))
+                table.Raise("ChangeEdit", New ChangeEditEventArgs(table, table.Rows(CInt(words(2))), table.Cols(rest(0))) With {.Text = rest(1)})
+                table.Rows(CInt(words(2)))(rest(0)) = rest(1)
             Case "add"
                 Dim row = Tables(words(1)).AddNew()
                 For Each pair In line.Trim().Split(" "c).Skip(2).Select(Function(p) p.Split({"="c}, 2))

@@ -176,6 +176,11 @@ Public Class FeeTests
         Tables("记账管理_Table_账单").Editing = False
         Act("cell 记账管理_Table_账单 0 账单模板")
         Assert.False(Tables("记账管理_Table_账单").Editing)
+        Try
+            Act("edit 记账管理_Table_账单 0 经手人 管理...")
+        Catch ex As Exception ' 字典管理 is another issue's form; only the list chosen is checked here
+        End Try
+        Assert.Equal("经手人", Vars("zdName"))
         Act("edit 记账管理_Table_账单 0 账单类型 收款")
         Assert.Equal("收款", Column("记账管理_Table_账单", "账单类型"))
     End Sub
