@@ -23,7 +23,9 @@ Public Class ReportTests
         Add("tb_Bill", "CostName", cost, "BookType", book, "Subtotal", amount, "AddDate", day, "IsHouston", paid, "Payment", payment, "State", state, "louID", lou)
     End Sub
 
+    ''' <summary>The fee catalogue holds just these items.</summary>
     Private Shared Sub Costs(ParamArray names() As String)
+        DataTables("tb_CostItem").DeleteFor("")
         For Each name In names
             Add("tb_CostItem", "CostName", name)
         Next
