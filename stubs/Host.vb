@@ -41,10 +41,11 @@ Namespace Foxtable
             End Get
         End Property
 
-        ''' <summary>An image of the project's Images folder; Nothing where it has none of that name.</summary>
+        ''' <summary>An image of the project's Images folder.</summary>
         Public Function GetImage(name As String) As Drawing.Image
             Dim file As String = IO.Path.Combine(ProjectPath, "Images", name)
-            If Not IO.File.Exists(file) Then Return Nothing
+            ' An image the project does not ship is a blank placeholder.
+            If Not IO.File.Exists(file) Then Return New Drawing.Bitmap(16, 16)
             Return Drawing.Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(file)))
         End Function
 
