@@ -6,11 +6,11 @@
 '   event F.C Name [text] | event F Name   raise another bound event of a control or form (a tree's: of its selected node, text = the edited node text)
 '   node F.Tree name                 select a tree node by name
 '   cell T row col | dclick T row col   click or double-click a table cell
-'   edit T row col value             change a cell's value
+'   edit T row col value             type a cell's value (ChangeEdit, then the change)
 '   answer text                      the answer to the next dialog (a button, a text, a path)
 '   key Control | key None           hold a modifier key for the next actions, or let it go
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
-'   add T col=value|col=value        add a data row made for the run (today, today-3: dates from today)
+'   add T col=value|col=value        add a row made for the run, to a data table or a table no handler fills (today, today-3: dates from today)
 '   item F.C name                    click a link of a topic bar or an item of a menu strip
 '   host name address                point a host name at this machine (e.g. 127.0.0.1:9)
 '   get F.C Property                 print another property of a control (e.g. Error)
@@ -65,7 +65,9 @@ Public Module Start
                 table.Raise(If(words(0) = "cell", "Click", "DoubleClick"), New CellClickEventArgs(table, table.Rows(CInt(words(2))), table.Cols(words(3))))
             Case "edit"
                 Dim rest = words(3).Split({" "c}, 2)
-                Tables(words(1)).Rows(CInt(words(2)))(rest(0)) = rest(1)
+                Dim table = Tables(words(1))
+                table.Raise("ChangeEdit", New ChangeEditEventArgs(table, table.Rows(CInt(words(2))), table.Cols(rest(0))) With {.Text = rest(1)})
+                table.Rows(CInt(words(2)))(rest(0)) = rest(1)
             Case "key" : Keyboard.Held = [Enum].Parse(GetType(Windows.Forms.Keys), words(1))
             Case "answer" : Dialogs.Answers.Enqueue(If(words.Length > 1, Join(words.Skip(1).ToArray()), ""))
             Case "show" : Show(If(Tables.Contains(words(1)), Tables(words(1)), New Table(words(1), DataTables(words(1)))))
@@ -81,7 +83,7 @@ Public Module Start
                     picture.Save(words(2))
                 End Using
             Case "add"
-                Dim row = DataTables(words(1)).AddNew()
+                Dim row = Tables(words(1)).AddNew()
                 For Each pair In Join(words.Skip(2).ToArray()).Split("|"c).Select(Function(p) p.Split({"="c}, 2))
                     Dim days = Text.RegularExpressions.Regex.Match(pair(1), "^today([+-]\d+)?$")
                     row(pair(0)) = If(days.Success, CObj(Date.Today.AddDays(Val(days.Groups(1).Value))), pair(1))
