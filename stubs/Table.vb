@@ -98,11 +98,7 @@ Namespace Foxtable
                 x = 0
                 For Each col In shown
                     Dim e As New DrawCellEventArgs(Me, row, col, graphics, New Drawing.Rectangle(x, y, col.Width, DefaultRowHeight), If(row(col.Name), "").ToString())
-                    Try
-                        Raise("DrawCell", e)
-                    Catch ex As Exception
-                        Console.Error.WriteLine("DrawCell " & Name & "." & col.Name & ": " & ex.Message)
-                    End Try
+                    Raise("DrawCell", e)
                     If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, New Drawing.RectangleF(x + 2, y + 4, col.Width - 4, DefaultRowHeight - 4))
                     graphics.DrawRectangle(Drawing.Pens.LightGray, x, y, col.Width, DefaultRowHeight)
                     x += col.Width
