@@ -9,6 +9,8 @@
 '   edit T row col value             change a cell's value
 '   answer text                      the answer to the next dialog (a button, a text, a path)
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
+'   menu B                           press a ribbon menu button
+'   host H address | opener cmd      point a host name at this machine; open files and links with cmd
 Public Module Start
     <STAThread>
     Sub Main(args As String())
@@ -61,6 +63,9 @@ Public Module Start
                     Paint(form, graphics)
                     picture.Save(words(2))
                 End Using
+            Case "menu" : RibbonMenu.Click(words(1))
+            Case "host" : NetworkInfo.HostMap(words(1)) = words(2)
+            Case "opener" : Foxtable.Process.Opener = Join(words.Skip(1).ToArray())
             Case Else : Console.WriteLine("unknown action " & words(0))
         End Select
     End Sub

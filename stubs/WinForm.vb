@@ -460,7 +460,7 @@ Namespace Foxtable.WinForm
             Set(value As String)
                 TabPages.Clear()
                 For Each title In value.Split("|"c)
-                    TabPages.Add(title)
+                    TabPages.Add(title, title)
                 Next
             End Set
         End Property
@@ -473,7 +473,7 @@ Namespace Foxtable.WinForm
         Public Sub Print()
         End Sub
         Public Sub New()
-            MyBase.New(New SWF.Panel())
+            MyBase.New(New SWF.WebBrowser())
         End Sub
     End Class
 
