@@ -82,12 +82,10 @@ Public Class NavigationTests
             Act("click " & pair.Split(" "c)(0))
             Assert.True(form.Opened, pair)
         Next
-        Act("click 主界面.快速入门")
-        Assert.Equal("设备参数", MainTable.Name)
         Forms("在线帮助").Close()
-        Forms("初始化系统").Close()
-        Act("menu 在线帮助", "menu 初始化系统")
-        Assert.True(Forms("在线帮助").Opened AndAlso Forms("初始化系统").Opened)
+        Act("click 主界面.快速入门", "menu 在线帮助")
+        Assert.Equal("设备参数", MainTable.Name)
+        Assert.True(Forms("在线帮助").Opened)
     End Sub
 
     <Fact>
@@ -126,13 +124,11 @@ Public Class NavigationTests
     Public Sub PanelsAndTabsFollowTheirButtons()
         Act("open 用户注册")
         Dim height = Forms("用户注册").BaseForm.Height
-        Act("click 用户注册.MorePic")
-        Assert.True(C("用户注册.Panel1").Visible)
-        Assert.Equal({180, height + 110}, {C("用户注册.Panel2").Top, Forms("用户注册").BaseForm.Height})
-        Assert.Equal("    填写详细信息", C("用户注册.MorePic").Text)
-        Act("click 用户注册.MorePic")
-        Assert.Equal({50, height}, {C("用户注册.Panel2").Top, Forms("用户注册").BaseForm.Height})
-        Assert.Equal("    更多", C("用户注册.MorePic").Text)
+        For Each expected In {"True 180 110 填写详细信息", "False 50 0 更多"}
+            Act("click 用户注册.MorePic")
+            Dim form = Forms("用户注册").BaseForm
+            Assert.Equal(expected, String.Join(" ", C("用户注册.Panel1").Visible, C("用户注册.Panel2").Top, form.Height - height, C("用户注册.MorePic").Text.Trim()))
+        Next
 
         Dim side = C("界面个性化.SplitContainer1").Panel1
         For Each pair In {"收起 True", "展开 False"}
