@@ -2,15 +2,18 @@
 ' a user's actions read from standard input, one a line, printing what the user would see.
 '   open F | close F                 open or close a form
 '   set F.C value                    set a control's value (its change events run)
-'   click F.C                        press a button
-'   event F.C Name | event F Name    raise another bound event of a control or form
+'   click F.C                        press a button (a drop-down box opens its drop-down)
+'   event F.C Name [text] | event F Name   raise another bound event of a control or form (a tree's: of its selected node, text = the edited node text)
 '   node F.Tree name                 select a tree node by name
 '   cell T row col | dclick T row col   click or double-click a table cell
 '   edit T row col value             change a cell's value
 '   answer text                      the answer to the next dialog (a button, a text, a path)
+'   key Control | key None           hold a modifier key for the next actions, or let it go
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
-'   menu B                           press a ribbon menu button
-'   host H address | opener cmd      point a host name at this machine; open files and links with cmd
+'   add T col=value|col=value        add a data row made for the run (today, today-3: dates from today)
+'   item F.C name                    click a link of a topic bar or an item of a menu strip
+'   host name address                point a host name at this machine (e.g. 127.0.0.1:9)
+'   menu B | opener cmd              press a ribbon menu button; open files and links with cmd
 Public Module Start
     <STAThread>
     Sub Main(args As String())
@@ -45,7 +48,15 @@ Public Module Start
             Case "set" : Control(words(1)).Value = Join(words.Skip(2).ToArray())
             Case "click" : Control(words(1)).PerformClick()
             Case "event"
-                If words(1).Contains(".") Then Control(words(1)).Raise(words(2)) Else Forms(words(1)).Raise(words(2))
+                If Not words(1).Contains(".") Then
+                    Forms(words(1)).Raise(words(2))
+                ElseIf TypeOf Control(words(1)) Is WinForm.TreeView Then
+                    ' A tree's event is about its selected node; the text after the event name is an edited node's new text.
+                    Dim tree As WinForm.TreeView = Control(words(1))
+                    tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), Nothing)))
+                Else
+                    Control(words(1)).Raise(words(2))
+                End If
             Case "node" : Control(words(1)).SelectedNode = FindNode(Control(words(1)).Nodes, Join(words.Skip(2).ToArray()))
             Case "cell", "dclick"
                 Dim table = Tables(words(1))
@@ -54,6 +65,7 @@ Public Module Start
             Case "edit"
                 Dim rest = words(3).Split({" "c}, 2)
                 Tables(words(1)).Rows(CInt(words(2)))(rest(0)) = rest(1)
+            Case "key" : Keyboard.Held = [Enum].Parse(GetType(Windows.Forms.Keys), words(1))
             Case "answer" : Dialogs.Answers.Enqueue(If(words.Length > 1, Join(words.Skip(1).ToArray()), ""))
             Case "show" : Show(If(Tables.Contains(words(1)), Tables(words(1)), New Table(words(1), DataTables(words(1)))))
             Case "get" : Console.WriteLine(Control(words(1)).Value)
@@ -64,8 +76,21 @@ Public Module Start
                     picture.Save(words(2))
                 End Using
             Case "menu" : RibbonMenu.Click(words(1))
-            Case "host" : NetworkInfo.HostMap(words(1)) = words(2)
             Case "opener" : Foxtable.Process.Opener = Join(words.Skip(1).ToArray())
+            Case "add"
+                Dim row = DataTables(words(1)).AddNew()
+                For Each pair In Join(words.Skip(2).ToArray()).Split("|"c).Select(Function(p) p.Split({"="c}, 2))
+                    Dim days = Text.RegularExpressions.Regex.Match(pair(1), "^today([+-]\d+)?$")
+                    row(pair(0)) = If(days.Success, CObj(Date.Today.AddDays(Val(days.Groups(1).Value))), pair(1))
+                Next
+            Case "item"
+                Dim holder = Control(words(1))
+                If TypeOf holder Is WinForm.TopicBar Then
+                    holder.Raise("LinkClick", New TopicLinkEventArgs(holder.Form, holder, Nothing, New WinForm.TopicLink With {.Name = words(2)}))
+                Else
+                    holder.Raise("Click", New StripItemEventArgs(holder.Form, holder, New Windows.Forms.ToolStripMenuItem(words(2)) With {.Name = words(2)}))
+                End If
+            Case "host" : NetworkInfo.HostMap(words(1)) = words(2)
             Case Else : Console.WriteLine("unknown action " & words(0))
         End Select
     End Sub

@@ -17,6 +17,7 @@ Namespace Foxtable.WinForm
             BaseControl = base
             AddHandler base.Enter, Sub() Raise("Enter")
             AddHandler base.Leave, Sub() Raise("Leave")
+            AddHandler base.DoubleClick, Sub() Raise("DoubleClick")
         End Sub
 
         Public Property Name As String
@@ -230,6 +231,14 @@ Namespace Foxtable.WinForm
                 DirectCast(BaseControl, SWF.RadioButton).Checked = value
             End Set
         End Property
+        Public Overrides Property Value As Object
+            Get
+                Return Checked
+            End Get
+            Set(value As Object)
+                Checked = CBool(value)
+            End Set
+        End Property
     End Class
 
     ''' <summary>A drop-down whose items are the host's pipe-separated ComboList.</summary>
@@ -372,7 +381,7 @@ Namespace Foxtable.WinForm
                 Return Bar.Value
             End Get
             Set(value As Object)
-                Bar.Value = CInt(value)
+                Bar.Value = Math.Max(Bar.Minimum, Math.Min(Bar.Maximum, CInt(value)))
             End Set
         End Property
     End Class
