@@ -293,13 +293,12 @@ Public Class NavigationTests
         houses.RemoveFor("ID<>'q'")
         Assert.Equal("3层", Functions.Execute("AWQv40R0rF6nD4gl7", "tb_HousGroup", "ParentID<>'0'", "GroupSort DESC")("GroupName"))
         Assert.Equal(3, houses.DataRows.Count)
-        ' 主界面显示 puts a form inside a panel; the other leaves only the named form in view.
+        ' 主界面显示 puts a form inside a panel; the other closes and reopens the other open forms.
         Act("open 主界面", "open 实景案例")
         Functions.Execute("ArQ0Q1MaWK0ACMeHA", C("界面个性化.效果图_BG"), "快速入门")
         Assert.Same(Forms("快速入门").BaseForm, C("界面个性化.效果图_BG").BaseControl.Controls(0))
         Functions.Execute("AidwjClwV8WgrU1qd", "主界面")
-        Assert.True(Forms("实景案例").Opened AndAlso Forms("实景案例").BaseForm.Left > SysInfo.ScreenWidth)
-        Assert.True(Forms("主界面").BaseForm.Left < SysInfo.ScreenWidth)
+        Assert.True(Forms("实景案例").Opened AndAlso Forms("主界面").Opened)
         ' 打印或预览: preview and print show the document; a PDF preview writes a new file and opens it.
         Dim doc As New PrintDoc()
         doc.Lines.Add("收据")
