@@ -469,7 +469,7 @@ Namespace Foxtable.WinForm
             Set(value As String)
                 TabPages.Clear()
                 For Each title In value.Split("|"c)
-                    TabPages.Add(title)
+                    TabPages.Add(title, title)
                 Next
             End Set
         End Property
