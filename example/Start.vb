@@ -13,6 +13,7 @@
 '   add T col=value|col=value        add a row made for the run, to a data table or a table no handler fills (today, today-3: dates from today)
 '   item F.C name                    click a link of a topic bar or an item of a menu strip
 '   host name address                point a host name at this machine (e.g. 127.0.0.1:9)
+'   menu B | opener cmd              press a ribbon menu button; open files and links with cmd
 '   get F.C Property                 print another property of a control (e.g. Error)
 '   hover T row col                  point at a table cell (MouseEnterCell) and print its tooltip
 Public Module Start
@@ -82,6 +83,8 @@ Public Module Start
                     Paint(form, graphics)
                     picture.Save(words(2))
                 End Using
+            Case "menu" : RibbonMenu.Click(words(1))
+            Case "opener" : Foxtable.Process.Opener = Join(words.Skip(1).ToArray())
             Case "add"
                 Dim row = Tables(words(1)).AddNew()
                 For Each pair In Join(words.Skip(2).ToArray()).Split("|"c).Select(Function(p) p.Split({"="c}, 2))
