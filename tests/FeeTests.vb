@@ -13,18 +13,6 @@ Public Class FeeTests
         Return String.Join(",", Tables(table).Rows.Select(Function(r) CStr(r(name))))
     End Function
 
-    ''' <summary>What the receipt printing put out.</summary>
-    Private Shared Function Printed(ParamArray lines() As String) As String
-        Dim output As New IO.StringWriter()
-        PrintDoc.Output = output
-        Try
-            Act(lines)
-        Finally
-            PrintDoc.Output = Console.Out
-        End Try
-        Return output.ToString()
-    End Function
-
     <Fact>
     Public Sub RegularFeeItemsGetDefaultsAndOnlyNamedOnesAreSaved()
         Assert.Equal({"未设置费用名称的费用将不会保持!"}, Act("open 费用设置", "click 费用设置.添加", "click 费用设置.保存"))

@@ -24,17 +24,6 @@ Public Class LeaseTests
         Return String.Join(",", Tables(table).Rows.Select(Function(r) CStr(r(name))).OrderBy(Function(v) v))
     End Function
 
-    Private Shared Function Printed(ParamArray lines() As String) As String
-        Dim output As New IO.StringWriter()
-        PrintDoc.Output = output
-        Try
-            Act(lines)
-        Finally
-            PrintDoc.Output = Console.Out
-        End Try
-        Return output.ToString()
-    End Function
-
     <Fact>
     Public Sub TheBillListPostsSettlesOncePrintsAndOpensTheDetail()
         Bills()

@@ -36,14 +36,7 @@ Public Class ReportTests
     End Function
 
     Private Shared Function Printed(ParamArray actions() As String) As String()
-        Dim page As New IO.StringWriter()
-        PrintDoc.Output = page
-        Try
-            Act(actions)
-        Finally
-            PrintDoc.Output = Console.Out
-        End Try
-        Return page.ToString().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
+        Return TestProject.Printed(actions).Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries)
     End Function
 
     Private Sub Rooms()

@@ -34,4 +34,16 @@ Public Module TestProject
         Next
         Return Foxtable.Dialogs.Shown.ToList()
     End Function
+
+    ''' <summary>Performs the start's actions and returns what they printed.</summary>
+    Public Function Printed(ParamArray lines() As String) As String
+        Dim output As New IO.StringWriter()
+        Foxtable.PrintDoc.Output = output
+        Try
+            Act(lines)
+        Finally
+            Foxtable.PrintDoc.Output = Console.Out
+        End Try
+        Return output.ToString()
+    End Function
 End Module
