@@ -11,7 +11,6 @@
 '   key Control | key None           hold a modifier key for the next actions, or let it go
 '   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
 '   add T col=value|col=value        add a row made for the run, to a data table or a table no handler fills (today, today-3: dates from today)
-'   item F.C name                    click a link of a topic bar or an item of a menu strip
 '   host name address                point a host name at this machine (e.g. 127.0.0.1:9)
 '   menu B | opener cmd              press a ribbon menu button; open files and links with cmd
 '   get F.C Property                 print another property of a control (e.g. Error)
@@ -91,13 +90,6 @@ Public Module Start
                     Dim days = Text.RegularExpressions.Regex.Match(pair(1), "^today([+-]\d+)?$")
                     row(pair(0)) = If(days.Success, CObj(Date.Today.AddDays(Val(days.Groups(1).Value))), pair(1))
                 Next
-            Case "item"
-                Dim holder = Control(words(1))
-                If TypeOf holder Is WinForm.TopicBar Then
-                    holder.Raise("LinkClick", New TopicLinkEventArgs(holder.Form, holder, Nothing, New WinForm.TopicLink With {.Name = words(2)}))
-                Else
-                    holder.Raise("Click", New StripItemEventArgs(holder.Form, holder, New Windows.Forms.ToolStripMenuItem(words(2)) With {.Name = words(2)}))
-                End If
             Case "host" : NetworkInfo.HostMap(words(1)) = words(2)
             Case Else : Console.WriteLine("unknown action " & words(0))
         End Select

@@ -142,11 +142,10 @@ Namespace Foxtable
         Public ReadOnly Property Project As New ProjectCommands()
     End Class
 
-    ''' <summary>Project commands of the host: reload, and the two menus.</summary>
+    ''' <summary>Project commands of the host: reload from the project's folder, and the two menus.</summary>
     Public Class ProjectCommands
-        Public Event Reloading As EventHandler
         Public Sub Load()
-            RaiseEvent Reloading(Me, EventArgs.Empty)
+            Global.Foxtable.Project.Open(OO_00oOO.ProjectPath)
         End Sub
         Public Sub OpenUserMenu()
             OO_00oOO.SystemMenu = False

@@ -9,21 +9,14 @@ Namespace Foxtable
 
     ''' <summary>The ribbon menu: buttons of Project.xml's Menu, each bound to a handler of its part.</summary>
     Public NotInheritable Class RibbonMenu
-        Private Shared _reloadBound As Boolean
+        ''' <summary>The Menu element of the open project's Project.xml.</summary>
+        Friend Shared Definition As Xml.XmlElement
 
         ''' <summary>Presses the menu button of that name.</summary>
         Public Shared Sub Click(name As String)
-            If Not _reloadBound Then
-                ' The host reloads the project from its folder when the project asks it to.
-                AddHandler OO_00oOO.Syscmd.Project.Reloading, Sub() Project.Open(OO_00oOO.ProjectPath)
-                _reloadBound = True
-            End If
-            Dim definition As New Xml.XmlDocument()
-            definition.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Project.xml"))
-            Dim menu = DirectCast(definition.DocumentElement.SelectSingleNode("Menu"), Xml.XmlElement)
-            For Each button As Xml.XmlElement In menu.SelectNodes("Button")
+            For Each button As Xml.XmlElement In Definition.SelectNodes("Button")
                 If button.GetAttribute("Name") = name Then
-                    Project.Handler(menu.GetAttribute("Part"), button.GetAttribute("Handler"))(New RibbonButtonEventArgs(name))
+                    Project.Handler(Definition.GetAttribute("Part"), button.GetAttribute("Handler"))(New RibbonButtonEventArgs(name))
                     Return
                 End If
             Next

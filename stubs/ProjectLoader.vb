@@ -20,6 +20,7 @@ Namespace Foxtable
             Dim definition As New Xml.XmlDocument()
             definition.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Project.xml"))
             Dim root = definition.DocumentElement
+            RibbonMenu.Definition = DirectCast(root.SelectSingleNode("Menu"), Xml.XmlElement)
             _events = PartModule(root.SelectSingleNode("Events").Attributes("Part").Value)
             OO_00oOO.Functions.Register(PartModule(root.SelectSingleNode("Functions").Attributes("Part").Value))
             For Each source As Xml.XmlElement In root.SelectNodes("DataSource")

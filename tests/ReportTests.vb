@@ -177,7 +177,7 @@ Public Class ReportTests
         Dim list As WinForm.ListView = Forms("报表中心").Controls("ListView1")
         Assert.Equal({"财务统计", "账单统计"}, list.Groups.Select(Function(g) g.Name))
         Assert.Equal({"财务报表:财务统计", "应收实收汇总报表:财务统计", "账单明细报表:账单统计", "经手人统计报表:账单统计"}, list.Rows.Select(Function(r) r.Text & ":" & r.Group))
-        Act("item 报表中心.TopicBar1 流水明细报表")
+        Act("set 报表中心.TopicBar1 流水明细报表")
         For Each name In {"账单明细报表", "合同到期汇总", "收入管理"}
             If name <> "账单明细报表" Then Act("open " & name)
             Assert.True(Forms(name).Opened)
@@ -185,7 +185,7 @@ Public Class ReportTests
             Assert.Equal(Today, Forms(name).Controls("结束日期").Value)
             Assert.Equal("东区", Forms(name).Controls("TreeView1").Nodes(0).Text)
         Next
-        Act("item 报表中心.TopicBar1 经手人统计报表", "item 报表中心.TopicBar1 应收实收汇总报表", "open 年度统计表", "click 年度统计表.抄表账单", "open 月账单", "set 月账单.月份 -3")
+        Act("set 报表中心.TopicBar1 经手人统计报表", "set 报表中心.TopicBar1 应收实收汇总报表", "open 年度统计表", "click 年度统计表.抄表账单", "open 月账单", "set 月账单.月份 -3")
         Assert.True(Forms("经手人统计报表").Opened AndAlso Forms("应收实收汇总报表").Opened)
         Assert.Equal("抄表账单数据", Forms("年度统计表").Controls("执行").Text)
         Assert.Equal(3.0, Forms("月账单").Controls("月份").Value)
@@ -202,7 +202,7 @@ Public Class ReportTests
                       "实收 小计" & vbTab & vbTab & "500" & vbTab & "500" & vbTab & "500" & vbTab & "500"}, page.Take(4))
         Assert.Equal(vbTab & vbTab & "700" & vbTab & "700" & vbTab & "700" & vbTab & "700", page.Last())
         Assert.Equal({"财务报表_Table1", "费用名称" & vbTab & "收入合计" & vbTab & "支出合计" & vbTab & "利润合计", "租金" & vbTab & "500" & vbTab & "0" & vbTab & "500"},
-                     Printed("open 财务报表", "item 财务报表.菜单 刷新", "item 财务报表.菜单 打印"))
+                     Printed("open 财务报表", "set 财务报表.菜单 刷新", "set 财务报表.菜单 打印"))
         page = Printed("click 财务报表.打印", "open 月账单", "click 月账单.打印")
         Assert.Equal({"财务报表_Table1", "月账单_Table1"}, page.Where(Function(l) l.EndsWith("_Table1")))
         Assert.Equal(2, page.Count(Function(l) l.Contains(vbTab & "租金" & vbTab)))
