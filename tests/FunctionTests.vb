@@ -9,14 +9,6 @@ Public Class FunctionTests
         TestProject.OpenCopy()
     End Sub
 
-    Private Shared Function AddRow(table As String, ParamArray pairs() As Object) As Foxtable.DataRow
-        Dim row = DataTables(table).AddNew()
-        For i As Integer = 0 To pairs.Length - 1 Step 2
-            row(pairs(i)) = pairs(i + 1)
-        Next
-        Return row
-    End Function
-
     <Fact>
     Public Sub GeneratedIdsTellTheirKind()
         Assert.Matches("^room-\w{3}-\w{3}-\w{3}-\d{10}$", Functions.Execute("GenerateID", "房间ID"))

@@ -268,20 +268,12 @@ Public Class NavigationTests
         Assert.ThrowsAny(Of Exception)(Sub() UserCode.MoveForm())
     End Sub
 
-    Private Shared Sub AddRow(table As String, ParamArray pairs() As Object)
-        Dim row = DataTables(table).AddNew()
-        For i = 0 To pairs.Length - 1 Step 2
-            row(pairs(i)) = pairs(i + 1)
-        Next
-        row.Save()
-    End Sub
-
     <Fact>
     Public Sub FunctionsThatNoPartCallsDoTheirWork()
-        AddRow("tb_HousGroup", "ID", "q", "ParentID", "0", "GroupName", "东区", "GroupSort", 1)
-        AddRow("tb_HousGroup", "ID", "b", "ParentID", "q", "GroupName", "A栋", "GroupSort", 1)
-        AddRow("tb_HousGroup", "ID", "f", "ParentID", "b", "GroupName", "3层", "GroupSort", 3)
-        AddRow("tb_RoomInfo", "ID", "r", "GroupID", "f", "RoomName", "301")
+        AddRow("tb_HousGroup", "ID", "q", "ParentID", "0", "GroupName", "东区", "GroupSort", 1).Save()
+        AddRow("tb_HousGroup", "ID", "b", "ParentID", "q", "GroupName", "A栋", "GroupSort", 1).Save()
+        AddRow("tb_HousGroup", "ID", "f", "ParentID", "b", "GroupName", "3层", "GroupSort", 3).Save()
+        AddRow("tb_RoomInfo", "ID", "r", "GroupID", "f", "RoomName", "301").Save()
         Assert.Equal("A栋 3层-301", Functions.Execute("AiPLTFGslLXyYO8V9", "r"))
         Functions.Execute("Config", "开启分区模式", True, 0)
         Assert.Equal("东区-A栋 3层-301", Functions.Execute("AiPLTFGslLXyYO8V9", "r"))

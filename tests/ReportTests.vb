@@ -12,22 +12,15 @@ Public Class ReportTests
         NetworkInfo.HostMap("www.lorvedex.com") = "127.0.0.1:9"
     End Sub
 
-    Private Shared Sub Add(table As String, ParamArray pairs() As Object)
-        Dim row = DataTables(table).AddNew()
-        For i As Integer = 0 To pairs.Length - 1 Step 2
-            row(CStr(pairs(i))) = pairs(i + 1)
-        Next
-    End Sub
-
     Private Sub Bill(cost As String, book As String, amount As Double, day As Date, Optional paid As Boolean = True, Optional payment As String = "现金", Optional state As String = "正常", Optional lou As String = "lou1")
-        Add("tb_Bill", "CostName", cost, "BookType", book, "Subtotal", amount, "AddDate", day, "IsHouston", paid, "Payment", payment, "State", state, "louID", lou)
+        AddRow("tb_Bill", "CostName", cost, "BookType", book, "Subtotal", amount, "AddDate", day, "IsHouston", paid, "Payment", payment, "State", state, "louID", lou)
     End Sub
 
     ''' <summary>The fee catalogue holds just these items.</summary>
     Private Shared Sub Costs(ParamArray names() As String)
         DataTables("tb_CostItem").DeleteFor("")
         For Each name In names
-            Add("tb_CostItem", "CostName", name)
+            AddRow("tb_CostItem", "CostName", name)
         Next
     End Sub
 
@@ -40,15 +33,15 @@ Public Class ReportTests
     End Function
 
     Private Sub Rooms()
-        Add("tb_RoomInfo", "ID", "r1", "RoomName", "101", "IsUseing", True, "RentalStatus", "已租")
-        Add("tb_RoomInfo", "ID", "r2", "RoomName", "102", "IsUseing", True, "RentalStatus", "未租", "FlagType", "维修")
-        Add("tb_RoomInfo", "ID", "r3", "RoomName", "103", "IsUseing", True, "RentalStatus", "逾期")
-        Add("tb_RoomInfo", "ID", "r4", "RoomName", "104", "IsUseing", False, "RentalStatus", "已租")
-        Add("tb_CustInfo", "ID", "c1", "CustName", "张三")
-        Add("tb_CustInfo", "ID", "c2", "CustName", "李四")
-        Add("tb_RentManage", "RoomID", "r1", "CustID", "c1", "StartDate", Today, "EndDate", Today.AddYears(1))
-        Add("tb_RentManage", "RoomID", "r3", "CustID", "c2", "StartDate", Today.AddYears(-1), "EndDate", Today)
-        Add("tb_RentManage", "RoomID", "r2", "CustID", "c2", "StartDate", Today.AddYears(-2), "EndDate", Today.AddYears(2))
+        AddRow("tb_RoomInfo", "ID", "r1", "RoomName", "101", "IsUseing", True, "RentalStatus", "已租")
+        AddRow("tb_RoomInfo", "ID", "r2", "RoomName", "102", "IsUseing", True, "RentalStatus", "未租", "FlagType", "维修")
+        AddRow("tb_RoomInfo", "ID", "r3", "RoomName", "103", "IsUseing", True, "RentalStatus", "逾期")
+        AddRow("tb_RoomInfo", "ID", "r4", "RoomName", "104", "IsUseing", False, "RentalStatus", "已租")
+        AddRow("tb_CustInfo", "ID", "c1", "CustName", "张三")
+        AddRow("tb_CustInfo", "ID", "c2", "CustName", "李四")
+        AddRow("tb_RentManage", "RoomID", "r1", "CustID", "c1", "StartDate", Today, "EndDate", Today.AddYears(1))
+        AddRow("tb_RentManage", "RoomID", "r3", "CustID", "c2", "StartDate", Today.AddYears(-1), "EndDate", Today)
+        AddRow("tb_RentManage", "RoomID", "r2", "CustID", "c2", "StartDate", Today.AddYears(-2), "EndDate", Today.AddYears(2))
     End Sub
 
     <Fact>
@@ -155,8 +148,8 @@ Public Class ReportTests
 
     <Fact>
     Public Sub F3IncomeAndExpenseColumnsPerFeeOfTheChosenBuilding()
-        Add("tb_HousGroup", "ID", "lou1", "GroupName", "A栋", "Level", "楼", "IsUseing", True)
-        Add("tb_HousGroup", "ID", "lou2", "GroupName", "B栋", "Level", "楼", "IsUseing", True)
+        AddRow("tb_HousGroup", "ID", "lou1", "GroupName", "A栋", "Level", "楼", "IsUseing", True)
+        AddRow("tb_HousGroup", "ID", "lou2", "GroupName", "B栋", "Level", "楼", "IsUseing", True)
         Bill("租金", "收费", 500, Today)
         Bill("维修费", "付", -80, Today)
         Bill("水费", "收费", 60, Today, lou:="lou2")
@@ -172,7 +165,7 @@ Public Class ReportTests
 
     <Fact>
     Public Sub F4TheReportListOpensReportFormsOnTheLast30Days()
-        Add("tb_HousGroup", "ID", "qu1", "ParentID", "0", "GroupName", "东区", "Level", "区", "IsUseing", True)
+        AddRow("tb_HousGroup", "ID", "qu1", "ParentID", "0", "GroupName", "东区", "Level", "区", "IsUseing", True)
         Act("open 报表中心")
         Dim list As WinForm.ListView = Forms("报表中心").Controls("ListView1")
         Assert.Equal({"财务统计", "账单统计"}, list.Groups.Select(Function(g) g.Name))

@@ -35,6 +35,15 @@ Public Module TestProject
         Return Foxtable.Dialogs.Shown.ToList()
     End Function
 
+    ''' <summary>Adds a row made for the test: column, value, column, value, ...</summary>
+    Public Function AddRow(table As String, ParamArray pairs() As Object) As Foxtable.DataRow
+        Dim row = Foxtable.DataTables(table).AddNew()
+        For i As Integer = 0 To pairs.Length - 1 Step 2
+            row(CStr(pairs(i))) = pairs(i + 1)
+        Next
+        Return row
+    End Function
+
     ''' <summary>Performs the start's actions and returns what they printed.</summary>
     Public Function Printed(ParamArray lines() As String) As String
         Dim output As New IO.StringWriter()
