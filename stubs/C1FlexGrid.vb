@@ -88,36 +88,30 @@ Namespace C1.Win.C1FlexGrid
         Public Property Style As CellStyle
     End Class
 
-    Public Class GridRowCollection
-        Inherits List(Of GridRow)
+    ''' <summary>A list whose Count can be set: items are added or removed at the end.</summary>
+    Public Class SizedList(Of T As New)
+        Inherits List(Of T)
         Public Shadows Property Count As Integer
             Get
                 Return MyBase.Count
             End Get
             Set(value As Integer)
                 While MyBase.Count < value
-                    Add(New GridRow())
+                    Add(New T())
                 End While
                 If MyBase.Count > value Then RemoveRange(value, MyBase.Count - value)
             End Set
         End Property
     End Class
 
+    Public Class GridRowCollection
+        Inherits SizedList(Of GridRow)
+    End Class
+
     Public Class GridColCollection
-        Inherits List(Of GridCol)
+        Inherits SizedList(Of GridCol)
         Public Property Frozen As Integer
         Public Property DefaultSize As Integer = 80
-        Public Shadows Property Count As Integer
-            Get
-                Return MyBase.Count
-            End Get
-            Set(value As Integer)
-                While MyBase.Count < value
-                    Add(New GridCol())
-                End While
-                If MyBase.Count > value Then RemoveRange(value, MyBase.Count - value)
-            End Set
-        End Property
     End Class
 
     Namespace Util.BaseControls
