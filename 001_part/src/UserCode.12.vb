@@ -1,7 +1,7 @@
 Option Compare Text
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
     '生成费用列表：tree_费用项目中选中的费用项目，每个房间一行
     '已保存的收费标准取自tb_RoomCost，未保存的取费用项目的值，未启用
     Public Sub 生成费用列表_Click(ByVal e As Foxtable.ControlEventArgs)
@@ -27,4 +27,16 @@ Public Module UserCode
         Next
         T.Position = 0
     End Sub
+
+    '#Region 记账管理、抄表、账单详情、账单管理
+    '#End Region 记账管理
+
+    '#Region 出租管理、入住登记、租客信息
+    '#End Region 出租管理
+
+    '#Region 报表
+    '#End Region 报表
+
+    '#Region 楼房与房间
+    '#End Region 楼房与房间
 End Module
