@@ -9,7 +9,7 @@ Public Class ReportTests
 
     Public Sub New()
         TestProject.OpenCopy()
-        NetworkInfo.HostMap("www.lorvedex.com") = "127.0.0.1:9"
+        NetworkInfo.HostMap("*") = "127.0.0.1:9"
     End Sub
 
     Private Sub Bill(cost As String, book As String, amount As Double, day As Date, Optional paid As Boolean = True, Optional payment As String = "现金", Optional state As String = "正常", Optional lou As String = "lou1")

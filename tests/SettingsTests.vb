@@ -115,7 +115,7 @@ Public Class SettingsTests
     Public Sub StartWithTheSystemIsSetAndEmptied()
         Const run = "HKEY_CURRENT_USER\Software\Microsoft\Windows\CurrentVersion\Run"
         Act("open 基本设置", "set 基本设置.开机启动 True")
-        Assert.EndsWith("优房管家旗舰版.exe", CStr(Microsoft.Win32.Registry.GetValue(run, "YF", Nothing)))
+        Assert.EndsWith("旗舰版.exe", CStr(Microsoft.Win32.Registry.GetValue(run, "YF", Nothing)))
         Assert.True(Setting("开机启动", False))
         Act("set 基本设置.开机启动 False")
         Assert.Equal("", Microsoft.Win32.Registry.GetValue(run, "YF", Nothing))

@@ -101,7 +101,7 @@ Function PrintTable(ByVal Args() As Object)
   Dim Doc As New Foxtable.PrintDoc
   Doc.Lines.Add(If(CStr(Args(1)) = "", T.Name, Args(1)))
   If CStr(Args(2)) <> "" Then Doc.Lines.Add(Args(2))
-  Dim Cols As List(Of Foxtable.Col) = T.Cols.Where(Function(c) c.Visible).ToList()
+  Dim Cols As List(Of Foxtable.Col) = T.Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
   Doc.Lines.Add(String.Join(vbTab, Cols.Select(Function(c) c.Caption)))
   For Each R As Foxtable.Row In T.Rows
     Doc.Lines.Add(String.Join(vbTab, Cols.Select(Function(c) CStr(R(c.Name)))))
