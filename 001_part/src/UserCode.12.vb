@@ -38,5 +38,39 @@ Partial Public Module UserCode
     '#End Region 报表
 
     '#Region 楼房与房间
+    '基础设置加载：楼房页的TreeView2按tb_HousGroup生成
+    Public Sub BasicSettings_AfterLoad(ByVal e As Foxtable.FormEventArgs)
+        Functions.Execute("BuildTree", e.Form.Controls("TreeView2"))
+    End Sub
+
+    '新建楼层：加在TreeView2选中的楼房下
+    Public Sub 新建楼层_Click(ByVal e As Foxtable.ControlEventArgs)
+        Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView2")
+        If tree.SelectedNode Is Nothing OrElse tree.SelectedNode.Level <> 1 Then
+            MessageBox.Show("请选择要添加楼层的楼房")
+            Return
+        End If
+        Vars("JLCs") = "新建楼层"
+        Vars("build") = tree.SelectedNode.Name
+        Forms("分散式楼房").Open()
+    End Sub
+
+    '修改TreeView2选中的楼房或楼层
+    Public Sub 修改_Click(ByVal e As Foxtable.ControlEventArgs)
+        Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView2")
+        If tree.SelectedNode Is Nothing Then
+            MessageBox.Show("请选择要修改的楼房或楼层")
+            Return
+        End If
+        Vars("JLCs") = IIf(tree.SelectedNode.Level = 2, "修改楼层", "修改楼房")
+        Vars("build") = tree.SelectedNode.Name
+        Forms("分散式楼房").Open()
+    End Sub
+
+    '新建房屋：打开房间信息，楼层在其中选择
+    Public Sub 新建房屋_Click(ByVal e As Foxtable.ControlEventArgs)
+        Vars("fjgl") = "新建房屋"
+        Forms("房间信息").Open()
+    End Sub
     '#End Region 楼房与房间
 End Module
