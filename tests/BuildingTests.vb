@@ -118,4 +118,31 @@ Public Class BuildingTests
         Assert.Contains("35 ㎡", texts)
         Assert.Contains("0", texts)
     End Sub
+
+    <Fact>
+    Public Sub TheBuildingPageAddsAFloorUnderTheSelectedBuildingAndEditsTheSelectedNode()
+        AddBuilding("东区", "A栋", "1")
+        Assert.Equal({"请选择要添加楼层的楼房"}, Act("open 基础设置", "click 基础设置.新建楼层"))
+        Act("node 基础设置.TreeView2 A栋", "click 基础设置.新建楼层", "set 分散式楼房.楼房名称 第2层", "click 分散式楼房.保存",
+            "node 基础设置.TreeView2 A栋", "click 基础设置.修改")
+        Assert.Equal("A栋", Forms("分散式楼房").Controls("楼房名称").Value)
+        Act("set 分散式楼房.楼房名称 B栋", "click 分散式楼房.保存")
+        Dim building = DataTables("tb_HousGroup").Find("GroupName='B栋'")
+        Assert.Equal(building("ID"), DataTables("tb_HousGroup").Find("GroupName='第2层'")("ParentID"))
+        Dim node As Foxtable.WinForm.TreeNode = Forms("基础设置").Controls("TreeView2").Nodes(0).Nodes(CStr(building("ID")))
+        Assert.Equal("B栋:第1层,第2层", node.Text & ":" & String.Join(",", node.Nodes.Select(Function(n) n.Text)))
+        Act("node 基础设置.TreeView2 第2层", "click 基础设置.修改")
+        Assert.Equal("修改楼层", Forms("分散式楼房").Text)
+    End Sub
+
+    <Fact>
+    Public Sub TheRoomPageAddsARoomThroughTheRoomDialog()
+        AddBuilding("东区", "A栋", "1")
+        Assert.Equal({"添加完成,是否继续添加"}, Act("open 基础设置", "click 基础设置.新建房屋", "click 房间信息.楼层", "node 楼盘选择.TreeView1 A栋",
+            "event 楼盘选择.TreeView1 DoubleClick", "set 房间信息.roomName 103", "set 房间信息.RoomArea 35", "answer No", "click 房间信息.确定"))
+        Dim room = DataTables("tb_RoomInfo").Find("RoomName='103'")
+        Assert.Equal(DataTables("tb_HousGroup").Find("GroupName='A栋'")("ID"), room("GroupID"))
+        Assert.Equal(35.0, room("RoomArea"))
+        Assert.False(Forms("房间信息").Opened)
+    End Sub
 End Class
