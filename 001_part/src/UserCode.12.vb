@@ -45,6 +45,7 @@ Partial Public Module UserCode
 
     '新建楼层：加在TreeView2选中的楼房下
     Public Sub 新建楼层_Click(ByVal e As Foxtable.ControlEventArgs)
+        If Functions.Execute("Yanshi") Then Exit Sub
         Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView2")
         If tree.SelectedNode Is Nothing OrElse tree.SelectedNode.Level <> 1 Then
             MessageBox.Show("请选择要添加楼层的楼房")
@@ -57,6 +58,7 @@ Partial Public Module UserCode
 
     '修改TreeView2选中的楼房或楼层
     Public Sub 修改_Click(ByVal e As Foxtable.ControlEventArgs)
+        If Functions.Execute("Yanshi") Then Exit Sub
         Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView2")
         If tree.SelectedNode Is Nothing Then
             MessageBox.Show("请选择要修改的楼房或楼层")
