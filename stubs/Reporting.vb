@@ -1,7 +1,7 @@
 ' Stand-in for the host program's parts that the statistics and report forms use
 ' (namespace Foxtable.WinForm): the drop-down box that opens its drop-down form when pressed,
-' a combo box whose items are the rows of a data table, as the form designer binds one, and a
-' grid row's cell by column number.
+' a combo box whose items are the rows of a data table, as the form designer binds one, a
+' grid row's cell by column number, and a menu strip that a button opens (主界面's 查询账单).
 Namespace Foxtable
 
     Partial Public Class Row
@@ -47,6 +47,39 @@ Namespace Foxtable.WinForm
             Next
             If Box.Items.Count > 0 Then Box.SelectedIndex = 0
         End Sub
+    End Class
+
+End Namespace
+
+Namespace Foxtable.WinForm
+
+    ''' <summary>A form's menu strip that a button opens (Form.Strips, ShowContextStrip), with items
+    ''' "name|name|..."; choosing an item, or setting Value to its name, raises Click with StripItemEventArgs.</summary>
+    Public Class ContextStrip
+        Inherits Control
+        Private ReadOnly _strip As New System.Windows.Forms.ContextMenuStrip()
+        Public Sub New()
+            MyBase.New(New System.Windows.Forms.Panel() With {.Visible = False})
+            AddHandler BaseControl.ParentChanged, Sub() Form.Strips(Name) = _strip
+            AddHandler _strip.ItemClicked, Sub(s, e) Raise("Click", New StripItemEventArgs(Form, Me, e.ClickedItem))
+        End Sub
+
+        Public WriteOnly Property Items As String
+            Set(value As String)
+                For Each item In value.Split("|"c)
+                    _strip.Items.Add(item).Name = item
+                Next
+            End Set
+        End Property
+
+        Public Overrides Property Value As Object
+            Get
+                Return Nothing
+            End Get
+            Set(value As Object)
+                Raise("Click", New StripItemEventArgs(Form, Me, _strip.Items(CStr(value))))
+            End Set
+        End Property
     End Class
 
 End Namespace

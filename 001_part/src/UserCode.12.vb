@@ -35,6 +35,225 @@ Partial Public Module UserCode
     '#End Region 出租管理
 
     '#Region 报表
+    '报表的制表、刷新：按窗口名称生成各报表的表格
+    '账单明细报表、经手人统计报表、收入管理取开始日期到结束日期间、树中所选房间的正常账单，合同到期汇总取期间内到期的合同
+    '也用于月账单的月份改变、财务中心的加载和刷新(在AlcxfYqUiXHyPTVv4生成列之后)、年度统计表的生成表格和执行、首页的租赁情况统计
+    Public Sub 报表刷新_Click(ByVal e As Foxtable.FormEventArgs)
+        Dim Bills As Foxtable.DataTable = DataTables("tb_Bill")
+        Dim Filter As String = "State='正常'"
+        Dim B As New DataTableBuilder(e.Form.Name)
+        Dim T As Foxtable.Table = Tables(e.Form.Name & If(e.Form.Name = "财务中心", "_Table_时段", If(e.Form.Name = "首页", "_Tab_收支统计", "_Table1")))
+        Select Case e.Form.Name
+            Case "账单明细报表"
+                B.AddDef("AddDate", GetType(Date), "", "日期")
+                B.AddDef("Serial", GetType(String), "", "账单号")
+                B.AddDef("RoomName", GetType(String), "", "房间")
+                B.AddDef("CostName", GetType(String), "", "费用名称")
+                B.AddDef("BookType", GetType(String), "", "收付")
+                B.AddDef("Subtotal", GetType(Double), "", "金额")
+                B.AddDef("Payment", GetType(String), "", "支付方式")
+                B.AddDef("Manager", GetType(String), "", "经手人")
+                T.DataSource = B.BuildDataSource()
+                For Each Bill As Foxtable.DataRow In Bills.Select(Filter & " and " & 报表期间(e, "AddDate"), "AddDate,Serial")
+                    Dim R As Foxtable.Row = T.AddNew()
+                    For Each Name As String In {"AddDate", "Serial", "CostName", "BookType", "Subtotal", "Payment", "Manager"}
+                        R(Name) = Bill(Name)
+                    Next
+                    R("RoomName") = 报表名称("tb_RoomInfo", Bill("roomID"), "RoomName")
+                Next
+                报表总计(T, "Subtotal")
+            Case "经手人统计报表"
+                '每个经手人的账单数(账单号个数)、收入和支出合计
+                B.AddDef("Manager", GetType(String), "", "经手人")
+                B.AddDef("账单数", GetType(Integer))
+                B.AddDef("收入", GetType(Double))
+                B.AddDef("支出", GetType(Double))
+                T.DataSource = B.BuildDataSource()
+                Filter = Filter & " and " & 报表期间(e, "AddDate")
+                For Each Name As String In Bills.GetValues("Manager", Filter)
+                    Dim R As Foxtable.Row = T.AddNew()
+                    Dim Mine As String = Filter & " and Manager='" & Name & "'"
+                    R("Manager") = Name
+                    R("账单数") = Bills.GetValues("Serial", Mine).Count
+                    R("收入") = Bills.Compute("Sum(Subtotal)", Mine & " and BookType='收'")
+                    R("支出") = Bills.Compute("Sum(Subtotal)", Mine & " and BookType='付'")
+                Next
+                报表总计(T, "账单数,收入,支出")
+            Case "合同到期汇总"
+                B.AddDef("RoomName", GetType(String), "", "房间")
+                B.AddDef("CustName", GetType(String), "", "客户")
+                B.AddDef("StartDate", GetType(Date), "", "合同开始日期")
+                B.AddDef("EndDate", GetType(Date), "", "合同结束日期")
+                B.AddDef("RentStatus", GetType(String), "", "合同状态")
+                T.DataSource = B.BuildDataSource()
+                For Each Lease As Foxtable.DataRow In DataTables("tb_RentManage").Select(报表期间(e, "EndDate"), "EndDate")
+                    Dim R As Foxtable.Row = T.AddNew()
+                    R("RoomName") = 报表名称("tb_RoomInfo", Lease("RoomID"), "RoomName")
+                    R("CustName") = 报表名称("tb_CustInfo", Lease("CustID"), "CustName")
+                    For Each Name As String In {"StartDate", "EndDate", "RentStatus"}
+                        R(Name) = Lease(Name)
+                    Next
+                Next
+            Case "收入管理"
+                '已入账的收入：每个房间一行，每个费用一列，合计
+                Filter = Filter & " and IsHouston=1 and BookType='收' and " & 报表期间(e, "AddDate")
+                Dim Costs As List(Of String) = Bills.GetValues("CostName", Filter)
+                B.AddDef("RoomName", GetType(String), "", "房间")
+                For Each Cost As String In Costs
+                    B.AddDef(Cost, GetType(Double))
+                Next
+                B.AddDef("合计", GetType(Double))
+                T.DataSource = B.BuildDataSource()
+                For Each Room As String In Bills.GetValues("roomID", Filter)
+                    Dim R As Foxtable.Row = T.AddNew()
+                    R("RoomName") = 报表名称("tb_RoomInfo", Room, "RoomName")
+                    For Each Cost As String In Costs
+                        R(Cost) = Bills.Compute("Sum(Subtotal)", Filter & " and roomID='" & Room & "' and CostName='" & Cost & "'")
+                    Next
+                    R("合计") = Bills.Compute("Sum(Subtotal)", Filter & " and roomID='" & Room & "'")
+                Next
+                报表总计(T, String.Join(",", Costs) & ",合计")
+            Case "应收实收汇总报表"
+                '每个费用的应收(未入账)和实收(已入账)
+                B.AddDef("CostName", GetType(String), "", "费用名称")
+                B.AddDef("应收", GetType(Double))
+                B.AddDef("实收", GetType(Double))
+                T.DataSource = B.BuildDataSource()
+                For Each Cost As String In Bills.GetValues("CostName", Filter)
+                    Dim R As Foxtable.Row = T.AddNew()
+                    R("CostName") = Cost
+                    R("应收") = Bills.Compute("Sum(Subtotal)", Filter & " and CostName='" & Cost & "' and IsHouston=0")
+                    R("实收") = Bills.Compute("Sum(Subtotal)", Filter & " and CostName='" & Cost & "' and IsHouston=1")
+                Next
+                报表总计(T, "应收,实收")
+            Case "月账单"
+                '月份为最近的该月(大于本月时为去年的)，未填时为本月
+                Dim M As Integer = If(e.Form.Controls("月份").Value, 0)
+                Dim D As New Date(Date.Today.Year, If(M = 0, Date.Today.Month, M), 1)
+                If D > Date.Today Then D = D.AddYears(-1)
+                T.Filter = "AddDate >= #" & D & "# and AddDate < #" & D.AddMonths(1) & "#"
+            Case "财务中心"
+                '所选楼房每个房间一行，收入、支出各列为该房间该费用已入账的合计
+                Dim Lou As Foxtable.DataRow = e.Form.Controls("Comb_sdlf").SelectedItem
+                For Each Floor As Foxtable.DataRow In DataTables("tb_HousGroup").Select("ParentID='" & Lou("ID") & "' and IsUseing=1", "GroupSort")
+                    For Each Room As Foxtable.DataRow In DataTables("tb_RoomInfo").Select("GroupID='" & Floor("ID") & "' and IsUseing=1", "RoomName")
+                        Dim R As Foxtable.Row = T.AddNew()
+                        R("楼房名称") = Lou("GroupName")
+                        R("所在楼层") = Floor("GroupName")
+                        R("房间名称") = Room("RoomName")
+                        R("合计") = 0
+                        For Each C As Foxtable.Col In T.Cols
+                            If C.Caption.StartsWith("收入_") OrElse C.Caption.StartsWith("支出_") Then
+                                R(C.Name) = Bills.Compute("Sum(Subtotal)", Filter & " and IsHouston=1 and roomID='" & Room("ID") & "' and CostName='" & C.Caption.Substring(3) & "' and BookType" & If(C.Caption.StartsWith("收入_"), "=", "<>") & "'收费'")
+                                R("合计") = R("合计") + R(C.Name)
+                            End If
+                        Next
+                    Next
+                Next
+            Case "年度统计表"
+                '本年各月：全部数据、抄表账单数据为各费用的账单合计，合同客户数据为新签和到期的合同数
+                B.AddDef("项目", GetType(String))
+                For M As Integer = 1 To 12
+                    B.AddDef(M & "月", GetType(Double))
+                Next
+                B.AddDef("合计", GetType(Double))
+                T.DataSource = B.BuildDataSource()
+                Dim Y As New Date(Date.Today.Year, 1, 1)
+                Dim Items As New List(Of String()) '项目、表、日期列、条件、统计
+                If e.Form.Controls("执行").Text = "合同客户数据" Then
+                    Items.Add({"新签合同", "tb_RentManage", "StartDate", "", "Count(StartDate)"})
+                    Items.Add({"到期合同", "tb_RentManage", "EndDate", "", "Count(EndDate)"})
+                Else
+                    If e.Form.Controls("执行").Text = "抄表账单数据" Then Filter = Filter & " and CostType='用量计费'"
+                    For Each Cost As String In Bills.GetValues("CostName", Filter & " and AddDate >= #" & Y & "# and AddDate < #" & Y.AddYears(1) & "#")
+                        Items.Add({Cost, "tb_Bill", "AddDate", Filter & " and CostName='" & Cost & "' and ", "Sum(Subtotal)"})
+                    Next
+                End If
+                For Each Item As String() In Items
+                    Dim R As Foxtable.Row = T.AddNew()
+                    R("项目") = Item(0)
+                    For M As Integer = 1 To 13
+                        R(If(M = 13, "合计", M & "月")) = DataTables(Item(1)).Compute(Item(4), Item(3) & Item(2) & " >= #" & Y.AddMonths(If(M = 13, 0, M - 1)) & "# and " & Item(2) & " < #" & Y.AddMonths(If(M = 13, 12, M)) & "#")
+                    Next
+                Next
+            Case "首页"
+                '租赁情况统计：按月(本年各月)或按年(第一份合同的年份到本年)统计起租和退租的合同数，填入收支统计表和图表
+                B.AddDef("时间", GetType(String))
+                B.AddDef("出租", GetType(Integer))
+                B.AddDef("退租", GetType(Integer))
+                T.DataSource = B.BuildDataSource()
+                Dim Leases As Foxtable.DataTable = DataTables("tb_RentManage")
+                Dim ByYear As Boolean = Vars("tjTime") = "年"
+                Dim D As New Date(Date.Today.Year, 1, 1)
+                If ByYear AndAlso Leases.Compute("Count(StartDate)") > 0 Then D = New Date(CDate(Leases.Compute("Min(StartDate)")).Year, 1, 1)
+                Do While D.Year <= Date.Today.Year
+                    Dim N As Date = If(ByYear, D.AddYears(1), D.AddMonths(1))
+                    Dim R As Foxtable.Row = T.AddNew()
+                    R("时间") = If(ByYear, D.Year & "年", D.Month & "月")
+                    R("出租") = Leases.Compute("Count(StartDate)", "StartDate >= #" & D & "# and StartDate < #" & N & "#")
+                    R("退租") = Leases.Compute("Count(EndDate)", "EndDate >= #" & D & "# and EndDate < #" & N & "#")
+                    D = N
+                Loop
+                Dim Chart As Foxtable.WinForm.Chart = e.Form.Controls("Chart1")
+                Chart.DataSource = T.Name
+                Chart.SeriesList.Clear()
+                Chart.ChartType = Foxtable.ChartTypeEnum.Bar
+                For Each Name As String In {"出租", "退租"}
+                    Dim S As Foxtable.WinForm.ChartSeries = Chart.SeriesList.Add()
+                    S.Text = Name
+                    S.X.DataField = "时间"
+                    S.Y.DataField = Name
+                Next
+                e.Form.Controls("TabControl1").SelectedIndex = 0
+        End Select
+    End Sub
+
+    '开始日期到结束日期间(Col为日期列)、树中所选房间的筛选条件；树没有选中或勾选时为全部房间
+    Private Function 报表期间(ByVal e As Foxtable.FormEventArgs, ByVal Col As String) As String
+        Dim D1 As Date = e.Form.Controls("开始日期").Value
+        Dim D2 As Date = e.Form.Controls("结束日期").Value
+        Dim Tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
+        Dim IDs As New List(Of String)
+        报表房间(Tree.Nodes, Tree, False, IDs)
+        Return Col & " >= #" & D1.Date & "# and " & Col & " < #" & D2.Date.AddDays(1) & "#" & If(IDs.Count = 0, "", " and RoomID In (" & String.Join(",", IDs) & ")")
+    End Function
+
+    '有复选框时取勾选的节点，否则取选中节点及其下级节点；房间节点的名称是房间ID
+    Private Sub 报表房间(ByVal Nodes As Foxtable.WinForm.TreeNodeCollection, ByVal Tree As Foxtable.WinForm.TreeView, ByVal Under As Boolean, ByVal IDs As List(Of String))
+        For Each Node As Foxtable.WinForm.TreeNode In Nodes
+            Dim Take As Boolean = If(Tree.CheckBoxes, Node.Checked, Under OrElse Node Is Tree.SelectedNode)
+            If Take Then IDs.Add("'" & Node.Name & "'")
+            报表房间(Node.Nodes, Tree, Take, IDs)
+        Next
+    End Sub
+
+    '按ID查名称，找不到时为空
+    Private Function 报表名称(ByVal Table As String, ByVal ID As String, ByVal Col As String) As String
+        Dim Row As Foxtable.DataRow = DataTables(Table).Find("ID='" & ID & "'")
+        Return If(Row Is Nothing, "", Row(Col))
+    End Function
+
+    '表格末尾加一行总计
+    Private Sub 报表总计(ByVal T As Foxtable.Table, ByVal Cols As String)
+        Dim G As New SubtotalGroup()
+        G.Aggregate = AggregateEnum.Sum
+        G.GroupOn = "*"
+        G.TotalOn = Cols
+        G.Caption = "总计"
+        T.SubtotalGroups.Clear()
+        T.SubtotalGroups.Add(G)
+        T.Subtotal(False)
+    End Sub
+
+    '主界面查询账单菜单：本月账单、上月账单打开该月的月账单，全部账单打开账单管理
+    Public Sub 查询账单_Click(ByVal e As Foxtable.StripItemEventArgs)
+        If e.StripItem.Name = "全部账单" Then
+            Forms("账单管理").Open()
+        Else
+            Forms("月账单").Open()
+            Forms("月账单").Controls("月份").Value = Date.Today.AddMonths(If(e.StripItem.Name = "上月账单", -1, 0)).Month
+        End If
+    End Sub
     '#End Region 报表
 
     '#Region 楼房与房间
