@@ -12,8 +12,23 @@ Public Class ReportTests
         NetworkInfo.HostMap("www.lorvedex.com") = "127.0.0.1:9"
     End Sub
 
-    Private Sub Bill(cost As String, book As String, amount As Double, day As Date, Optional paid As Boolean = True, Optional payment As String = "现金", Optional state As String = "正常", Optional lou As String = "lou1")
-        AddRow("tb_Bill", "CostName", cost, "BookType", book, "Subtotal", amount, "AddDate", day, "IsHouston", paid, "Payment", payment, "State", state, "louID", lou)
+    Private Sub Bill(cost As String, book As String, amount As Double, day As Date, Optional paid As Boolean = True, Optional payment As String = "现金", Optional state As String = "正常", Optional lou As String = "lou1", Optional room As String = "", Optional manager As String = "", Optional serial As String = "")
+        AddRow("tb_Bill", "CostName", cost, "BookType", book, "Subtotal", amount, "AddDate", day, "IsHouston", paid, "Payment", payment, "State", state, "louID", lou, "roomID", room, "Manager", manager, "Serial", serial)
+    End Sub
+
+    ''' <summary>东区 A栋 1层 with rooms 101-103 (r101-r103), the tenant 张三 (c1).</summary>
+    Private Shared Sub Building()
+        AddRow("tb_HousGroup", "ID", "qu1", "ParentID", "0", "GroupName", "东区", "Level", "区", "IsUseing", True)
+        AddRow("tb_HousGroup", "ID", "lou1", "ParentID", "qu1", "GroupName", "A栋", "Level", "楼", "IsUseing", True)
+        AddRow("tb_HousGroup", "ID", "ceng1", "ParentID", "lou1", "GroupName", "1层", "Level", "层", "IsUseing", True)
+        For Each room In {"101", "102", "103"}
+            AddRow("tb_RoomInfo", "ID", "r" & room, "GroupID", "ceng1", "RoomName", room, "IsUseing", True)
+        Next
+        AddRow("tb_CustInfo", "ID", "c1", "CustName", "张三")
+    End Sub
+
+    Private Shared Sub Lease(room As String, start As Date, [end] As Date)
+        AddRow("tb_RentManage", "RoomID", room, "CustID", "c1", "StartDate", start, "EndDate", [end])
     End Sub
 
     ''' <summary>The fee catalogue holds just these items.</summary>
@@ -199,5 +214,109 @@ Public Class ReportTests
         page = Printed("click 财务报表.打印", "open 月账单", "click 月账单.打印")
         Assert.Equal({"财务报表_Table1", "月账单_Table1"}, page.Where(Function(l) l.EndsWith("_Table1")))
         Assert.Equal(2, page.Count(Function(l) l.Contains(vbTab & "租金" & vbTab)))
+    End Sub
+
+    <Fact>
+    Public Sub F4BillDetailAndManagerReportsTakeTheNormalBillsOfTheRangeAndTheChosenRooms()
+        Building()
+        Bill("租金", "收", 1500, Today, room:="r101", manager:="王五", serial:="S1")
+        Bill("押金", "收", 1000, Today, room:="r101", manager:="王五", serial:="S1")
+        Bill("水费", "收", 80, Today.AddDays(-30), room:="r103", manager:="赵六", serial:="S2")
+        Bill("维修费", "付", -30, Today, paid:=False, room:="r103", manager:="王五", serial:="S3")
+        Bill("租金", "收", 900, Today, state:="作废", room:="r101", manager:="王五", serial:="S4")
+        Bill("租金", "收", 700, Today.AddDays(-31), room:="r103", manager:="赵六", serial:="S5")
+        Act("open 报表中心", "set 报表中心.TopicBar1 流水明细报表")
+        Assert.Equal({"S2,103,水费,80", "S1,101,租金,1500", "S1,101,押金,1000", "S3,103,维修费,-30", ",,,2550"}, Cells("账单明细报表_Table1", "Serial", "RoomName", "CostName", "Subtotal"))
+        Act("node 账单明细报表.TreeView1 r103")
+        Assert.Equal({"S2,水费,80", "S3,维修费,-30", ",,50"}, Cells("账单明细报表_Table1", "Serial", "CostName", "Subtotal"))
+        Act("set 报表中心.TopicBar1 经手人统计报表")
+        Assert.Equal({"王五,2,2500,-30", "赵六,1,80,0", ",3,2580,-30"}, Cells("经手人统计报表_Table1", "Manager", "账单数", "收入", "支出"))
+    End Sub
+
+    <Fact>
+    Public Sub F4LeaseExpiryListsTheLeasesOfTheChosenRoomsEndingInTheRange()
+        Building()
+        Lease("r101", Today.AddYears(-1), Today.AddDays(-30))
+        Lease("r102", Today.AddYears(-1), Today)
+        Lease("r103", Today.AddYears(-1), Today.AddDays(-31))
+        Lease("r101", Today, Today.AddDays(1))
+        Act("open 合同到期汇总")
+        Assert.Equal({"101,张三", "102,张三"}, Cells("合同到期汇总_Table1", "RoomName", "CustName"))
+        Act("node 合同到期汇总.TreeView1 r102")
+        Assert.Equal({"102,张三"}, Cells("合同到期汇总_Table1", "RoomName", "CustName"))
+    End Sub
+
+    <Fact>
+    Public Sub F4IncomePerRoomAndFeeAndDueAndReceivedPerFeeWithTheirTotals()
+        Building()
+        Bill("租金", "收", 1500, Today, room:="r101")
+        Bill("水费", "收", 80, Today, room:="r101")
+        Bill("租金", "收", 1200, Today, room:="r103")
+        Bill("租金", "收", 300, Today, paid:=False, room:="r103")
+        Bill("押金", "收", 900, Today, state:="作废", room:="r101")
+        Bill("水费", "收", 60, Today.AddDays(-40), room:="r103")
+        Act("open 收入管理")
+        Assert.Equal({"101,80,1500,1580", "103,0,1200,1200", ",80,2700,2780"}, Cells("收入管理_Table1", "RoomName", "水费", "租金", "合计"))
+        Act("open 应收实收汇总报表")
+        Assert.Equal({"水费,0,140", "租金,300,2700", ",300,2840"}, Cells("应收实收汇总报表_Table1", "CostName", "应收", "实收"))
+    End Sub
+
+    <Fact>
+    Public Sub F4TheMainMenuOpensTheBillsOfThisOrLastMonthOrAll()
+        Dim month = New Date(Today.Year, Today.Month, 1)
+        Bill("租金", "收", 500, month)
+        Bill("水费", "收", 80, month.AddDays(-1))
+        Bill("押金", "收", 900, month.AddMonths(-1).AddYears(-1))
+        Act("open 主界面", "set 主界面.查询账单 本月账单")
+        Assert.Equal(CDbl(Today.Month), Forms("月账单").Controls("月份").Value)
+        Assert.Equal({"租金"}, Cells("月账单_Table1", "CostName"))
+        Act("set 主界面.查询账单 上月账单")
+        Assert.Equal({"水费"}, Cells("月账单_Table1", "CostName"))
+        Act("set 主界面.查询账单 全部账单")
+        Assert.True(Forms("账单管理").Opened)
+    End Sub
+
+    <Fact>
+    Public Sub F3EachRoomOfTheBuildingGetsItsPostedSumPerFeeColumn()
+        Building()
+        Bill("租金", "收费", 500, Today, room:="r101")
+        Bill("租金", "收费", 200, Today, paid:=False, room:="r101")
+        Bill("维修费", "付", -80, Today, room:="r103")
+        Bill("水费", "收费", 60, Today, state:="作废", room:="r102")
+        Act("open 财务中心")
+        Assert.Equal({"A栋,1层,101,500,0,0,500", "A栋,1层,102,0,0,0,0", "A栋,1层,103,0,0,-80,-80"}, Cells("财务中心_Table_时段", "楼房名称", "所在楼层", "房间名称", "租金", "水费", "维修费.", "合计"))
+    End Sub
+
+    <Fact>
+    Public Sub F4TheYearTableSumsEachMonthOfTheDataThatExecuteNames()
+        Dim jan = New Date(Today.Year, 1, 15), dec = New Date(Today.Year, 12, 15)
+        Bill("租金", "收", 1000, jan)
+        Bill("租金", "收", 500, dec)
+        Bill("租金", "收", 700, jan.AddYears(-1))
+        Bill("水费", "收", 30, jan, state:="作废")
+        AddRow("tb_Bill", "CostName", "水费", "CostType", "用量计费", "Subtotal", 80, "AddDate", jan, "State", "正常")
+        Lease("r1", jan, dec)
+        Lease("r2", jan.AddYears(-1), jan)
+        Act("open 年度统计表")
+        Assert.Equal({"水费,80,0,80", "租金,1000,500,1500"}, Cells("年度统计表_Table1", "项目", "1月", "12月", "合计"))
+        Act("click 年度统计表.抄表账单")
+        Assert.Equal({"水费,80,0,80"}, Cells("年度统计表_Table1", "项目", "1月", "12月", "合计"))
+        Act("click 年度统计表.合同客户")
+        Assert.Equal({"新签合同,1,0,1", "到期合同,1,1,2"}, Cells("年度统计表_Table1", "项目", "1月", "12月", "合计"))
+    End Sub
+
+    <Fact>
+    Public Sub F2HomeCountsTheLeasesBegunAndEndedPerMonthOrYear()
+        Building()
+        Dim y = Today.Year
+        Lease("r101", New Date(y, 1, 10), New Date(y, 12, 20))
+        Lease("r102", New Date(y - 2, 3, 1), New Date(y - 1, 3, 1))
+        Act("open 首页", "set 首页.月 True")
+        Dim rows = Cells("首页_Tab_收支统计", "时间", "出租", "退租")
+        Assert.Equal({"12", "1月,1,0", "3月,0,0", "12月,0,1"}, {CStr(rows.Length), rows(0), rows(2), rows(11)})
+        Dim chart As WinForm.Chart = Forms("首页").Controls("Chart1")
+        Assert.Equal({"首页_Tab_收支统计", "时间", "出租", "退租"}, {chart.DataSource, chart.SeriesList(0).X.DataField, chart.SeriesList(0).Y.DataField, chart.SeriesList(1).Y.DataField})
+        Act("set 首页.年 True")
+        Assert.Equal({y - 2 & "年,1,0", y - 1 & "年,0,1", y & "年,1,1"}, Cells("首页_Tab_收支统计", "时间", "出租", "退租"))
     End Sub
 End Class
