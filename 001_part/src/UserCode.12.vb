@@ -172,8 +172,10 @@ Partial Public Module UserCode
                 For Each Item As String() In Items
                     Dim R As Foxtable.Row = T.AddNew()
                     R("项目") = Item(0)
-                    For M As Integer = 1 To 13
-                        R(If(M = 13, "合计", M & "月")) = DataTables(Item(1)).Compute(Item(4), Item(3) & Item(2) & " >= #" & Y.AddMonths(If(M = 13, 0, M - 1)) & "# and " & Item(2) & " < #" & Y.AddMonths(If(M = 13, 12, M)) & "#")
+                    R("合计") = 0
+                    For M As Integer = 1 To 12
+                        R(M & "月") = DataTables(Item(1)).Compute(Item(4), Item(3) & Item(2) & " >= #" & Y.AddMonths(M - 1) & "# and " & Item(2) & " < #" & Y.AddMonths(M) & "#")
+                        R("合计") = R("合计") + R(M & "月")
                     Next
                 Next
             Case "首页"
