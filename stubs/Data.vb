@@ -22,6 +22,8 @@ Namespace Foxtable
         ''' <summary>The stored rows that Load reads from; Nothing for a table that is not stored.</summary>
         Public Property Store As System.Data.DataTable
         Public Property LoadFilter As String = ""
+        ''' <summary>A query table's query, which Load runs again.</summary>
+        Friend Property Requery As Action
         Public Event DataColChanged As Action(Of DataColEventArgs)
         Private ReadOnly _rows As New Dictionary(Of System.Data.DataRow, DataRow)()
 
@@ -135,8 +137,9 @@ Namespace Foxtable
             Return Wrap(row)
         End Function
 
-        ''' <summary>Loads the stored rows that LoadFilter selects, in place of the loaded ones.</summary>
+        ''' <summary>Loads the stored rows that LoadFilter selects, in place of the loaded ones; a query table runs its query again.</summary>
         Public Sub Load()
+            If Requery IsNot Nothing Then Requery.Invoke() : Return
             _rows.Clear()
             BaseTable.Clear()
             AppendLoad(LoadFilter)

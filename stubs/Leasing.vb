@@ -39,7 +39,7 @@ Namespace Foxtable
                                                             If(item.Groups(2).Success, item.Groups(2).Value, group(0)(item.Groups(3).Value)))).ToArray())
             Next
             result.AcceptChanges()
-            DataSource = New DataTable(result)
+            DataSource = New DataTable(result) With {.Requery = AddressOf Requery}
         End Sub
     End Class
 
