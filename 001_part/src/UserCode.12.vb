@@ -74,6 +74,7 @@ Partial Public Module UserCode
     Public Sub 记账_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim H As Foxtable.Row = Tables(e.Form.Name & "_Table_账单").Rows(0)
         Dim Room As Foxtable.DataRow = 记账房间()
+        If Room Is Nothing Then Exit Sub
         Dim Rent As Foxtable.DataRow = DataTables("tb_RentManage").Find("RoomID='" & Room("ID") & "' and RentStatus='在租'")
         Dim Floor As Foxtable.DataRow = DataTables("tb_HousGroup").Find("ID='" & Room("GroupID") & "'")
         Vars("Serial") = Functions.Execute("GenerateID", "收费记录ID")
