@@ -63,7 +63,8 @@ Public Class LeaseTests
         Assert.Equal("微信,微信,现金", Column("tb_Bill", "Payment"))
         Act("click 账单详情.坏账")
         Assert.Equal("坏账,坏账,正常", Column("tb_Bill", "State"))
-        Act("click 账单详情.正常")
+        ' 正常 opens ticked, as the bill was: unticking it does nothing, ticking it again restores the state.
+        Act("click 账单详情.正常", "click 账单详情.正常")
         Assert.Equal("正常,正常,正常", Column("tb_Bill", "State"))
         Assert.Equal({"保存成功!"}, Act("click 账单详情.保存"))
         Assert.False(Forms("账单详情").Opened)
