@@ -637,3 +637,35 @@ Namespace Foxtable.WinForm
     End Class
 
 End Namespace
+
+Namespace Foxtable
+
+    ''' <summary>The control types that CreateControl makes.</summary>
+    Public Enum ControlTypeEnum
+        Button
+    End Enum
+
+End Namespace
+
+Namespace Foxtable.WinForm
+
+    Partial Public Class Form
+        ''' <summary>A new control of the type, named, for a panel's AddControl to place on this form.</summary>
+        Public Function CreateControl(name As String, type As ControlTypeEnum) As Object
+            Dim control = DirectCast(Activator.CreateInstance(GetType(Control).Assembly.GetType("Foxtable.WinForm." & type.ToString(), True)), Control)
+            control.Name = name
+            control.Form = Me
+            Return control
+        End Function
+    End Class
+
+    Partial Public Class SplitterPanel
+        ''' <summary>Places a created control in this panel; Controls(name) reaches it.</summary>
+        Public Sub AddControl(control As Control)
+            control.Form.Controls.Add(control)
+            Dim panel As SWF.Control = If(_number = 1, _split.Panel1, _split.Panel2)
+            panel.Controls.Add(control.BaseControl)
+        End Sub
+    End Class
+
+End Namespace
