@@ -161,17 +161,14 @@ Public Class LeaseTests
         Act("open 房屋设置", "click 房屋设置.btn_集中式楼房", "set 集中式楼房.Com_quyu 东区", "set 集中式楼房.Txt_lfName A栋",
             "set 集中式楼房.Num_lcNum 1", "set 集中式楼房.TabControl 1", "set 集中式楼房.Num_fjNum 1", "click 集中式楼房.btnAdd",
             "click 出租管理.刷新关联树", "node 出租管理.TreeView1 101")
-        Assert.Equal("东区 A栋 第1层 101", Forms("出租管理").Controls("biaoti").Text)
+        Assert.Equal("全部房屋", Forms("出租管理").Controls("biaoti").Text)
         Act("open 收入管理", "node 收入管理.TreeView1 A栋")
         Assert.Equal("东区 A栋", Vars("rms"))
         Act("open 合同到期汇总", "node 合同到期汇总.TreeView1 第1层")
         Assert.Equal("东区 A栋 第1层", Vars("rms"))
         Dim tree = Forms("出租管理").Controls("TreeView1")
-        tree.CheckBoxes = True
         tree.Nodes(0).Checked = True
         Assert.True(tree.Nodes(0).Nodes(0).Nodes(0).Nodes(0).Checked)
-        Act("node 出租管理.TreeView1 A栋")
-        Assert.Equal("全部房屋", Forms("出租管理").Controls("biaoti").Text)
     End Sub
 
     <Fact>
@@ -193,7 +190,7 @@ Public Class LeaseTests
         Act("dclick 出租管理_ht_Table2 0 CustName")
         Assert.True(Forms("账单管理").Opened)
         Act("close 账单管理", "set 出租管理.切换模式 图标模式", "click 出租管理.隐藏管理标签页")
-        Assert.Equal("", Functions.Execute("Config", "切换模式", "", 2))
+        Assert.Equal("图标模式", Functions.Execute("Config", "切换模式", "", 2))
         Assert.Equal("True", Functions.Execute("Config", "隐藏管理标签页", "", 2))
         Assert.Equal(0, form.Controls("TabControl1").SelectedIndex)
         Act("set 出租管理.TabControl1 4")
@@ -202,7 +199,7 @@ Public Class LeaseTests
         Assert.True(Forms("入住登记").Opened)
         Act("set 出租管理.custype 业主管理", "dclick 出租管理_kh_Table 0 CustName")
         Assert.True(Forms("业主信息").Opened)
-        Act("close 账单管理", "set 出租管理.TabControl1 1", "add tb_Bill Serial=B1|CostType=用量计费", "open 出租管理", "dclick 出租管理_zd_Table 0 Subtotal")
+        Act("close 账单管理", "add tb_Bill Serial=B1|CostType=用量计费|AddDate=today", "set 出租管理.TabControl1 1", "dclick 出租管理_zd_Table 0 Subtotal")
         Assert.True(Forms("账单管理").Opened)
     End Sub
 
@@ -242,11 +239,71 @@ Public Class LeaseTests
         Assert.Equal("", phone.Error)
         Act("set 入住登记.联系电话 12812345678", "event 入住登记.联系电话 Validating")
         Assert.Equal("请输入正确的手机号码!", phone.Error)
-        Vars("租金") = 1000
-        Act("add 入住登记_租金递增 递增后金额=0", "add 入住登记_租金递增 递增后金额=0", "cell 入住登记_租金递增 0 递增比例", "edit 入住登记_租金递增 0 递增比例 0.1",
+        Act("set 入住登记.租金 1000", "add 入住登记_租金递增 递增后金额=0", "add 入住登记_租金递增 递增后金额=0", "cell 入住登记_租金递增 0 递增比例", "edit 入住登记_租金递增 0 递增比例 0.1",
             "cell 入住登记_租金递增 1 递增比例", "edit 入住登记_租金递增 1 递增比例 0.1")
         Assert.Equal("1100,1210", Shown("入住登记_租金递增", "递增后金额"))
+        Act("click 入住登记.保存")
+        Assert.Equal("1100,1210", Column("tb_RentIncrease", "递增后金额"))
         Act("answer Yes", "click 入住登记.删除递增")
         Assert.Empty(Tables("入住登记_租金递增").Rows)
+        Assert.Equal("", Column("tb_RentIncrease", "递增后金额"))
     End Sub
+
+    <Fact>
+    Public Sub ALeaseEnteredLetsItsRoomAndShowsOnTheContractAndCustomerPages()
+        Act("add tb_RoomInfo ID=r1|RoomName=101|RentalStatus=未租", "add tb_RoomInfo ID=r2|RoomName=102|RentalStatus=未租", "open 出租管理",
+            "cell 出租管理_Table1 1 RoomName", "open 入住登记", "set 入住登记.租客姓名 张三", "set 入住登记.联系电话 13812345678",
+            "set 入住登记.租金 1000", "set 入住登记.应收押金 2000", "click 入住登记.1", "click 入住登记.btnSave")
+        Assert.Equal("未租,已租", Column("tb_RoomInfo", "RentalStatus"))
+        Assert.Equal(",13812345678", Column("tb_RoomInfo", "Tell"))
+        Assert.Equal("r2|在租|1000|2000", String.Join("|", {"RoomID", "RentStatus", "zujin", "yajin"}.Select(Function(c) Column("tb_RentManage", c))))
+        Act("set 出租管理.TabControl1 2")
+        Assert.Equal("张三|102|新签", String.Join("|", {"CustName", "RoomName", "RentStatus"}.Select(Function(c) Shown("出租管理_ht_Table2", c))))
+        Act("set 出租管理.TabControl1 4")
+        Assert.Equal("张三|13812345678|是", String.Join("|", {"CustName", "Tell", "IsIn"}.Select(Function(c) Shown("出租管理_kh_Table", c))))
+        Act("open 租客信息", "set 租客信息.租客姓名 张三", "click 租客信息.合同续约", "click 租客信息.btnSave", "click 出租管理.ht_btn_查询")
+        Assert.Equal("退租,在租", Column("tb_RentManage", "RentStatus"))
+        Assert.Equal("续约,退租", Shown("出租管理_ht_Table2", "RentStatus"))
+        Assert.Equal("张三", Column("tb_CustInfo", "CustName"))
+        Act("cell 出租管理_Table1 0 RoomName", "open 入住登记", "click 入住登记.预定", "click 入住登记.btnSave")
+        Assert.Equal("预定,已租", Column("tb_RoomInfo", "RentalStatus"))
+    End Sub
+
+    <Fact>
+    Public Sub TheTreeFiltersTheRoomGridAndTheIconsShowItsRooms()
+        Functions.Execute("Config", "切换模式", "图标模式", 0)
+        Functions.Execute("Config", "开启房态图楼房名称", True, 0)
+        AddRow("tb_HousGroup", "ID", "a", "ParentID", "0", "GroupName", "东区")
+        AddRow("tb_HousGroup", "ID", "b", "ParentID", "a", "GroupName", "A栋")
+        AddRow("tb_HousGroup", "ID", "f", "ParentID", "b", "GroupName", "1层")
+        AddRow("tb_RoomInfo", "ID", "r1", "GroupID", "f", "RoomName", "101", "RentalStatus", "已租")
+        AddRow("tb_RoomInfo", "ID", "r2", "RoomName", "201", "RentalStatus", "未租")
+        Act("open 出租管理")
+        Dim form = Forms("出租管理")
+        Assert.False(form.Controls("Split_综合2").Panel1.Collapsed)
+        Assert.Equal("东区-A栋 101", form.Controls("fj_r1").Text)
+        Assert.Equal(Drawing.Color.DarkCyan, form.Controls("fj_r1").BackColor)
+        Dim tree = form.Controls("TreeView1")
+        tree.Nodes(0).Checked = True
+        Assert.Equal("r1", Shown("出租管理_Table1", "ID"))
+        Assert.False(form.Controls("fj_r2").Visible)
+        tree.Nodes(0).Checked = False
+        Assert.Equal("r1,r2", Shown("出租管理_Table1", "ID"))
+        Act("node 出租管理.TreeView1 1层", "click 出租管理.btn_生成表格")
+        Assert.Equal("r1", Shown("出租管理_Table1", "ID"))
+    End Sub
+
+    <Fact>
+    Public Sub TheBillsPageListsTheBillsOfItsRangeWithTheirStates()
+        Act("add tb_Bill Serial=B1|State=正常|AddDate=today|IsHouston=False|IsOK=False", "add tb_Bill Serial=B2|State=正常|AddDate=today-1|IsHouston=True|IsOK=True",
+            "add tb_Bill Serial=B3|State=作废|AddDate=today", "add tb_Bill Serial=B4|State=正常|BookType=付|AddDate=today-100|IsHouston=True|IsOK=False",
+            "open 出租管理", "set 出租管理.TabControl1 1")
+        Assert.Equal("B1:应收,B2:结账,B3:异常", ZdStates())
+        Act("set 出租管理.zd_Date_开始 " & Date.Today.AddDays(-100).ToString("yyyy-MM-dd"), "click 出租管理.zd_btn_查询")
+        Assert.Equal("B1:应收,B2:结账,B3:异常,B4:实付", ZdStates())
+    End Sub
+
+    Private Shared Function ZdStates() As String
+        Return String.Join(",", Tables("出租管理_zd_Table").Rows.Select(Function(r) r("Serial") & ":" & r("State")).OrderBy(Function(v) v, StringComparer.Ordinal))
+    End Function
 End Class

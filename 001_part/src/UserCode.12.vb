@@ -40,9 +40,10 @@ Partial Public Module UserCode
         e.Form.Controls("切换模式").Value = Vars("moshi")
     End Sub
 
-    '生成表格：房间表只显示树中勾选(没有勾选时为选中)节点下的房间
+    '生成表格：房间表只显示树中勾选(没有勾选时为选中)节点下的房间，图标模式时房态图随之重建
     Public Sub btn_生成表格_Click(ByVal e As Foxtable.ControlEventArgs)
         Tables(e.Form.Name & "_Table1").Filter = TreeRooms(e.Form, "ID")
+        If Vars("moshi") <> "表格模式" Then e.Form.Controls("btn_生成图标").PerformClick()
     End Sub
 
     '生成图标：房态图，房间表中显示的房间每间一个按钮，按出租状态着色
