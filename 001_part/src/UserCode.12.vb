@@ -99,7 +99,7 @@ Partial Public Module UserCode
     Public Sub zd_btn_查询_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim T As Foxtable.DataTable = DataTables(e.Form.Name & "_zd_Table")
         T.DataRows.Clear()
-        For Each Bill As Foxtable.DataRow In DataTables("tb_Bill").Select(LeaseFilter(e.Form, "zd_", "AddDate", "roomID"), "AddDate")
+        For Each Bill As Foxtable.DataRow In DataTables("tb_Bill").Select(RangeFilter(e.Form, "zd_", "AddDate", "roomID"), "AddDate")
             Dim R As Foxtable.DataRow = T.AddNew()
             For Each Name As String In {"Serial", "CostName", "CostType", "Subtotal", "AddDate"}
                 R(Name) = Bill(Name)
@@ -113,7 +113,7 @@ Partial Public Module UserCode
     Public Sub ht_btn_查询_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim T As Foxtable.DataTable = DataTables(e.Form.Name & "_ht_Table2")
         T.DataRows.Clear()
-        For Each Rent As Foxtable.DataRow In DataTables("tb_RentManage").Select(LeaseFilter(e.Form, "ht_", "StartDate", "RoomID"), "StartDate")
+        For Each Rent As Foxtable.DataRow In DataTables("tb_RentManage").Select(RangeFilter(e.Form, "ht_", "StartDate", "RoomID"), "StartDate")
             Dim R As Foxtable.DataRow = LeaseRow(T, Rent)
             Dim Cust As Foxtable.DataRow = DataTables("tb_CustInfo").Find("ID='" & Rent("CustID") & "'")
             If Cust IsNot Nothing Then R("CustName") = Cust("CustName")
@@ -129,7 +129,7 @@ Partial Public Module UserCode
     Public Sub kh_btn_查询_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim T As Foxtable.DataTable = DataTables(e.Form.Name & "_kh_Table")
         T.DataRows.Clear()
-        For Each Rent As Foxtable.DataRow In DataTables("tb_RentManage").Select(LeaseFilter(e.Form, "kh_", "StartDate", "RoomID"), "StartDate")
+        For Each Rent As Foxtable.DataRow In DataTables("tb_RentManage").Select(RangeFilter(e.Form, "kh_", "StartDate", "RoomID"), "StartDate")
             Dim Cust As Foxtable.DataRow = DataTables("tb_CustInfo").Find("ID='" & Rent("CustID") & "'")
             If Cust Is Nothing Then Continue For
             Dim R As Foxtable.DataRow = LeaseRow(T, Rent)
@@ -219,7 +219,7 @@ Partial Public Module UserCode
     End Sub
 
     '日期列在Pre开头的开始、结束日期之间(含结束日)，且房间在树中所选房间内
-    Private Function LeaseFilter(ByVal Form As Foxtable.WinForm.Form, ByVal Pre As String, ByVal DateCol As String, ByVal RoomCol As String) As String
+    Private Function RangeFilter(ByVal Form As Foxtable.WinForm.Form, ByVal Pre As String, ByVal DateCol As String, ByVal RoomCol As String) As String
         Dim Rooms As String = TreeRooms(Form, RoomCol)
         Return DateCol & " >= #" & Format(Form.Controls(Pre & "Date_开始").Value, "yyyy-MM-dd") & "# and " & DateCol & " < #" & _
             Format(Form.Controls(Pre & "Date_结束").Value.AddDays(1), "yyyy-MM-dd") & "#" & If(Rooms = "", "", " and " & Rooms)
