@@ -289,8 +289,10 @@ Public Class LeaseTests
         Assert.False(form.Controls("fj_r2").Visible)
         tree.Nodes(0).Checked = False
         Assert.Equal("r1,r2", Shown("出租管理_Table1", "ID"))
-        Act("node 出租管理.TreeView1 1层", "click 出租管理.btn_生成表格")
+        Act("set 出租管理.切换模式 表格模式", "node 出租管理.TreeView1 1层", "click 出租管理.btn_生成表格")
         Assert.Equal("r1", Shown("出租管理_Table1", "ID"))
+        Assert.True(form.Controls("Split_综合2").Panel1.Collapsed)
+        Assert.Equal("表格模式", Vars("moshi"))
     End Sub
 
     <Fact>

@@ -40,6 +40,11 @@ Partial Public Module UserCode
         e.Form.Controls("切换模式").Value = Vars("moshi")
     End Sub
 
+    '切换模式改变后记下显示的模式，表格筛选后按它重建房态图
+    Public Sub 切换模式_SelectedIndexChanged(ByVal e As Foxtable.ControlEventArgs)
+        Vars("moshi") = e.Sender.Value
+    End Sub
+
     '生成表格：房间表只显示树中勾选(没有勾选时为选中)节点下的房间，图标模式时房态图随之重建
     Public Sub btn_生成表格_Click(ByVal e As Foxtable.ControlEventArgs)
         Tables(e.Form.Name & "_Table1").Filter = TreeRooms(e.Form, "ID")
