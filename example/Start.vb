@@ -15,10 +15,16 @@
 '   menu B | opener cmd              press a ribbon menu button; open files and links with cmd
 '   get F.C Property                 print another property of a control (e.g. Error)
 '   hover T row col                  point at a table cell (MouseEnterCell) and print its tooltip
+'   rclick T                         right-click a grid and print whether its context menu shows
+'   call Name arg arg ...            run a global function or a public procedure of the global code by name and print
+'                                    what it returns (an argument F.C is a control, T.P a table's property, e.g. T.Grid)
+
 Public Module Start
     <STAThread>
     Sub Main(args As String())
         Console.OutputEncoding = New Text.UTF8Encoding(False)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("zh-CN") ' the users' culture
+
         Project.Open(If(args.Length > 0, args(0), "."))
         Dialogs.Watch()
         Dim line = Console.ReadLine()
@@ -52,9 +58,12 @@ Public Module Start
                 If Not words(1).Contains(".") Then
                     Forms(words(1)).Raise(words(2))
                 ElseIf TypeOf Control(words(1)) Is WinForm.TreeView Then
-                    ' A tree's event is about its selected node; the text after the event name is an edited node's new text.
+                    ' A tree's event is about its selected node; the text after the event name is an edited node's new
+                    ' text, which the node takes after the event (an edit without one keeps the text).
                     Dim tree As WinForm.TreeView = Control(words(1))
-                    tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), Nothing)))
+                    tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), tree.SelectedNode.Text)))
+                    If words.Length > 3 Then tree.SelectedNode.Text = words(3)
+
                 Else
                     Control(words(1)).Raise(words(2))
                 End If
@@ -91,6 +100,21 @@ Public Module Start
                     row(pair(0)) = If(days.Success, CObj(Date.Today.AddDays(Val(days.Groups(1).Value))), pair(1))
                 Next
             Case "host" : NetworkInfo.HostMap(words(1)) = words(2)
+            Case "rclick"
+                Dim grid = Tables(words(1)).Grid
+                grid.GetType().GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Right, 1, 10, 10, 0)})
+                Console.WriteLine(If(grid.ContextMenuShown, "[context menu shown]", "[no context menu]"))
+            Case "call"
+                Dim args = words.Skip(2).SelectMany(Function(w) w.Split(" "c)).Select(AddressOf Argument).ToArray()
+                If Functions.Contains(words(1)) Then
+                    Console.WriteLine(If(Functions.Execute(words(1), args), "(nothing)"))
+                Else
+                    Dim method = Project.PartModule("003_part").GetMethods().First(Function(m) m.Name = words(1) AndAlso m.GetParameters().Count(Function(p) Not p.IsOptional) <= args.Length AndAlso m.GetParameters().Length >= args.Length)
+                    Dim values = method.GetParameters().Select(Function(p, i) If(i < args.Length, CTypeDynamic(args(i), If(p.ParameterType.IsByRef, p.ParameterType.GetElementType(), p.ParameterType)), p.DefaultValue)).ToArray()
+
+                    Console.WriteLine(If(method.Invoke(Nothing, values), "(nothing)"))
+                End If
+
             Case Else : Console.WriteLine("unknown action " & words(0))
         End Select
     End Sub
@@ -120,7 +144,16 @@ Public Module Start
         Return Forms(names(0)).Controls(names(1))
     End Function
 
-    Private Function FindNode(nodes As WinForm.TreeNodeCollection, name As String) As WinForm.TreeNode
+    ''' <summary>An argument of call: "F.C" is a form's control, "T.P" a property of a table (e.g. T.Grid), else the text.</summary>
+    Private Function Argument(text As String) As Object
+        Dim names = text.Split({"."c}, 2)
+        If names.Length = 2 AndAlso Forms.Contains(names(0)) Then Return Control(text)
+        If names.Length = 2 AndAlso Tables.Contains(names(0)) Then Return CallByName(Tables(names(0)), names(1), CallType.Get)
+        Return text
+    End Function
+
+    Private Function FindNode(
+nodes As WinForm.TreeNodeCollection, name As String) As WinForm.TreeNode
         For Each node In nodes
             If node.Name = name OrElse node.Text = name Then Return node
             Dim found = FindNode(node.Nodes, name)
@@ -133,7 +166,8 @@ Public Module Start
     Private Sub Show(table As Table)
         Dim shown = table.Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
         Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) c.Name)))
-        For Each row In table.Rows
+        For Each row In If(table.GrandTotal, table.Rows.Concat({table.GrandTotalRow}), table.Rows)
+
             Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) If(row(c.Name), "").ToString())))
         Next
     End Sub

@@ -126,8 +126,36 @@ Namespace C1.Win.C1FlexGrid
     Public Class C1FlexGrid
         Inherits SWF.Control
         Public ReadOnly Property Styles As New CellStyleCollection()
-        Public ReadOnly Property Rows As New GridRowCollection()
-        Public ReadOnly Property Cols As New GridColCollection()
+        Private ReadOnly _rows As New GridRowCollection()
+        Private ReadOnly _cols As New GridColCollection()
+
+        ''' <summary>The rows: a table's grid has its header row, a row for each shown row and its total row.</summary>
+        Public ReadOnly Property Rows As GridRowCollection
+            Get
+                If Owner Is Nothing Then Return _rows
+                _rows.Count = Owner.Rows.Count + If(Owner.GrandTotal, 2, 1)
+                For i = 0 To _rows.Count - 1
+                    _rows(i).Top = i * Owner.DefaultRowHeight
+                    _rows(i).HeightDisplay = Owner.DefaultRowHeight
+                Next
+                Return _rows
+            End Get
+        End Property
+
+        ''' <summary>The columns: a table's grid has the row header's and one for each of the table's columns.</summary>
+        Public ReadOnly Property Cols As GridColCollection
+            Get
+                If Owner Is Nothing Then Return _cols
+                Dim shown = Owner.Cols.Where(Function(c) Not c.Name.StartsWith("_")).ToList()
+                _cols.Count = shown.Count + 1
+                For i = 1 To shown.Count
+                    _cols(i).Width = shown(i - 1).Width
+                    _cols(i).Visible = shown(i - 1).Visible
+                Next
+                Return _cols
+            End Get
+        End Property
+
         Public Property BorderStyle As Util.BaseControls.BorderStyleEnum
         Public Property ScrollBars As SWF.ScrollBars = SWF.ScrollBars.Both
         Public Property ScrollPosition As Point
@@ -162,6 +190,15 @@ Namespace C1.Win.C1FlexGrid
                 Console.Error.WriteLine("DrawCell: " & ex.Message)
             End Try
         End Sub
+
+        ''' <summary>True when the last right click showed the context menu, which the table asks for first (BeforeShowContextMenu may cancel it).</summary>
+        Public Property ContextMenuShown As Boolean
+
+        Protected Overrides Sub OnMouseUp(e As SWF.MouseEventArgs)
+            MyBase.OnMouseUp(e)
+            If e.Button = SWF.MouseButtons.Right AndAlso Owner IsNot Nothing Then ContextMenuShown = Owner.ShowContextMenu()
+        End Sub
+
     End Class
 
 End Namespace

@@ -1,7 +1,7 @@
 ' Stand-ins for the host program's helpers (namespace Foxtable): Process hands on to
 ' System.Diagnostics, ZipFile to System.IO.Compression, SQLCommand to the project's data
 ' sources; PrintDoc, a renderer, writes what it was given to the file it is asked for.
-' chs2py stands in for the pinyin converter that GetPY calls.
+
 Imports System.IO.Compression
 
 Namespace Foxtable
@@ -62,9 +62,12 @@ Namespace Foxtable
         ''' <summary>The command that Start runs the file with; the platform's opener by default.</summary>
         Public Shared Property Opener As String = ""
 
+        ''' <summary>Runs the file, its backslashes turned into slashes, as an opener here takes paths.</summary>
         Public Sub Start()
-            Dim info As New Diagnostics.ProcessStartInfo(File) With {.UseShellExecute = True, .Verb = Verb}
-            If Opener <> "" Then info = New Diagnostics.ProcessStartInfo(Opener, """" & File & """") With {.UseShellExecute = False}
+            Dim path = File.Replace("\"c, "/"c)
+            Dim info As New Diagnostics.ProcessStartInfo(path) With {.UseShellExecute = True, .Verb = Verb}
+            If Opener <> "" Then info = New Diagnostics.ProcessStartInfo(Opener, """" & path & """") With {.UseShellExecute = False}
+
             Diagnostics.Process.Start(info)
         End Sub
     End Class

@@ -40,7 +40,9 @@ Namespace Foxtable
 
         Public Sub New(name As String, Optional table As DataTable = Nothing)
             Me.Name = name
+            Grid.Name = name
             Grid.Owner = Me
+
             If table IsNot Nothing Then Bind(table)
         End Sub
 
@@ -77,13 +79,23 @@ Namespace Foxtable
             Position = If(_rows.Count > 0, 0, -1)
         End Sub
 
+        ''' <summary>The rows taken off this grid (Row.Remove); they stay in the data table.</summary>
+        Private ReadOnly _removed As New HashSet(Of Data.DataRow)
+
+        Friend Sub Hide(row As Data.DataRow)
+            _removed.Add(row)
+            RefreshRows()
+        End Sub
+
         Private Sub RefreshRows()
-            _rows = _view.Cast(Of Data.DataRowView).Select(Function(v, i) New Row(Me, _dataTable.Wrap(v.Row), i)).ToList()
+            _rows = _view.Cast(Of Data.DataRowView).Where(Function(v) Not _removed.Contains(v.Row)).Select(Function(v, i) New Row(Me, _dataTable.Wrap(v.Row), i)).ToList()
+
             If Position >= _rows.Count Then Position = _rows.Count - 1
             Grid.Invalidate()
         End Sub
 
-        ''' <summary>Paints the header and the shown rows; DrawCell may draw a cell or change its text.</summary>
+        ''' <summary>Paints the header, the shown rows (BeforeDrawRow may set a row's height; DrawCell may draw a cell
+        ''' or change its text) and the total row.</summary>
         Friend Sub Paint(graphics As Drawing.Graphics)
             If _dataTable Is Nothing Then Return
             Dim shown = Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
@@ -93,18 +105,38 @@ Namespace Foxtable
                 graphics.DrawString(col.Caption, Grid.Font, Drawing.Brushes.Black, x + 2, 4)
                 x += col.Width
             Next
-            For Each row In _rows.ToList()
-                Dim y = (row.Index + 1) * DefaultRowHeight
+            Dim y = DefaultRowHeight
+            Dim total = GrandTotalRow
+            For Each row In If(total Is Nothing, _rows, _rows.Concat({total})).ToList()
+                Dim drawn As New DrawRowEventArgs(Me, row) With {.Height = DefaultRowHeight}
+                If row IsNot total Then Raise("BeforeDrawRow", drawn)
                 x = 0
                 For Each col In shown
-                    Dim e As New DrawCellEventArgs(Me, row, col, graphics, New Drawing.Rectangle(x, y, col.Width, DefaultRowHeight), If(row(col.Name), "").ToString())
-                    Raise("DrawCell", e)
-                    If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, New Drawing.RectangleF(x + 2, y + 4, col.Width - 4, DefaultRowHeight - 4))
-                    graphics.DrawRectangle(Drawing.Pens.LightGray, x, y, col.Width, DefaultRowHeight)
+                    Dim e As New DrawCellEventArgs(Me, row, col, graphics, New Drawing.Rectangle(x, y, col.Width, drawn.Height), If(row(col.Name), "").ToString())
+                    If row IsNot total Then Raise("DrawCell", e)
+
+                    If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, New Drawing.RectangleF(x + 2, y + 4, col.Width - 4, drawn.Height - 4))
+                    graphics.DrawRectangle(Drawing.Pens.LightGray, x, y, col.Width, drawn.Height)
                     x += col.Width
                 Next
+                y += drawn.Height
             Next
         End Sub
+
+        ''' <summary>The total row shown below the rows of a table with GrandTotal: 合计, and the sum of each
+        ''' column whose GrandTotal is set; Nothing without GrandTotal.</summary>
+        Public ReadOnly Property GrandTotalRow As Row
+            Get
+                If Not GrandTotal Then Return Nothing
+                Dim total As New Row(Me, Nothing, _rows.Count)
+                total.Values(Cols(0).Name) = "合计"
+                For Each col In Cols.Where(Function(c) c.GrandTotal AndAlso c.DataCol.BaseColumn.DataType IsNot GetType(String))
+                    total.Values(col.Name) = _rows.Where(Function(r) Not r.IsGroup).Sum(Function(r) CDbl(If(r(col.Name), 0)))
+                Next
+                Return total
+            End Get
+        End Property
+
 
         Public Property Filter As String
             Get
@@ -113,6 +145,8 @@ Namespace Foxtable
             Set(value As String)
                 _view.RowFilter = value
                 RefreshRows()
+                Raise("AfterFilter", New FilterEventArgs(Me))
+
             End Set
         End Property
 
@@ -123,6 +157,8 @@ Namespace Foxtable
             Set(value As String)
                 _view.Sort = value
                 RefreshRows()
+                Raise("AfterSort", New SortEventArgs(Me))
+
             End Set
         End Property
 
@@ -245,7 +281,16 @@ Namespace Foxtable
         Public Property GroupAboveData As Boolean
         Public Property TreeVisible As Boolean
         Public Property SpillNode As Boolean
+        ''' <summary>The grid's font, which it draws with.</summary>
         Public Property Font As Drawing.Font
+            Get
+                Return Grid.Font
+            End Get
+            Set(value As Drawing.Font)
+                Grid.Font = value
+            End Set
+        End Property
+
         Public Property AllowClickSort As Boolean = True
         Public Property AllowResizeColumn As Boolean = True
         Public Property ListMode As Boolean
@@ -308,11 +353,12 @@ Namespace Foxtable
             Return DataRow.IsNull(column)
         End Function
 
-        ''' <summary>Takes the row out of the table without deleting it from the store.</summary>
+        ''' <summary>Takes the row off this grid, without deleting it from the store (a row never saved is dropped).</summary>
         Public Sub Remove()
             Dim base = DataRow.BaseRow
-            If base.RowState = Data.DataRowState.Added Then base.Delete() Else base.Table.Rows.Remove(base)
+            If base.RowState = Data.DataRowState.Added Then base.Delete() Else Table.Hide(base)
         End Sub
+
 
         Public Sub Delete()
             DataRow.Delete()
@@ -335,7 +381,9 @@ Namespace Foxtable
         Default Public ReadOnly Property Item(name As String) As Col
             Get
                 Dim col As Col = Nothing
+                If Not Contains(name) Then Throw New ArgumentException("No column named " & name & " in " & _table.Name)
                 If Not _cols.TryGetValue(name, col) Then
+
                     col = New Col(_table, name)
                     _cols(name) = col
                 End If

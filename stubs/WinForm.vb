@@ -256,7 +256,8 @@ Namespace Foxtable.WinForm
         End Property
         Public Property ComboList As String
             Get
-                Return String.Join("|", Box.Items.Cast(Of Object))
+                Return String.Join("|", Box.Items.Cast(Of Object).Select(AddressOf Box.GetItemText))
+
             End Get
             Set(value As String)
                 Box.Items.Clear()
@@ -284,14 +285,16 @@ Namespace Foxtable.WinForm
                 Return Box.SelectedItem
             End Get
         End Property
-        ''' <summary>The text, or Nothing while empty; a value from the list selects that item.</summary>
+        ''' <summary>The text, or Nothing while empty; a value from the list selects the item shown with that text.</summary>
         Public Overrides Property Value As Object
             Get
                 Return If(Text = "", Nothing, Text)
             End Get
             Set(value As Object)
                 Dim text = If(value Is Nothing, "", value.ToString())
-                If Box.Items.Contains(text) Then Box.SelectedItem = text Else Me.Text = text
+                Dim index = Box.Items.Cast(Of Object).Select(AddressOf Box.GetItemText).ToList().IndexOf(text)
+                If index >= 0 Then Box.SelectedIndex = index Else Me.Text = text
+
             End Set
         End Property
     End Class
@@ -433,11 +436,9 @@ Namespace Foxtable.WinForm
                 Return DirectCast(BaseControl, SWF.TabControl)
             End Get
         End Property
-        Public ReadOnly Property TabPages As SWF.TabControl.TabPageCollection
-            Get
-                Return Tabs.TabPages
-            End Get
-        End Property
+        ''' <summary>Every page, shown or hidden, by index or name.</summary>
+        Public ReadOnly Property TabPages As New NamedList(Of TabPage)
+
         Public Property SelectedIndex As Integer
             Get
                 Return Tabs.SelectedIndex
@@ -461,19 +462,47 @@ Namespace Foxtable.WinForm
                 SelectedIndex = CInt(value)
             End Set
         End Property
-        ''' <summary>The page titles, "first|second|..."; setting them makes the pages.</summary>
+        ''' <summary>The shown pages' titles, "first|second|..."; setting them makes the pages.</summary>
+
         Public Property Pages As String
             Get
-                Return String.Join("|", TabPages.Cast(Of SWF.TabPage).Select(Function(p) p.Text))
+                Return String.Join("|", Tabs.TabPages.Cast(Of SWF.TabPage).Select(Function(p) p.Text))
             End Get
             Set(value As String)
+                Tabs.TabPages.Clear()
                 TabPages.Clear()
                 For Each title In value.Split("|"c)
-                    TabPages.Add(title, title)
+                    TabPages.Add(New TabPage(title, Tabs, TabPages))
+                    Tabs.TabPages.Add(TabPages.Last())
                 Next
             End Set
         End Property
     End Class
+
+    ''' <summary>A tab page: hiding it takes it out of its tab control, showing it puts it back in its place.</summary>
+    Public Class TabPage
+        Inherits SWF.TabPage
+        Private ReadOnly _tabs As SWF.TabControl
+        Private ReadOnly _pages As List(Of TabPage)
+
+        Friend Sub New(title As String, tabs As SWF.TabControl, pages As List(Of TabPage))
+            MyBase.New(title)
+            Name = title
+            _tabs = tabs
+            _pages = pages
+        End Sub
+
+        Public Shadows Property Visible As Boolean
+            Get
+                Return _tabs.TabPages.Contains(Me)
+            End Get
+            Set(value As Boolean)
+                If value = Visible Then Return
+                If value Then _tabs.TabPages.Insert(_pages.TakeWhile(Function(p) p IsNot Me).Count(Function(p) p.Visible), Me) Else _tabs.TabPages.Remove(Me)
+            End Set
+        End Property
+    End Class
+
 
     Public Class WebBrowser
         Inherits Control
@@ -557,6 +586,18 @@ Namespace Foxtable.WinForm
 
         ''' <summary>Opens the form, at the given place where one is given (Integer.MaxValue: none).</summary>
         Public Sub Open(Optional left As Integer = -1, Optional top As Integer = -1)
+            If _closed Then
+                ' A closed form is built anew from its definition, as the host does; the old one's tables raise nothing more.
+                For Each table In OO_00oOO.Tables.Where(Function(t) t.Form Is Me)
+                    table.Handlers.Clear()
+                Next
+                Dim fresh = FormLoader.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Forms", Name & ".xml"))
+                fresh.DropDownBox = DropDownBox
+                OO_00oOO.Forms.Add(fresh)
+                BaseForm.Dispose()
+                fresh.Open(left, top)
+                Return
+            End If
             Raise("BeforeOpen")
             If left <> -1 AndAlso left <> Integer.MaxValue Then BaseForm.Left = left
             If top <> -1 AndAlso top <> Integer.MaxValue Then BaseForm.Top = top
@@ -571,7 +612,10 @@ Namespace Foxtable.WinForm
         ''' <summary>The form's menu strips, by name.</summary>
         Public ReadOnly Property Strips As New Dictionary(Of String, SWF.ContextMenuStrip)(StringComparer.OrdinalIgnoreCase)
 
+        Private _closed As Boolean
+
         Public Sub Close()
+            _closed = True
             Raise("BeforeClose")
             BaseForm.Hide()
             Raise("AfterClose")

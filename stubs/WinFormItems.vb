@@ -15,7 +15,8 @@ Namespace Foxtable.WinForm
             AddHandler Tree.AfterSelect, Sub(s, e) Raise("AfterSelect", New TreeViewEventArgs(Form, Me, TreeNode.Of(e.Node)))
             AddHandler Tree.AfterCheck, Sub(s, e) Raise("NodeCheckChanged", New TreeViewEventArgs(Form, Me, TreeNode.Of(e.Node)))
             AddHandler Tree.NodeMouseDoubleClick, Sub(s, e) Raise("NodeMouseDoubleClick", New TreeViewEventArgs(Form, Me, TreeNode.Of(e.Node)))
-            AddHandler Tree.AfterLabelEdit, Sub(s, e) Raise("AfterLabelEdit", New TreeNodeEditEventArgs(Form, Me, TreeNode.Of(e.Node), e.Label))
+            AddHandler Tree.AfterLabelEdit, Sub(s, e) Raise("AfterLabelEdit", New TreeNodeEditEventArgs(Form, Me, TreeNode.Of(e.Node), If(e.Label, e.Node.Text))) ' an unchanged edit keeps the text
+
         End Sub
         Public Property LabelEdit As Boolean
             Get
@@ -175,39 +176,41 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
+        ''' <summary>Puts the node at that place among those nodes; a selected node stays selected.</summary>
+        Private Sub MoveTo(nodes As SWF.TreeNodeCollection, index As Integer)
+            Dim tree = BaseNode.TreeView
+            Dim selected = tree?.SelectedNode Is BaseNode
+            BaseNode.Remove()
+            nodes.Insert(index, BaseNode)
+            If selected Then tree.SelectedNode = BaseNode
+        End Sub
+
         Public Sub MoveUp()
             Dim index = BaseNode.Index
             If index = 0 Then Return
-            Dim siblings = Me.Siblings
-            BaseNode.Remove()
-            siblings.Insert(index - 1, BaseNode)
+            MoveTo(Siblings, index - 1)
         End Sub
 
         Public Sub MoveDown()
-            Dim siblings = Me.Siblings
             Dim index = BaseNode.Index
-            If index >= siblings.Count - 1 Then Return
-            BaseNode.Remove()
-            siblings.Insert(index + 1, BaseNode)
+            If index >= Siblings.Count - 1 Then Return
+            MoveTo(Siblings, index + 1)
         End Sub
 
         ''' <summary>Moves the node down one level, under the sibling before it.</summary>
         Public Sub MoveRight()
             Dim index = BaseNode.Index
             If index = 0 Then Return
-            Dim previous = Siblings(index - 1)
-            BaseNode.Remove()
-            previous.Nodes.Add(BaseNode)
+            MoveTo(Siblings(index - 1).Nodes, Siblings(index - 1).Nodes.Count)
         End Sub
 
         ''' <summary>Moves the node up one level, behind its parent.</summary>
         Public Sub MoveLeft()
             Dim parent = BaseNode.Parent
             If parent Is Nothing Then Return
-            Dim outer = If(parent.Parent Is Nothing, parent.TreeView.Nodes, parent.Parent.Nodes)
-            BaseNode.Remove()
-            outer.Insert(parent.Index + 1, BaseNode)
+            MoveTo(If(parent.Parent Is Nothing, parent.TreeView.Nodes, parent.Parent.Nodes), parent.Index + 1)
         End Sub
+
     End Class
 
     Public Class ListView
