@@ -1,7 +1,8 @@
 ' The start: opens the project in the folder it is given (default: the current folder) and performs
 ' a user's actions read from standard input, one a line, printing what the user would see.
 '   open F | close F                 open or close a form
-'   set F.C value                    set a control's value (its change events run)
+'   set F.C value | set T.Sort col   set a control's value (its change events run); sort or filter (T.Filter) a grid
+
 '   click F.C                        press a button (a drop-down box opens its drop-down)
 '   event F.C Name [text] | event F Name   raise another bound event of a control or form (a tree's: of its selected node, text = the edited node text)
 '   node F.Tree name                 select a tree node by name
@@ -9,7 +10,7 @@
 '   edit T row col value             type a cell's value (ChangeEdit, then the change)
 '   answer text                      the answer to the next dialog (a button, a text, a path)
 '   key Control | key None           hold a modifier key for the next actions, or let it go
-'   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
+'   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form (or grid)
 '   add T col=value|col=value        add a row made for the run, to a data table or a table no handler fills (today, today-3: dates from today)
 '   host name address                point a host name at this machine (e.g. 127.0.0.1:9)
 '   menu B | opener cmd              press a ribbon menu button; open files and links with cmd
@@ -52,7 +53,10 @@ Public Module Start
         Select Case words(0)
             Case "open" : Forms(words(1)).Open()
             Case "close" : Forms(words(1)).Close()
-            Case "set" : Control(words(1)).Value = Join(words.Skip(2).ToArray())
+            Case "set" ' a control's value, or a grid's Sort or Filter (as its header and filter do)
+                Dim names = words(1).Split({"."c}, 2)
+                If Forms.Contains(names(0)) Then Control(words(1)).Value = Join(words.Skip(2).ToArray()) Else CallByName(Tables(names(0)), names(1), CallType.Let, Join(words.Skip(2).ToArray()))
+
             Case "click" : Control(words(1)).PerformClick()
             Case "event"
                 If Not words(1).Contains(".") Then
@@ -86,7 +90,8 @@ Public Module Start
                 table.Raise("MouseEnterCell", New RowColEventArgs(table, table.Rows(CInt(words(2))), table.Cols(words(3))))
                 Console.WriteLine(table.ToolTip)
             Case "snap"
-                Dim form = Forms(words(1)).BaseForm
+                Dim form As Windows.Forms.Control = If(Forms.Contains(words(1)), Forms(words(1)).BaseForm, Tables(words(1)).Grid)
+
                 Using picture As New Drawing.Bitmap(form.ClientSize.Width, form.ClientSize.Height), graphics = Drawing.Graphics.FromImage(picture)
                     Paint(form, graphics)
                     picture.Save(words(2))
@@ -106,10 +111,13 @@ Public Module Start
                 Console.WriteLine(If(grid.ContextMenuShown, "[context menu shown]", "[no context menu]"))
             Case "call"
                 Dim args = words.Skip(2).SelectMany(Function(w) w.Split(" "c)).Select(AddressOf Argument).ToArray()
-                If Functions.Contains(words(1)) Then
-                    Console.WriteLine(If(Functions.Execute(words(1), args), "(nothing)"))
+                If Functions.Contains(words(1)) Then ' a whole number is handed on as one
+                    Dim number As Integer
+                    Console.WriteLine(If(Functions.Execute(words(1), args.Select(Function(a) If(TypeOf a Is String AndAlso Integer.TryParse(a, number), number, a)).ToArray()), "(nothing)"))
                 Else
-                    Dim method = Project.PartModule("003_part").GetMethods().First(Function(m) m.Name = words(1) AndAlso m.GetParameters().Count(Function(p) Not p.IsOptional) <= args.Length AndAlso m.GetParameters().Length >= args.Length)
+                    Dim method = Project.PartModule("003_part").GetMethods().FirstOrDefault(Function(m) m.Name = words(1) AndAlso m.GetParameters().Count(Function(p) Not p.IsOptional) <= args.Length AndAlso m.GetParameters().Length >= args.Length)
+                    If method Is Nothing Then Throw New ArgumentException("No global function or public procedure " & words(1) & " that takes " & args.Length & " arguments")
+
                     Dim values = method.GetParameters().Select(Function(p, i) If(i < args.Length, CTypeDynamic(args(i), If(p.ParameterType.IsByRef, p.ParameterType.GetElementType(), p.ParameterType)), p.DefaultValue)).ToArray()
 
                     Console.WriteLine(If(method.Invoke(Nothing, values), "(nothing)"))

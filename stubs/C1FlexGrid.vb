@@ -148,6 +148,7 @@ Namespace C1.Win.C1FlexGrid
                 If Owner Is Nothing Then Return _cols
                 Dim shown = Owner.Cols.Where(Function(c) Not c.Name.StartsWith("_")).ToList()
                 _cols.Count = shown.Count + 1
+                _cols(0).Width = 0 ' the stand-in draws no row header
                 For i = 1 To shown.Count
                     _cols(i).Width = shown(i - 1).Width
                     _cols(i).Visible = shown(i - 1).Visible
@@ -184,8 +185,14 @@ Namespace C1.Win.C1FlexGrid
             MyBase.OnPaint(e)
             ' An error in a DrawCell handler (such as a button image that is missing) leaves the rest
             ' blank, as in the host; thrown out of a paint message it would break the open forms.
+            ' A grid of its own (such as the floating total row) draws the cells set on it.
+            For Each cell In If(Owner Is Nothing, _cells, New Dictionary(Of Point, Object))
+                Dim x = Cols.Take(cell.Key.X).Where(Function(c) c.Visible).Sum(Function(c) If(c.Width < 0, Cols.DefaultSize, c.Width))
+                e.Graphics.DrawString(CStr(cell.Value), Font, Brushes.Black, x, Rows.Take(cell.Key.Y).Sum(Function(r) Math.Max(r.Height, 0)))
+            Next
             Try
                 Owner?.Paint(e.Graphics)
+
             Catch ex As Exception
                 Console.Error.WriteLine("DrawCell: " & ex.Message)
             End Try
