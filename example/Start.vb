@@ -2,7 +2,6 @@
 ' a user's actions read from standard input, one a line, printing what the user would see.
 '   open F | close F                 open or close a form
 '   set F.C value | set T.Sort col   set a control's value (its change events run); sort or filter (T.Filter) a grid
-
 '   click F.C                        press a button (a drop-down box opens its drop-down)
 '   event F.C Name [text] | event F Name   raise another bound event of a control or form (a tree's: of its selected node, text = the edited node text)
 '   node F.Tree name                 select a tree node by name
@@ -19,13 +18,11 @@
 '   rclick T                         right-click a grid and print whether its context menu shows
 '   call Name arg arg ...            run a global function or a public procedure of the global code by name and print
 '                                    what it returns (an argument F.C is a control, T.P a table's property, e.g. T.Grid)
-
 Public Module Start
     <STAThread>
     Sub Main(args As String())
         Console.OutputEncoding = New Text.UTF8Encoding(False)
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("zh-CN") ' the users' culture
-
         Project.Open(If(args.Length > 0, args(0), "."))
         Dialogs.Watch()
         Dim line = Console.ReadLine()
@@ -56,7 +53,6 @@ Public Module Start
             Case "set" ' a control's value, or a grid's Sort or Filter (as its header and filter do)
                 Dim names = words(1).Split({"."c}, 2)
                 If Forms.Contains(names(0)) Then Control(words(1)).Value = Join(words.Skip(2).ToArray()) Else CallByName(Tables(names(0)), names(1), CallType.Let, Join(words.Skip(2).ToArray()))
-
             Case "click" : Control(words(1)).PerformClick()
             Case "event"
                 If Not words(1).Contains(".") Then
@@ -67,7 +63,6 @@ Public Module Start
                     Dim tree As WinForm.TreeView = Control(words(1))
                     tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), tree.SelectedNode.Text)))
                     If words.Length > 3 Then tree.SelectedNode.Text = words(3)
-
                 Else
                     Control(words(1)).Raise(words(2))
                 End If
@@ -91,7 +86,6 @@ Public Module Start
                 Console.WriteLine(table.ToolTip)
             Case "snap"
                 Dim form As Windows.Forms.Control = If(Forms.Contains(words(1)), Forms(words(1)).BaseForm, Tables(words(1)).Grid)
-
                 Using picture As New Drawing.Bitmap(form.ClientSize.Width, form.ClientSize.Height), graphics = Drawing.Graphics.FromImage(picture)
                     Paint(form, graphics)
                     picture.Save(words(2))
@@ -117,12 +111,9 @@ Public Module Start
                 Else
                     Dim method = Project.PartModule("003_part").GetMethods().FirstOrDefault(Function(m) m.Name = words(1) AndAlso m.GetParameters().Count(Function(p) Not p.IsOptional) <= args.Length AndAlso m.GetParameters().Length >= args.Length)
                     If method Is Nothing Then Throw New ArgumentException("No global function or public procedure " & words(1) & " that takes " & args.Length & " arguments")
-
                     Dim values = method.GetParameters().Select(Function(p, i) If(i < args.Length, CTypeDynamic(args(i), If(p.ParameterType.IsByRef, p.ParameterType.GetElementType(), p.ParameterType)), p.DefaultValue)).ToArray()
-
                     Console.WriteLine(If(method.Invoke(Nothing, values), "(nothing)"))
                 End If
-
             Case Else : Console.WriteLine("unknown action " & words(0))
         End Select
     End Sub
@@ -160,8 +151,7 @@ Public Module Start
         Return text
     End Function
 
-    Private Function FindNode(
-nodes As WinForm.TreeNodeCollection, name As String) As WinForm.TreeNode
+    Private Function FindNode(nodes As WinForm.TreeNodeCollection, name As String) As WinForm.TreeNode
         For Each node In nodes
             If node.Name = name OrElse node.Text = name Then Return node
             Dim found = FindNode(node.Nodes, name)
@@ -175,7 +165,6 @@ nodes As WinForm.TreeNodeCollection, name As String) As WinForm.TreeNode
         Dim shown = table.Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
         Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) c.Name)))
         For Each row In If(table.GrandTotal, table.Rows.Concat({table.GrandTotalRow}), table.Rows)
-
             Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) If(row(c.Name), "").ToString())))
         Next
     End Sub

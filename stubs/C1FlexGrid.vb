@@ -183,16 +183,15 @@ Namespace C1.Win.C1FlexGrid
 
         Protected Overrides Sub OnPaint(e As SWF.PaintEventArgs)
             MyBase.OnPaint(e)
-            ' An error in a DrawCell handler (such as a button image that is missing) leaves the rest
-            ' blank, as in the host; thrown out of a paint message it would break the open forms.
             ' A grid of its own (such as the floating total row) draws the cells set on it.
-            For Each cell In If(Owner Is Nothing, _cells, New Dictionary(Of Point, Object))
+            For Each cell In _cells.Where(Function(c) Owner Is Nothing)
                 Dim x = Cols.Take(cell.Key.X).Where(Function(c) c.Visible).Sum(Function(c) If(c.Width < 0, Cols.DefaultSize, c.Width))
                 e.Graphics.DrawString(CStr(cell.Value), Font, Brushes.Black, x, Rows.Take(cell.Key.Y).Sum(Function(r) Math.Max(r.Height, 0)))
             Next
+            ' An error in a DrawCell handler (such as a button image that is missing) leaves the rest
+            ' blank, as in the host; thrown out of a paint message it would break the open forms.
             Try
                 Owner?.Paint(e.Graphics)
-
             Catch ex As Exception
                 Console.Error.WriteLine("DrawCell: " & ex.Message)
             End Try
@@ -205,7 +204,6 @@ Namespace C1.Win.C1FlexGrid
             MyBase.OnMouseUp(e)
             If e.Button = SWF.MouseButtons.Right AndAlso Owner IsNot Nothing Then ContextMenuShown = Owner.ShowContextMenu()
         End Sub
-
     End Class
 
 End Namespace

@@ -2,7 +2,6 @@
 ' provider here, a data source is the DataSet XML file named in its connection string, with
 ' the extension .xml. Every stored table keys its rows on _Identify. Also the host's message and
 ' input dialogs (Dialogs), and chs2py, the pinyin converter GetPY calls.
-
 Namespace Foxtable
 
     Public NotInheritable Class DataStore

@@ -1,7 +1,6 @@
 ' Stand-ins for the host program's helpers (namespace Foxtable): Process hands on to
 ' System.Diagnostics, ZipFile to System.IO.Compression, SQLCommand to the project's data
 ' sources; PrintDoc, a renderer, writes what it was given to the file it is asked for.
-
 Imports System.IO.Compression
 
 Namespace Foxtable
@@ -67,7 +66,6 @@ Namespace Foxtable
             Dim path = File.Replace("\"c, "/"c)
             Dim info As New Diagnostics.ProcessStartInfo(path) With {.UseShellExecute = True, .Verb = Verb}
             If Opener <> "" Then info = New Diagnostics.ProcessStartInfo(Opener, """" & path & """") With {.UseShellExecute = False}
-
             Diagnostics.Process.Start(info)
         End Sub
     End Class

@@ -36,7 +36,6 @@ Namespace Foxtable.WinForm
             Set(value As String)
                 _rowSource = value.Split("|"c)
                 Box.FormattingEnabled = True
-
                 AddHandler Box.Format, Sub(sender, e) e.Value = DirectCast(e.ListItem, DataRow)(_rowSource(2))
                 AddHandler Box.VisibleChanged, Sub() If Box.Visible Then LoadRows()
             End Set

@@ -42,7 +42,6 @@ Namespace Foxtable
             Me.Name = name
             Grid.Name = name
             Grid.Owner = Me
-
             If table IsNot Nothing Then Bind(table)
         End Sub
 
@@ -89,7 +88,6 @@ Namespace Foxtable
 
         Private Sub RefreshRows()
             _rows = _view.Cast(Of Data.DataRowView).Where(Function(v) Not _removed.Contains(v.Row)).Select(Function(v, i) New Row(Me, _dataTable.Wrap(v.Row), i)).ToList()
-
             If Position >= _rows.Count Then Position = _rows.Count - 1
             Grid.Invalidate()
         End Sub
@@ -114,7 +112,6 @@ Namespace Foxtable
                 For Each col In shown
                     Dim e As New DrawCellEventArgs(Me, row, col, graphics, New Drawing.Rectangle(x, y, col.Width, drawn.Height), If(row(col.Name), "").ToString())
                     If row IsNot total Then Raise("DrawCell", e)
-
                     If Not e.Drawn Then graphics.DrawString(e.Text, Grid.Font, Drawing.Brushes.Black, New Drawing.RectangleF(x + 2, y + 4, col.Width - 4, drawn.Height - 4))
                     graphics.DrawRectangle(Drawing.Pens.LightGray, x, y, col.Width, drawn.Height)
                     x += col.Width
@@ -137,7 +134,6 @@ Namespace Foxtable
             End Get
         End Property
 
-
         Public Property Filter As String
             Get
                 Return _view.RowFilter
@@ -146,7 +142,6 @@ Namespace Foxtable
                 _view.RowFilter = value
                 RefreshRows()
                 Raise("AfterFilter", New FilterEventArgs(Me))
-
             End Set
         End Property
 
@@ -158,7 +153,6 @@ Namespace Foxtable
                 _view.Sort = value
                 RefreshRows()
                 Raise("AfterSort", New SortEventArgs(Me))
-
             End Set
         End Property
 
@@ -290,7 +284,6 @@ Namespace Foxtable
                 Grid.Font = value
             End Set
         End Property
-
         Public Property AllowClickSort As Boolean = True
         Public Property AllowResizeColumn As Boolean = True
         Public Property ListMode As Boolean
@@ -359,7 +352,6 @@ Namespace Foxtable
             If base.RowState = Data.DataRowState.Added Then base.Delete() Else Table.Hide(base)
         End Sub
 
-
         Public Sub Delete()
             DataRow.Delete()
         End Sub
@@ -383,7 +375,6 @@ Namespace Foxtable
                 Dim col As Col = Nothing
                 If Not Contains(name) Then Throw New ArgumentException("No column named " & name & " in " & _table.Name)
                 If Not _cols.TryGetValue(name, col) Then
-
                     col = New Col(_table, name)
                     _cols(name) = col
                 End If

@@ -257,7 +257,6 @@ Namespace Foxtable.WinForm
         Public Property ComboList As String
             Get
                 Return String.Join("|", Box.Items.Cast(Of Object).Select(AddressOf Box.GetItemText))
-
             End Get
             Set(value As String)
                 Box.Items.Clear()
@@ -294,7 +293,6 @@ Namespace Foxtable.WinForm
                 Dim text = If(value Is Nothing, "", value.ToString())
                 Dim index = Box.Items.Cast(Of Object).Select(AddressOf Box.GetItemText).ToList().IndexOf(text)
                 If index >= 0 Then Box.SelectedIndex = index Else Me.Text = text
-
             End Set
         End Property
     End Class
@@ -438,7 +436,6 @@ Namespace Foxtable.WinForm
         End Property
         ''' <summary>Every page, shown or hidden, by index or name.</summary>
         Public ReadOnly Property TabPages As New NamedList(Of TabPage)
-
         Public Property SelectedIndex As Integer
             Get
                 Return Tabs.SelectedIndex
@@ -463,7 +460,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
         ''' <summary>The shown pages' titles, "first|second|..."; setting them makes the pages.</summary>
-
         Public Property Pages As String
             Get
                 Return String.Join("|", Tabs.TabPages.Cast(Of SWF.TabPage).Select(Function(p) p.Text))
@@ -502,7 +498,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
     End Class
-
 
     Public Class WebBrowser
         Inherits Control

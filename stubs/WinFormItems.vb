@@ -16,7 +16,6 @@ Namespace Foxtable.WinForm
             AddHandler Tree.AfterCheck, Sub(s, e) Raise("NodeCheckChanged", New TreeViewEventArgs(Form, Me, TreeNode.Of(e.Node)))
             AddHandler Tree.NodeMouseDoubleClick, Sub(s, e) Raise("NodeMouseDoubleClick", New TreeViewEventArgs(Form, Me, TreeNode.Of(e.Node)))
             AddHandler Tree.AfterLabelEdit, Sub(s, e) Raise("AfterLabelEdit", New TreeNodeEditEventArgs(Form, Me, TreeNode.Of(e.Node), If(e.Label, e.Node.Text))) ' an unchanged edit keeps the text
-
         End Sub
         Public Property LabelEdit As Boolean
             Get
@@ -210,7 +209,6 @@ Namespace Foxtable.WinForm
             If parent Is Nothing Then Return
             MoveTo(If(parent.Parent Is Nothing, parent.TreeView.Nodes, parent.Parent.Nodes), parent.Index + 1)
         End Sub
-
     End Class
 
     Public Class ListView

@@ -80,7 +80,6 @@ Public Class NavigationTests
             Forms(pair.Split(" "c)(1)).Close()
             Act("click " & pair.Split(" "c)(0))
             Assert.True(Forms(pair.Split(" "c)(1)).Opened, pair)
-
         Next
         Forms("在线帮助").Close()
         Act("click 主界面.快速入门", "menu 在线帮助")
@@ -315,13 +314,11 @@ Public Class NavigationTests
         Dim table = Tables("合计表"), grid = table.Grid
         Assert.Null(Functions.Execute("Au4XI9aSDCCXe3tZ0", grid, Nothing))
         grid.SetBounds(0, 0, 300, 60)
-
         table.GrandTotal = True
         table.Cols("金额").GrandTotal = True
         Functions.Execute("Au4XI9aSDCCXe3tZ0", grid, Nothing)
         Dim total As C1.Win.C1FlexGrid.C1FlexGrid = grid.Controls("Myhuizong")
         Assert.Equal({"合计", "30.5", "34"}, {total(1, 1), total(1, 2).ToString(), total.Top.ToString()})
-
         ' The kinds of generated ID that no caller asks for.
         Dim ids = {"用户ID", "房间费用ID", "合同ID", "租户ID", "收费记录ID", "抄表记录ID", "收费流水号"}.Select(Function(k) Functions.Execute("GenerateID", k, 7))
         Assert.Matches("^user-\w{3}-\w{3}-\d{8}-0007 fee-(\w{3}-){3}\d{10} rent-(\w{3}-){3}\d{10} cust-(\w{3}-){3}\d{10} bill-(\w{3}-){3}\d{10} meter-(\w{3}-){3}\d{14} $", String.Join(" ", ids))
