@@ -10,11 +10,13 @@ Namespace Foxtable
     Public NotInheritable Class FormLoader
         Private Const DefaultPart As String = "001_part"
 
-        Public Shared Function Load(file As String) As WinForm.Form
+        ''' <summary>Builds the form of the definition file, into the given form where one is given.</summary>
+        Public Shared Function Load(file As String, Optional into As WinForm.Form = Nothing) As WinForm.Form
             Dim definition As New Xml.XmlDocument()
             definition.Load(file)
             Dim root = definition.DocumentElement
-            Dim form As New WinForm.Form() With {.Name = root.GetAttribute("Name")}
+            Dim form = If(into, New WinForm.Form())
+            form.Name = root.GetAttribute("Name")
             form.BaseForm.SetBounds(0, 0, 680, 560)
             SetProperties(form, root)
             BindEvents(form.Handlers, root)

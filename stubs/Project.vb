@@ -42,7 +42,7 @@ Namespace Foxtable
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
-            Return Items.Values.ToList().GetEnumerator() ' a form reopened while the forms are walked takes its old one's place
+            Return Items.Values.GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator

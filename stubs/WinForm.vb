@@ -582,16 +582,15 @@ Namespace Foxtable.WinForm
         ''' <summary>Opens the form, at the given place where one is given (Integer.MaxValue: none).</summary>
         Public Sub Open(Optional left As Integer = -1, Optional top As Integer = -1)
             If _closed Then
-                ' A closed form is built anew from its definition, as the host does; the old one's tables raise nothing more.
+                ' A closed form is built anew from its definition, as the host does; its old tables raise nothing more.
+                _closed = False
                 For Each table In OO_00oOO.Tables.Where(Function(t) t.Form Is Me)
                     table.Handlers.Clear()
                 Next
-                Dim fresh = FormLoader.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Forms", Name & ".xml"))
-                fresh.DropDownBox = DropDownBox
-                OO_00oOO.Forms.Add(fresh)
-                BaseForm.Dispose()
-                fresh.Open(left, top)
-                Return
+                Handlers.Clear()
+                Controls.Clear()
+                Strips.Clear()
+                FormLoader.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Forms", Name & ".xml"), Me)
             End If
             Raise("BeforeOpen")
             If left <> -1 AndAlso left <> Integer.MaxValue Then BaseForm.Left = left
@@ -659,6 +658,12 @@ Namespace Foxtable.WinForm
         Public Function Contains(name As String) As Boolean
             Return _items.ContainsKey(name)
         End Function
+
+        ''' <summary>Takes every control off the form.</summary>
+        Public Sub Clear()
+            _items.Clear()
+            _form.BaseForm.Controls.Clear()
+        End Sub
 
         Public Sub Add(control As Control)
             control.Form = _form

@@ -77,9 +77,10 @@ Public Class NavigationTests
     Public Sub ButtonsAndMenuButtonsOpenTheirForms()
         For Each pair In {"主界面.注册提示 用户注册", "账户管理.免费注册 用户注册", "主界面.天气 天气预报详情", "主界面.账户管理 账户管理",
                           "主界面.界面个性化 界面个性化", "主界面.系统初始化 初始化系统", "用户注册.读卡 身份证读卡", "初始化系统.帮助 在线帮助"}
-            Forms(pair.Split(" "c)(1)).Close()
+            Dim form = Forms(pair.Split(" "c)(1))
+            form.Close()
             Act("click " & pair.Split(" "c)(0))
-            Assert.True(Forms(pair.Split(" "c)(1)).Opened, pair)
+            Assert.True(form.Opened, pair)
         Next
         Forms("在线帮助").Close()
         Act("click 主界面.快速入门", "menu 在线帮助")
