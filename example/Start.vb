@@ -52,7 +52,7 @@ Public Module Start
             Case "close" : Forms(words(1)).Close()
             Case "set" ' a control's value, or a grid's Sort or Filter (as its header and filter do)
                 Dim names = words(1).Split({"."c}, 2)
-                If Forms.Contains(names(0)) Then Control(words(1)).Value = Join(words.Skip(2).ToArray()) Else CallByName(Tables(names(0)), names(1), CallType.Let, Join(words.Skip(2).ToArray()))
+                If Forms.Contains(names(0)) OrElse Not Tables.Contains(names(0)) Then Control(words(1)).Value = Join(words.Skip(2).ToArray()) Else CallByName(Tables(names(0)), names(1), CallType.Let, Join(words.Skip(2).ToArray()))
             Case "click" : Control(words(1)).PerformClick()
             Case "event"
                 If Not words(1).Contains(".") Then
@@ -61,7 +61,7 @@ Public Module Start
                     ' A tree's event is about its selected node; the text after the event name is an edited node's new
                     ' text, which the node takes after the event (an edit without one keeps the text).
                     Dim tree As WinForm.TreeView = Control(words(1))
-                    tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), tree.SelectedNode.Text)))
+                    tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), tree.SelectedNode?.Text)))
                     If words.Length > 3 Then tree.SelectedNode.Text = words(3)
                 Else
                     Control(words(1)).Raise(words(2))
