@@ -1,7 +1,7 @@
 ' The start: opens the project in the folder it is given (default: the current folder) and performs
 ' a user's actions read from standard input, one a line, printing what the user would see.
 '   open F | close F                 open or close a form
-'   set F.C value                    set a control's value (its change events run)
+'   set F.C value | set T.Sort col   set a control's value (its change events run); sort or filter (T.Filter) a grid
 '   click F.C                        press a button (a drop-down box opens its drop-down)
 '   event F.C Name [text] | event F Name   raise another bound event of a control or form (a tree's: of its selected node, text = the edited node text)
 '   node F.Tree name                 select a tree node by name
@@ -9,16 +9,20 @@
 '   edit T row col value             type a cell's value (ChangeEdit, then the change)
 '   answer text                      the answer to the next dialog (a button, a text, a path)
 '   key Control | key None           hold a modifier key for the next actions, or let it go
-'   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form
+'   show T | get F.C | snap F file   print a table's rows or a control's value; save a picture of a form (or grid)
 '   add T col=value|col=value        add a row made for the run, to a data table or a table no handler fills (today, today-3: dates from today)
 '   host name address                point a host name at this machine (e.g. 127.0.0.1:9)
 '   menu B | opener cmd              press a ribbon menu button; open files and links with cmd
 '   get F.C Property                 print another property of a control (e.g. Error)
 '   hover T row col                  point at a table cell (MouseEnterCell) and print its tooltip
+'   rclick T                         right-click a grid and print whether its context menu shows
+'   call Name arg arg ...            run a global function or a public procedure of the global code by name and print
+'                                    what it returns (an argument F.C is a control, T.P a table's property, e.g. T.Grid)
 Public Module Start
     <STAThread>
     Sub Main(args As String())
         Console.OutputEncoding = New Text.UTF8Encoding(False)
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("zh-CN") ' the users' culture
         Project.Open(If(args.Length > 0, args(0), "."))
         Dialogs.Watch()
         Dim line = Console.ReadLine()
@@ -46,15 +50,19 @@ Public Module Start
         Select Case words(0)
             Case "open" : Forms(words(1)).Open()
             Case "close" : Forms(words(1)).Close()
-            Case "set" : Control(words(1)).Value = Join(words.Skip(2).ToArray())
+            Case "set" ' a control's value, or a grid's Sort or Filter (as its header and filter do)
+                Dim names = words(1).Split({"."c}, 2)
+                If Forms.Contains(names(0)) OrElse Not Tables.Contains(names(0)) Then Control(words(1)).Value = Join(words.Skip(2).ToArray()) Else CallByName(Tables(names(0)), names(1), CallType.Let, Join(words.Skip(2).ToArray()))
             Case "click" : Control(words(1)).PerformClick()
             Case "event"
                 If Not words(1).Contains(".") Then
                     Forms(words(1)).Raise(words(2))
                 ElseIf TypeOf Control(words(1)) Is WinForm.TreeView Then
-                    ' A tree's event is about its selected node; the text after the event name is an edited node's new text.
+                    ' A tree's event is about its selected node; the text after the event name is an edited node's new
+                    ' text, which the node takes after the event (an edit without one keeps the text).
                     Dim tree As WinForm.TreeView = Control(words(1))
-                    tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), Nothing)))
+                    tree.Raise(words(2), New TreeNodeEditEventArgs(tree.Form, tree, tree.SelectedNode, If(words.Length > 3, words(3), tree.SelectedNode?.Text)))
+                    If words.Length > 3 Then tree.SelectedNode.Text = words(3)
                 Else
                     Control(words(1)).Raise(words(2))
                 End If
@@ -77,7 +85,7 @@ Public Module Start
                 table.Raise("MouseEnterCell", New RowColEventArgs(table, table.Rows(CInt(words(2))), table.Cols(words(3))))
                 Console.WriteLine(table.ToolTip)
             Case "snap"
-                Dim form = Forms(words(1)).BaseForm
+                Dim form As Windows.Forms.Control = If(Forms.Contains(words(1)), Forms(words(1)).BaseForm, Tables(words(1)).Grid)
                 Using picture As New Drawing.Bitmap(form.ClientSize.Width, form.ClientSize.Height), graphics = Drawing.Graphics.FromImage(picture)
                     Paint(form, graphics)
                     picture.Save(words(2))
@@ -91,6 +99,21 @@ Public Module Start
                     row(pair(0)) = If(days.Success, CObj(Date.Today.AddDays(Val(days.Groups(1).Value))), pair(1))
                 Next
             Case "host" : NetworkInfo.HostMap(words(1)) = words(2)
+            Case "rclick"
+                Dim grid = Tables(words(1)).Grid
+                grid.GetType().GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Right, 1, 10, 10, 0)})
+                Console.WriteLine(If(grid.ContextMenuShown, "[context menu shown]", "[no context menu]"))
+            Case "call"
+                Dim args = words.Skip(2).SelectMany(Function(w) w.Split(" "c)).Select(AddressOf Argument).ToArray()
+                If Functions.Contains(words(1)) Then ' a whole number is handed on as one
+                    Dim number As Integer
+                    Console.WriteLine(If(Functions.Execute(words(1), args.Select(Function(a) If(TypeOf a Is String AndAlso Integer.TryParse(a, number), number, a)).ToArray()), "(nothing)"))
+                Else
+                    Dim method = Project.PartModule("003_part").GetMethods().FirstOrDefault(Function(m) m.Name = words(1) AndAlso m.GetParameters().Count(Function(p) Not p.IsOptional) <= args.Length AndAlso m.GetParameters().Length >= args.Length)
+                    If method Is Nothing Then Throw New ArgumentException("No global function or public procedure " & words(1) & " that takes " & args.Length & " arguments")
+                    Dim values = method.GetParameters().Select(Function(p, i) If(i < args.Length, CTypeDynamic(args(i), If(p.ParameterType.IsByRef, p.ParameterType.GetElementType(), p.ParameterType)), p.DefaultValue)).ToArray()
+                    Console.WriteLine(If(method.Invoke(Nothing, values), "(nothing)"))
+                End If
             Case Else : Console.WriteLine("unknown action " & words(0))
         End Select
     End Sub
@@ -120,6 +143,14 @@ Public Module Start
         Return Forms(names(0)).Controls(names(1))
     End Function
 
+    ''' <summary>An argument of call: "F.C" is a form's control, "T.P" a property of a table (e.g. T.Grid), else the text.</summary>
+    Private Function Argument(text As String) As Object
+        Dim names = text.Split({"."c}, 2)
+        If names.Length = 2 AndAlso Forms.Contains(names(0)) Then Return Control(text)
+        If names.Length = 2 AndAlso Tables.Contains(names(0)) Then Return CallByName(Tables(names(0)), names(1), CallType.Get)
+        Return text
+    End Function
+
     Private Function FindNode(nodes As WinForm.TreeNodeCollection, name As String) As WinForm.TreeNode
         For Each node In nodes
             If node.Name = name OrElse node.Text = name Then Return node
@@ -133,7 +164,7 @@ Public Module Start
     Private Sub Show(table As Table)
         Dim shown = table.Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
         Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) c.Name)))
-        For Each row In table.Rows
+        For Each row In If(table.GrandTotal, table.Rows.Concat({table.GrandTotalRow}), table.Rows)
             Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) If(row(c.Name), "").ToString())))
         Next
     End Sub

@@ -312,17 +312,12 @@ Public Class NavigationTests
         DataTables("合计表").AddNew()("金额") = 20.5
         Dim table = Tables("合计表"), grid = table.Grid
         Assert.Null(Functions.Execute("Au4XI9aSDCCXe3tZ0", grid, Nothing))
-        grid.SetBounds(0, 0, 300, 100)
-        grid.Name = "合计表"
-        grid.Cols.Count = 3
-        grid.Rows.Count = 4
-        grid.Rows(3).Height = 24
-        grid.Rows(3).Top = 80
+        grid.SetBounds(0, 0, 300, 60)
         table.GrandTotal = True
         table.Cols("金额").GrandTotal = True
         Functions.Execute("Au4XI9aSDCCXe3tZ0", grid, Nothing)
         Dim total As C1.Win.C1FlexGrid.C1FlexGrid = grid.Controls("Myhuizong")
-        Assert.Equal({"合计", "30.5", "74"}, {total(1, 1), total(1, 2).ToString(), total.Top.ToString()})
+        Assert.Equal({"合计", "30.5", "34"}, {total(1, 1), total(1, 2).ToString(), total.Top.ToString()})
         ' The kinds of generated ID that no caller asks for.
         Dim ids = {"用户ID", "房间费用ID", "合同ID", "租户ID", "收费记录ID", "抄表记录ID", "收费流水号"}.Select(Function(k) Functions.Execute("GenerateID", k, 7))
         Assert.Matches("^user-\w{3}-\w{3}-\d{8}-0007 fee-(\w{3}-){3}\d{10} rent-(\w{3}-){3}\d{10} cust-(\w{3}-){3}\d{10} bill-(\w{3}-){3}\d{10} meter-(\w{3}-){3}\d{14} $", String.Join(" ", ids))
