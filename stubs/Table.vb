@@ -67,8 +67,14 @@ Namespace Foxtable
             End Set
         End Property
 
+        ''' <summary>The grid's own columns beside the data's (e.g. a button column), "|" between names; any data source gets them.</summary>
+        Public Property ButtonCols As String = ""
+
         Private Sub Bind(table As DataTable)
             _dataTable = table
+            For Each col In ButtonCols.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
+                If Not table.BaseTable.Columns.Contains(col) Then table.BaseTable.Columns.Add(col)
+            Next
             _view = New Data.DataView(table.BaseTable)
             AddHandler table.BaseTable.RowChanged, Sub() RefreshRows()
             AddHandler table.BaseTable.RowDeleted, Sub() RefreshRows()
@@ -198,7 +204,7 @@ Namespace Foxtable
         Public Sub SetColVisibleWidth(spec As String)
             Dim parts = spec.Split("|"c)
             For Each col In Cols
-                col.Visible = False
+                col.Visible = ButtonCols.Split("|"c).Contains(col.Name)
             Next
             For i As Integer = 0 To parts.Length - 2 Step 2
                 If Cols.Contains(parts(i)) Then

@@ -106,6 +106,8 @@ Function PrintTable(ByVal Args() As Object)
   For Each R As Foxtable.Row In T.Rows
     Doc.Lines.Add(String.Join(vbTab, Cols.Select(Function(c) CStr(R(c.Name)))))
   Next
+  '合计行：第一列写合计，GrandTotal列为各行之和
+  If T.GrandTotal Then Doc.Lines.Add(String.Join(vbTab, Cols.Select(Function(c, i) If(i = 0, "合计", If(c.GrandTotal, CStr(T.Rows.Sum(Function(R) Val(CStr(R(c.Name))))), "")))))
   Functions.Execute("AXIMN4Gy2cOlf5yVY", Doc, "基础预览")
 End Function
 
