@@ -209,7 +209,7 @@ Public Class ReportTests
                       "实收" & vbTab & "租金" & vbTab & "500" & vbTab & "500" & vbTab & "500" & vbTab & "500",
                       "实收 小计" & vbTab & vbTab & "500" & vbTab & "500" & vbTab & "500" & vbTab & "500"}, page.Take(4))
         Assert.Equal(vbTab & vbTab & "700" & vbTab & "700" & vbTab & "700" & vbTab & "700", page.Last())
-        Assert.Equal({"财务报表_Table1", "费用名称" & vbTab & "收入合计" & vbTab & "支出合计" & vbTab & "利润合计", "租金" & vbTab & "500" & vbTab & "0" & vbTab & "500"},
+        Assert.Equal({"财务报表_Table1", "费用名称" & vbTab & "收入合计" & vbTab & "支出合计" & vbTab & "利润合计", "租金" & vbTab & "500" & vbTab & "0" & vbTab & "500", "合计" & vbTab & "500" & vbTab & "0" & vbTab & "500"},
                      Printed("open 财务报表", "set 财务报表.菜单 刷新", "set 财务报表.菜单 打印"))
         page = Printed("click 财务报表.打印", "open 月账单", "click 月账单.打印")
         Assert.Equal({"财务报表_Table1", "月账单_Table1"}, page.Where(Function(l) l.EndsWith("_Table1")))
