@@ -36,12 +36,6 @@ Namespace Foxtable
                     left += 160
                 End If
             Next
-            For Each element As Xml.XmlElement In root.SelectNodes("Strip")
-                form.Strips(element.GetAttribute("Name")) = New SWF.ContextMenuStrip()
-                For Each item In element.GetAttribute("Items").Split("|"c)
-                    form.Strips(element.GetAttribute("Name")).Items.Add(item).Name = item
-                Next
-            Next
             Dim tableTop = 310
             For Each element As Xml.XmlElement In root.SelectNodes("Table")
                 Dim source = element.GetAttribute("DataTable")
