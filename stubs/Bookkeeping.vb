@@ -36,10 +36,15 @@ Namespace Foxtable.WinForm
     Public Class ItemStrip
         Inherits Control
         Public Sub New()
-            MyBase.New(New SWF.MenuStrip())
+            Me.New(New SWF.MenuStrip())
         End Sub
 
-        Private ReadOnly Property Strip As SWF.MenuStrip
+        Protected Sub New(base As SWF.Control)
+            MyBase.New(base)
+        End Sub
+
+        ''' <summary>The strip that holds the items: the control itself here.</summary>
+        Protected Overridable ReadOnly Property Strip As SWF.ToolStrip
             Get
                 Return DirectCast(BaseControl, SWF.MenuStrip)
             End Get

@@ -54,10 +54,10 @@ End Namespace
 
 Namespace Foxtable.WinForm
 
-    ''' <summary>A form's menu strip that a button opens (Form.Strips, ShowContextStrip), with items
-    ''' "name|name|..."; choosing an item, or setting Value to its name, raises Click with StripItemEventArgs.</summary>
+    ''' <summary>A form's menu strip that a button opens (Form.Strips, ShowContextStrip); its items and
+    ''' Value are an ItemStrip's, and choosing an item also raises Click with StripItemEventArgs.</summary>
     Public Class ContextStrip
-        Inherits Control
+        Inherits ItemStrip
         Private ReadOnly _strip As New System.Windows.Forms.ContextMenuStrip()
         Public Sub New()
             MyBase.New(New System.Windows.Forms.Panel() With {.Visible = False})
@@ -65,21 +65,10 @@ Namespace Foxtable.WinForm
             AddHandler _strip.ItemClicked, Sub(s, e) Raise("Click", New StripItemEventArgs(Form, Me, e.ClickedItem))
         End Sub
 
-        Public WriteOnly Property Items As String
-            Set(value As String)
-                For Each item In value.Split("|"c)
-                    _strip.Items.Add(item).Name = item
-                Next
-            End Set
-        End Property
-
-        Public Overrides Property Value As Object
+        Protected Overrides ReadOnly Property Strip As System.Windows.Forms.ToolStrip
             Get
-                Return Nothing
+                Return _strip
             End Get
-            Set(value As Object)
-                Raise("Click", New StripItemEventArgs(Form, Me, _strip.Items(CStr(value))))
-            End Set
         End Property
     End Class
 
