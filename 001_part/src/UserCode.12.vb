@@ -239,7 +239,7 @@ Partial Public Module UserCode
     Public Sub zd_btn_查询_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim T As Foxtable.DataTable = DataTables(e.Form.Name & "_zd_Table")
         T.DataRows.Clear()
-        For Each Bill As Foxtable.DataRow In DataTables("tb_Bill").Select(RangeFilter(e.Form, "zd_", "AddDate", "roomID"), "AddDate")
+        For Each Bill As Foxtable.DataRow In DataTables("tb_Bill").Select(RangeFilter(e.Form, "zd_Date_开始", "zd_Date_结束", "AddDate", "roomID"), "AddDate")
             Dim R As Foxtable.DataRow = T.AddNew()
             For Each Name As String In {"Serial", "CostName", "CostType", "Subtotal", "AddDate"}
                 R(Name) = Bill(Name)
@@ -253,7 +253,7 @@ Partial Public Module UserCode
     Public Sub ht_btn_查询_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim T As Foxtable.DataTable = DataTables(e.Form.Name & "_ht_Table2")
         T.DataRows.Clear()
-        For Each Rent As Foxtable.DataRow In DataTables("tb_RentManage").Select(RangeFilter(e.Form, "ht_", "StartDate", "RoomID"), "StartDate")
+        For Each Rent As Foxtable.DataRow In DataTables("tb_RentManage").Select(RangeFilter(e.Form, "ht_Date_开始", "ht_Date_结束", "StartDate", "RoomID"), "StartDate")
             Dim R As Foxtable.DataRow = LeaseRow(T, Rent)
             Dim Cust As Foxtable.DataRow = DataTables("tb_CustInfo").Find("ID='" & Rent("CustID") & "'")
             If Cust IsNot Nothing Then R("CustName") = Cust("CustName")
@@ -269,7 +269,7 @@ Partial Public Module UserCode
     Public Sub kh_btn_查询_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim T As Foxtable.DataTable = DataTables(e.Form.Name & "_kh_Table")
         T.DataRows.Clear()
-        For Each Rent As Foxtable.DataRow In DataTables("tb_RentManage").Select(RangeFilter(e.Form, "kh_", "StartDate", "RoomID"), "StartDate")
+        For Each Rent As Foxtable.DataRow In DataTables("tb_RentManage").Select(RangeFilter(e.Form, "kh_Date_开始", "kh_Date_结束", "StartDate", "RoomID"), "StartDate")
             Dim Cust As Foxtable.DataRow = DataTables("tb_CustInfo").Find("ID='" & Rent("CustID") & "'")
             If Cust Is Nothing Then Continue For
             Dim R As Foxtable.DataRow = LeaseRow(T, Rent)
@@ -358,11 +358,11 @@ Partial Public Module UserCode
         Next
     End Sub
 
-    '日期列在Pre开头的开始、结束日期之间(含结束日)，且房间在树中所选房间内
-    Private Function RangeFilter(ByVal Form As Foxtable.WinForm.Form, ByVal Pre As String, ByVal DateCol As String, ByVal RoomCol As String) As String
+    '日期列在开始、结束日期控件的日期之间(含结束日)，且房间在树中所选房间内
+    Private Function RangeFilter(ByVal Form As Foxtable.WinForm.Form, ByVal StartName As String, ByVal EndName As String, ByVal DateCol As String, ByVal RoomCol As String) As String
         Dim Rooms As String = TreeRooms(Form, RoomCol)
-        Return DateCol & " >= #" & Format(Form.Controls(Pre & "Date_开始").Value, "yyyy-MM-dd") & "# and " & DateCol & " < #" & _
-            Format(Form.Controls(Pre & "Date_结束").Value.AddDays(1), "yyyy-MM-dd") & "#" & If(Rooms = "", "", " and " & Rooms)
+        Return DateCol & " >= #" & Format(Form.Controls(StartName).Value, "yyyy-MM-dd") & "# and " & DateCol & " < #" & _
+            Format(Form.Controls(EndName).Value.AddDays(1), "yyyy-MM-dd") & "#" & If(Rooms = "", "", " and " & Rooms)
     End Function
 
     '合同表、客户表的一行：合同、房间和所在的区域-楼宇、楼层-房屋
@@ -569,24 +569,10 @@ Partial Public Module UserCode
         End Select
     End Sub
 
-    '开始日期到结束日期间(Col为日期列)、树中所选房间的筛选条件；树没有选中或勾选时为全部房间
+    '开始日期到结束日期间(Col为日期列)、树中所选房间的筛选条件；树没有选中时为全部房间
     Private Function 报表期间(ByVal e As Foxtable.FormEventArgs, ByVal Col As String) As String
-        Dim D1 As Date = e.Form.Controls("开始日期").Value
-        Dim D2 As Date = e.Form.Controls("结束日期").Value
-        Dim Tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
-        Dim IDs As New List(Of String)
-        报表房间(Tree.Nodes, Tree, False, IDs)
-        Return Col & " >= #" & D1.Date & "# and " & Col & " < #" & D2.Date.AddDays(1) & "#" & If(IDs.Count = 0, "", " and RoomID In (" & String.Join(",", IDs) & ")")
+        Return RangeFilter(e.Form, "开始日期", "结束日期", Col, "RoomID")
     End Function
-
-    '有复选框时取勾选的节点，否则取选中节点及其下级节点；房间节点的名称是房间ID
-    Private Sub 报表房间(ByVal Nodes As Foxtable.WinForm.TreeNodeCollection, ByVal Tree As Foxtable.WinForm.TreeView, ByVal Under As Boolean, ByVal IDs As List(Of String))
-        For Each Node As Foxtable.WinForm.TreeNode In Nodes
-            Dim Take As Boolean = If(Tree.CheckBoxes, Node.Checked, Under OrElse Node Is Tree.SelectedNode)
-            If Take Then IDs.Add("'" & Node.Name & "'")
-            报表房间(Node.Nodes, Tree, Take, IDs)
-        Next
-    End Sub
 
     '按ID查名称，找不到时为空
     Private Function 报表名称(ByVal Table As String, ByVal ID As String, ByVal Col As String) As String
