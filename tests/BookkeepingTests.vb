@@ -35,6 +35,8 @@ Public Class BookkeepingTests
         Assert.Equal(#3/31/2026#, Tables("记账管理_ChTable").Rows(2)("EndDate"))
         Dim header = Tables("记账管理_Table_账单").Rows(0)
         Assert.Equal({"字号", Date.Today, "王五"}, {header("字号-"), header("记账日期"), header("经手人")})
+        Assert.Equal("", Printed("click 记账管理.抄表"))
+        Assert.Equal(1, DataTables("tb_Bill").Select("").Count)
         Act("edit 记账管理_Table_账单 0 字号 收", "edit 记账管理_Table_账单 0 支付方式 现金", "cell 记账管理_ChTable 1 select", "cell 记账管理_ChTable 2 select")
         Dim receipt = Printed("click 记账管理.抄表")
         Dim serial As String = Vars("Serial")
@@ -62,11 +64,22 @@ Public Class BookkeepingTests
         Dim line = Tables("记账管理_ChTable").Rows(2)
         Assert.Equal("30.5,36.6,True", String.Join(",", {line("shuliang"), line("xiaoji"), line("select")}))
         Assert.Equal("已记账", saved("状态"))
-        Act("cell 记账管理_Table_抄表 0 记账")
-        Assert.Equal(30.5, line("shuliang"))
+        Act("cell 记账管理_Table_抄表 0 记账", "click 记账管理.刷新")
+        line = Tables("记账管理_ChTable").Rows(2)
+        Assert.Equal("30.5,36.6", line("shuliang") & "," & line("xiaoji"))
         Act("open 抄表")
         Assert.Equal("120,150.5,0", Column("抄表_Table_抄表", "本次读数"))
         Assert.Equal(150.5, Tables("抄表_Table_抄表").Rows(2)("上次读数"))
+        Act("cell 记账管理_ChTable 2 select", "click 记账管理.记账", "click 记账管理.刷新")
+        Assert.Equal(0.0, Tables("记账管理_ChTable").Rows(2)("shuliang"))
+    End Sub
+
+    <Fact>
+    Public Sub TheChargePlanOpenedFromTheMainWindowListsTheNextStartOfEachFeeAndOpensBookkeeping()
+        Act("open 主界面", "click 主界面.收费计划")
+        Assert.Equal("2026-01-01:3,2026-01-01:1,2026-02-01:1", String.Join(",", Tables("收费计划_Table1").Rows.Select(Function(r) Format(r("起始日期"), "yyyy-MM-dd") & ":" & r("收费周期"))))
+        Act("cell 收费计划_Table1 0 操作")
+        Assert.True(Forms("记账管理").Opened)
     End Sub
 
     <Fact>

@@ -27,7 +27,7 @@ Public Class BuildingTests
         Assert.Equal("东区", Names("tb_HousGroup", "Level='区'"))
         Assert.Equal("A栋", Names("tb_HousGroup", "Level='楼'"))
         Assert.Equal(3, DataTables("tb_HousGroup").Select("Level='层'").Count)
-        Assert.Equal("101,102,201,202,301,302", Names("tb_RoomInfo", ""))
+        Assert.Equal("101,102,201,202,301,302", Names("tb_RoomInfo", "RentalStatus='未租'"))
         Assert.False(Forms("集中式楼房").Opened)
         Assert.Equal(1, Forms("房屋设置").Controls("TreeView2").Nodes.Count)
     End Sub
@@ -87,7 +87,8 @@ Public Class BuildingTests
         AddBuilding("东区", "A栋", "1")
         Act("open 房屋设置")
         Assert.Equal({"请在楼盘字典中添加楼房和楼层"}, Act("click 房屋设置.增加"))
-        Assert.True(Forms("分散式楼房").Opened)
+        Act("set 分散式楼房.楼房名称 花园小区", "click 分散式楼房.保存")
+        Assert.Equal("0", DataTables("tb_HousGroup").Find("GroupName='花园小区'")("ParentID"))
         Assert.Equal({"请选择要添加房屋的楼层"}, Act("node 房屋设置.TreeView1 A栋", "click 房屋设置.增加"))
         Dim floor = DataTables("tb_HousGroup").Find("Level='层'")("ID")
         Act("node 房屋设置.TreeView1 第1层", "click 房屋设置.增加", "edit 房屋设置_Table1 2 RoomName 103", "click 房屋设置.保存")
@@ -133,6 +134,10 @@ Public Class BuildingTests
         Assert.Equal("B栋:第1层,第2层", node.Text & ":" & String.Join(",", node.Nodes.Select(Function(n) n.Text)))
         Act("node 基础设置.TreeView2 第2层", "click 基础设置.修改")
         Assert.Equal("修改楼层", Forms("分散式楼房").Text)
+        Act("click 分散式楼房.关闭", "click 基础设置.新建楼房", "set 分散式楼房.楼房名称 C栋", "click 分散式楼房.保存", "node 基础设置.TreeView2 C栋", "click 基础设置.新建楼层")
+        Assert.Equal("新建楼层", Forms("分散式楼房").Text)
+        Act("set 分散式楼房.楼房名称 一层", "click 分散式楼房.保存")
+        Assert.Equal({"请选择要添加楼层的楼房", "请选择要添加楼层的楼房"}, Act("node 基础设置.TreeView2 一层", "click 基础设置.新建楼层", "node 基础设置.TreeView2 东区", "click 基础设置.新建楼层"))
     End Sub
 
     <Fact>

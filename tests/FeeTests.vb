@@ -132,7 +132,7 @@ Public Class FeeTests
         Assert.Equal(0, DataTables("tb_MeterRead").DataRows.Count)
         Assert.Equal({"请选择要删除的数据行!"}, Act("click 记账管理.删除读数"))
         Act("click 记账管理.抄表")
-        Assert.True(Vars("dy"))
+        Assert.False(Vars("dy"))
     End Sub
 
     <Fact>

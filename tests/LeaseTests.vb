@@ -94,6 +94,8 @@ Public Class LeaseTests
         Assert.Equal("B1,B1,B2", Column("tb_Bill", "Serial"))
         Act("answer Yes", "click 账单详情.作废-")
         Assert.Equal("作废,作废,正常", Column("tb_Bill", "State"))
+        Assert.Empty(Act("close 账单详情", "cell 账单管理_Table_已收账单 0 详情"))
+        Assert.True(Forms("账单详情").Controls("作废-").Checked)
         Act("answer Yes", "click 账单详情.删除")
         Assert.Equal("B2", Column("tb_Bill", "Serial"))
     End Sub
@@ -252,11 +254,15 @@ Public Class LeaseTests
 
     <Fact>
     Public Sub ALeaseEnteredLetsItsRoomAndShowsOnTheContractAndCustomerPages()
-        Act("add tb_RoomInfo ID=r1|RoomName=101|RentalStatus=未租", "add tb_RoomInfo ID=r2|RoomName=102|RentalStatus=未租", "open 出租管理",
+        Act("add tb_RoomInfo ID=r1|RoomName=101", "add tb_RoomInfo ID=r2|RoomName=102", "open 账单管理", "click 账单管理.空置管理")
+        Assert.Equal("101,102", Shown("账单管理_Table_空置", "RoomName"))
+        Act("open 出租管理",
             "cell 出租管理_Table1 1 RoomName", "open 入住登记", "set 入住登记.租客姓名 张三", "set 入住登记.联系电话 13812345678",
             "set 入住登记.租金 1000", "set 入住登记.应收押金 2000", "click 入住登记.1", "click 入住登记.btnSave")
         Assert.Equal("未租,已租", Column("tb_RoomInfo", "RentalStatus"))
         Assert.Equal(",13812345678", Column("tb_RoomInfo", "Tell"))
+        Act("set 账单管理.custype 业主管理")
+        Assert.Equal("101", Shown("账单管理_Table_空置", "RoomName"))
         Assert.Equal("r2|在租|1000|2000", String.Join("|", {"RoomID", "RentStatus", "zujin", "yajin"}.Select(Function(c) Column("tb_RentManage", c))))
         Act("set 出租管理.TabControl1 2")
         Assert.Equal("张三|102|新签", String.Join("|", {"CustName", "RoomName", "RentStatus"}.Select(Function(c) Shown("出租管理_ht_Table2", c))))

@@ -221,16 +221,16 @@ Public Class ReportTests
         Building()
         Bill("租金", "收", 1500, Today, room:="r101", manager:="王五", serial:="S1")
         Bill("押金", "收", 1000, Today, room:="r101", manager:="王五", serial:="S1")
-        Bill("水费", "收", 80, Today.AddDays(-30), room:="r103", manager:="赵六", serial:="S2")
+        Bill("水费", "收", 80, Today.AddDays(-30), room:="r103", manager:="O'Neil", serial:="S2")
         Bill("维修费", "付", -30, Today, paid:=False, room:="r103", manager:="王五", serial:="S3")
         Bill("租金", "收", 900, Today, state:="作废", room:="r101", manager:="王五", serial:="S4")
-        Bill("租金", "收", 700, Today.AddDays(-31), room:="r103", manager:="赵六", serial:="S5")
+        Bill("租金", "收", 700, Today.AddDays(-31), room:="r103", manager:="O'Neil", serial:="S5")
         Act("open 报表中心", "set 报表中心.TopicBar1 流水明细报表")
         Assert.Equal({"S2,103,水费,80", "S1,101,租金,1500", "S1,101,押金,1000", "S3,103,维修费,-30", ",,,2550"}, Cells("账单明细报表_Table1", "Serial", "RoomName", "CostName", "Subtotal"))
         Act("node 账单明细报表.TreeView1 r103")
         Assert.Equal({"S2,水费,80", "S3,维修费,-30", ",,50"}, Cells("账单明细报表_Table1", "Serial", "CostName", "Subtotal"))
         Act("set 报表中心.TopicBar1 经手人统计报表")
-        Assert.Equal({"王五,2,2500,-30", "赵六,1,80,0", ",3,2580,-30"}, Cells("经手人统计报表_Table1", "Manager", "账单数", "收入", "支出"))
+        Assert.Equal({"O'Neil,1,80,0", "王五,2,2500,-30", ",3,2580,-30"}, Cells("经手人统计报表_Table1", "Manager", "账单数", "收入", "支出"))
     End Sub
 
     <Fact>
@@ -318,5 +318,7 @@ Public Class ReportTests
         Assert.Equal({"首页_Tab_收支统计", "时间", "出租", "退租"}, {chart.DataSource, chart.SeriesList(0).X.DataField, chart.SeriesList(0).Y.DataField, chart.SeriesList(1).Y.DataField})
         Act("set 首页.年 True")
         Assert.Equal({y - 2 & "年,1,0", y - 1 & "年,0,1", y & "年,1,1"}, Cells("首页_Tab_收支统计", "时间", "出租", "退租"))
+        Act("click 首页.tj_sx")
+        Assert.Equal("类型", Tables("首页_Tab_收支统计").Cols(0).Name)
     End Sub
 End Class

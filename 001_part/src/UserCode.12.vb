@@ -38,8 +38,14 @@ Partial Public Module UserCode
     '抄表表格与tb_MeterRead共有的列
     Private ReadOnly 读数列 As String() = {"ID", "本次读数", "上次读数", "用量", "抄表日期", "开始", "结束", "状态"}
 
-    '刷新：房间的收费标准生成收费明细，临时项目保留；表头填标题、今天和经手人
-    '开始日期为该费用最后账单的截止日期后一天(同TJ_qianfei)，没有账单时为合同开始日期
+    '费用的下期开始日期：该费用最后账单的截止日期后一天(同TJ_qianfei)，没有账单时为合同开始日期
+    Private Function 下期开始(ByVal Room As Foxtable.DataRow, ByVal Cost As Foxtable.DataRow) As Date
+        Dim Rent As Foxtable.DataRow = DataTables("tb_RentManage").Find("RoomID='" & Room("ID") & "' and RentStatus='在租'")
+        Dim Bill As Foxtable.DataRow = DataTables("tb_Bill").Find("[roomID] = '" & Room("ID") & "' and [CostName] = '" & Cost("CostName") & "' and rentID = '" & If(Rent Is Nothing, "", Rent("ID")) & "' and State = '正常'", "Enddate DESC")
+        Return If(Bill IsNot Nothing, CDate(Bill("Enddate")).AddDays(1), If(Rent IsNot Nothing, Rent("StartDate"), Date.Today))
+    End Function
+
+    '刷新：房间的收费标准生成收费明细，开始日期为下期开始日期，用量为本期已记账读数的用量；临时项目保留；表头填标题、今天和经手人
     Public Sub 记账管理刷新_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim H As Foxtable.Row = Tables(e.Form.Name & "_Table_账单").Rows(0)
         For Each Name As String In {"字号", "记账日期", "支付方式", "账单号", "经手人"}
@@ -51,10 +57,7 @@ Partial Public Module UserCode
         T.DataTable.DeleteFor("ItemID<>costID") '临时项目的costID就是费用项目ID
         Dim Room As Foxtable.DataRow = 记账房间()
         If Room Is Nothing Then Exit Sub
-        Dim Rent As Foxtable.DataRow = DataTables("tb_RentManage").Find("RoomID='" & Room("ID") & "' and RentStatus='在租'")
-        Dim RentID As String = If(Rent Is Nothing, "", Rent("ID"))
         For Each Cost As Foxtable.DataRow In DataTables("tb_RoomCost").Select("RoomID='" & Room("ID") & "' and CostSelect=1", "CostSort")
-            Dim Bill As Foxtable.DataRow = DataTables("tb_Bill").Find("[roomID] = '" & Room("ID") & "' and [CostName] = '" & Cost("CostName") & "' and rentID = '" & RentID & "' and State = '正常'", "Enddate DESC")
             Dim L As Foxtable.Row = T.AddNew()
             L("ItemID") = Cost("ItemID")
             L("costID") = Cost("ID")
@@ -63,22 +66,26 @@ Partial Public Module UserCode
             L("CostUnit") = Cost("CostUnit")
             L("Precision") = Cost("Precision")
             L("Price") = Cost("CostPrice")
-            L("shuliang") = If(Cost("CostType") = "面积计费", Room("RoomArea"), If(Cost("CostType") = "用量计费", 0, 1))
+            L("StartDate") = 下期开始(Room, Cost)
+            Dim 用量 As Object = DataTables("tb_MeterRead").Compute("Sum(用量)", "RoomID='" & Room("ID") & "' and ItemID='" & Cost("ItemID") & "' and 状态='已记账' and 开始=#" & Format(L("StartDate"), "yyyy-MM-dd") & "#")
+            L("shuliang") = If(Cost("CostType") = "面积计费", Room("RoomArea"), If(Cost("CostType") = "用量计费", If(用量, 0), 1))
             L("xiaoji") = Round2(L("Price") * L("shuliang"), Cost("Precision"))
-            L("StartDate") = If(Bill IsNot Nothing, CDate(Bill("Enddate")).AddDays(1), If(Rent IsNot Nothing, Rent("StartDate"), Date.Today))
             L("EndDate") = CDate(L("StartDate")).AddMonths(Cost("CostCycle")).AddDays(-1)
         Next
     End Sub
 
-    '记账：选中的收费行写入tb_Bill，同一个账单号；dy为真时打印收据
+    '记账：选中的收费行写入tb_Bill，同一个账单号；dy为真时打印收据，没有选中的行时不记账也不打印
     Public Sub 记账_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim H As Foxtable.Row = Tables(e.Form.Name & "_Table_账单").Rows(0)
         Dim Room As Foxtable.DataRow = 记账房间()
-        If Room Is Nothing Then Exit Sub
+        Dim Lines As List(Of Foxtable.DataRow) = DataTables(e.Form.Name & "_ChTable").Select("select=True")
+        Dim dy As Boolean = Vars("dy") = True
+        Vars("dy") = False
+        If Room Is Nothing OrElse Lines.Count = 0 Then Exit Sub
         Dim Rent As Foxtable.DataRow = DataTables("tb_RentManage").Find("RoomID='" & Room("ID") & "' and RentStatus='在租'")
         Dim Floor As Foxtable.DataRow = DataTables("tb_HousGroup").Find("ID='" & Room("GroupID") & "'")
         Vars("Serial") = Functions.Execute("GenerateID", "收费记录ID")
-        For Each L As Foxtable.DataRow In DataTables(e.Form.Name & "_ChTable").Select("select=True")
+        For Each L As Foxtable.DataRow In Lines
             Dim B As Foxtable.DataRow = DataTables("tb_Bill").AddNew()
             B("Serial") = Vars("Serial")
             For Each Name As String In {"CostName", "CostType", "Price", "CostUnit"}
@@ -98,10 +105,7 @@ Partial Public Module UserCode
             B("IsOK") = False
         Next
         DataTables("tb_Bill").Save()
-        If Vars("dy") = True Then
-            Vars("dy") = False
-            e.Form.Controls("打印操作").PerformClick()
-        End If
+        If dy Then e.Form.Controls("打印操作").PerformClick()
     End Sub
 
     '抄表刷新：房间当前计量项目的读数，另加一行新读数，上次读数为最后的本次读数
@@ -126,7 +130,7 @@ Partial Public Module UserCode
         N("状态") = "未记账"
     End Sub
 
-    '抄表表格：保存把读数写入tb_MeterRead；记账先把用量和金额写入当前收费行，读数标为已记账
+    '抄表表格：保存把读数写入tb_MeterRead；记账先把用量和金额写入当前收费行，读数标为已记账，开始、结束为收费行的期间
     Public Sub Table_抄表_Click(ByVal e As Foxtable.CellClickEventArgs)
         If (e.Col.Name <> "记账" AndAlso e.Col.Name <> "保存") OrElse e.Row("状态") <> "未记账" Then Exit Sub
         Dim Line As Foxtable.Row = Tables("记账管理_ChTable").Current
@@ -135,6 +139,8 @@ Partial Public Module UserCode
             Line("xiaoji") = Round2(e.Row("用量") * Line("Price"), Line("Precision"))
             Line("select") = True
             e.Row("状态") = "已记账"
+            e.Row("开始") = Line("StartDate")
+            e.Row("结束") = Line("EndDate")
         End If
         Dim M As Foxtable.DataRow = DataTables("tb_MeterRead").Find("ID='" & e.Row("ID") & "'")
         If M Is Nothing Then M = DataTables("tb_MeterRead").AddNew()
@@ -163,6 +169,31 @@ Partial Public Module UserCode
         Vars("stol") = "Subtotal"
         DataTables("账单管理_Table_已收账单").Load()
         e.Form.Controls("汇总模式").PerformClick()
+    End Sub
+
+    '空置管理：在用的未租房间，每间一行，所在的区域-楼宇和楼层-房屋
+    Public Sub 空置管理_Click(ByVal e As Foxtable.ControlEventArgs)
+        Dim T As Foxtable.DataTable = DataTables(e.Form.Name & "_Table_空置")
+        T.DataRows.Clear()
+        For Each Room As Foxtable.DataRow In DataTables("tb_RoomInfo").Select("IsUseing=1 and RentalStatus='未租'", "RoomName")
+            Dim Place() As String = RoomPlace(Room("ID"))
+            Dim R As Foxtable.DataRow = T.AddNew()
+            R("GroupName") = Place(0)
+            R("RoomName") = Place(1)
+        Next
+    End Sub
+
+    '收费计划：出租管理当前房间的每项收费标准一行，下期开始日期和收费周期，开始早的在前
+    Public Sub 收费计划_AfterLoad(ByVal e As Foxtable.FormEventArgs)
+        Dim T As Foxtable.Table = Tables(e.Form.Name & "_Table1")
+        Dim Room As Foxtable.DataRow = 记账房间()
+        If Room Is Nothing Then Exit Sub
+        For Each Cost As Foxtable.DataRow In DataTables("tb_RoomCost").Select("RoomID='" & Room("ID") & "' and CostSelect=1", "CostSort")
+            Dim R As Foxtable.Row = T.AddNew()
+            R("起始日期") = 下期开始(Room, Cost)
+            R("收费周期") = Cost("CostCycle")
+        Next
+        T.Sort = "起始日期"
     End Sub
     '#End Region 记账管理
 
@@ -431,7 +462,7 @@ Partial Public Module UserCode
                 Filter = Filter & " and " & 报表期间(e, "AddDate")
                 For Each Name As String In Bills.GetValues("Manager", Filter)
                     Dim R As Foxtable.Row = T.AddNew()
-                    Dim Mine As String = Filter & " and Manager='" & Name & "'"
+                    Dim Mine As String = Filter & " and Manager='" & Name.Replace("'", "''") & "'"
                     R("Manager") = Name
                     R("账单数") = Bills.GetValues("Serial", Mine).Count
                     R("收入") = Bills.Compute("Sum(Subtotal)", Mine & " and BookType='收'")
@@ -544,7 +575,7 @@ Partial Public Module UserCode
                 B.AddDef("退租", GetType(Integer))
                 T.DataSource = B.BuildDataSource()
                 Dim Leases As Foxtable.DataTable = DataTables("tb_RentManage")
-                Dim ByYear As Boolean = Vars("tjTime") = "年"
+                Dim ByYear As Boolean = e.Form.Controls("年").Checked
                 Dim D As New Date(Date.Today.Year, 1, 1)
                 If ByYear AndAlso Leases.Compute("Count(StartDate)") > 0 Then D = New Date(CDate(Leases.Compute("Min(StartDate)")).Year, 1, 1)
                 Do While D.Year <= Date.Today.Year
@@ -613,7 +644,10 @@ Partial Public Module UserCode
     Public Sub 新建楼层_Click(ByVal e As Foxtable.ControlEventArgs)
         If Functions.Execute("Yanshi") Then Exit Sub
         Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView2")
-        If tree.SelectedNode Is Nothing OrElse tree.SelectedNode.Level <> 1 Then
+        Dim node As Foxtable.WinForm.TreeNode = tree.SelectedNode
+        '楼房：不是区域的顶层节点，或区域下的节点
+        Dim 是区域 As Func(Of String, Boolean) = Function(ID) DataTables("tb_HousGroup").Find("ID='" & ID & "' and Level='区'") IsNot Nothing
+        If node Is Nothing OrElse If(node.Level = 0, 是区域(node.Name), node.Level > 1 OrElse Not 是区域(node.ParentNode.Name)) Then
             MessageBox.Show("请选择要添加楼层的楼房")
             Return
         End If

@@ -337,7 +337,8 @@ Partial Module UserCode
     End Sub
 
     Sub AspFRf7HWwll4YIhU(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Vars.Var("ms") = "字典管理"
+        OO_00oOO.Vars.Var("JLCs") = "字典管理"
+        OO_00oOO.Vars.Var("build") = "0"
         With OO_00oOO.Forms("分散式楼房")
             .Open()
 

@@ -347,7 +347,6 @@ Partial Module UserCode
                     btn1.PerformClick()
                 End If
             Else
-                Vars("tjTime") = e.Sender.Text
                 Dim btn2 As Foxtable.WinForm.Button = e.Form.Controls("tj_租赁情况统计")
                 btn2.PerformClick()
             End If
