@@ -214,12 +214,13 @@ Namespace Foxtable.WinForm
     Public Class ListView
         Inherits Control
         Public ReadOnly Property Groups As New ListViewGroupCollection()
-        Public ReadOnly Property Rows As New ListViewRowCollection()
+        Public ReadOnly Property Rows As ListViewRowCollection
         Public ReadOnly Property Images As New ListViewImages()
         Public Property View As SWF.View = SWF.View.LargeIcon
         Public Property Position As Integer = -1
         Public Sub New()
             MyBase.New(New SWF.ListView())
+            Rows = New ListViewRowCollection(BaseControl)
         End Sub
         Public ReadOnly Property Current As ListViewRow
             Get
@@ -242,9 +243,18 @@ Namespace Foxtable.WinForm
         End Function
     End Class
 
+    ''' <summary>A row, shown as an item of the list.</summary>
     Public Class ListViewRow
+        Friend ReadOnly Item As New SWF.ListViewItem()
         Public Property Name As String
         Public Property Text As String
+            Get
+                Return Item.Text
+            End Get
+            Set(value As String)
+                Item.Text = value
+            End Set
+        End Property
         Public Property ImageKey As String
         Public Property Group As String
         Public Property Tag As Object
@@ -252,11 +262,20 @@ Namespace Foxtable.WinForm
 
     Public Class ListViewRowCollection
         Inherits List(Of ListViewRow)
+        Private ReadOnly _list As SWF.ListView
+        Friend Sub New(list As SWF.ListView)
+            _list = list
+        End Sub
         Public Overloads Function Add() As ListViewRow
             Dim row As New ListViewRow()
             MyBase.Add(row)
+            _list.Items.Add(row.Item)
             Return row
         End Function
+        Public Overloads Sub Clear()
+            MyBase.Clear()
+            _list.Items.Clear()
+        End Sub
     End Class
 
     Public Class ListViewImages
