@@ -5,6 +5,7 @@
 '   click F.C                        press a button (a drop-down box opens its drop-down)
 '   event F.C Name [text] | event F Name   raise another bound event of a control or form (a tree's: of its selected node, text = the edited node text)
 '   node F.Tree name                 select a tree node by name
+'   tick F.Tree name                 tick or untick a tree node's box (its check events run)
 '   cell T row col | dclick T row col   click or double-click a table cell
 '   edit T row col value             type a cell's value (ChangeEdit, then the change)
 '   answer text                      the answer to the next dialog (a button, a text, a path)
@@ -17,7 +18,8 @@
 '   hover T row col                  point at a table cell (MouseEnterCell) and print its tooltip
 '   rclick T                         right-click a grid and print whether its context menu shows
 '   call Name arg arg ...            run a global function or a public procedure of the global code by name and print
-'                                    what it returns (an argument F.C is a control, T.P a table's property, e.g. T.Grid)
+'                                    what it returns (an argument F.C is a control, T.P a table's property, e.g. T.Grid),
+'                                    a row as show prints it, then the arguments handed back ByRef
 Public Module Start
     <STAThread>
     Sub Main(args As String())
@@ -67,6 +69,9 @@ Public Module Start
                     Control(words(1)).Raise(words(2))
                 End If
             Case "node" : Control(words(1)).SelectedNode = FindNode(Control(words(1)).Nodes, Join(words.Skip(2).ToArray()))
+            Case "tick" ' tick or untick a tree node's box (NodeCheckChanged)
+                Dim node = FindNode(Control(words(1)).Nodes, Join(words.Skip(2).ToArray()))
+                node.Checked = Not node.Checked
             Case "cell", "dclick"
                 Dim table = Tables(words(1))
                 table.Position = CInt(words(2))
@@ -107,12 +112,15 @@ Public Module Start
                 Dim args = words.Skip(2).SelectMany(Function(w) w.Split(" "c)).Select(AddressOf Argument).ToArray()
                 If Functions.Contains(words(1)) Then ' a whole number is handed on as one
                     Dim number As Integer
-                    Console.WriteLine(If(Functions.Execute(words(1), args.Select(Function(a) If(TypeOf a Is String AndAlso Integer.TryParse(a, number), number, a)).ToArray()), "(nothing)"))
+                    Print(Functions.Execute(words(1), args.Select(Function(a) If(TypeOf a Is String AndAlso Integer.TryParse(a, number), number, a)).ToArray()))
                 Else
                     Dim method = Project.PartModule("003_part").GetMethods().FirstOrDefault(Function(m) m.Name = words(1) AndAlso m.GetParameters().Count(Function(p) Not p.IsOptional) <= args.Length AndAlso m.GetParameters().Length >= args.Length)
                     If method Is Nothing Then Throw New ArgumentException("No global function or public procedure " & words(1) & " that takes " & args.Length & " arguments")
                     Dim values = method.GetParameters().Select(Function(p, i) If(i < args.Length, CTypeDynamic(args(i), If(p.ParameterType.IsByRef, p.ParameterType.GetElementType(), p.ParameterType)), p.DefaultValue)).ToArray()
-                    Console.WriteLine(If(method.Invoke(Nothing, values), "(nothing)"))
+                    Print(method.Invoke(Nothing, values))
+                    For Each p In method.GetParameters().Where(Function(q) q.ParameterType.IsByRef) ' the arguments handed back
+                        Console.WriteLine(p.Name & " = " & values(p.Position).ToString())
+                    Next
                 End If
             Case Else : Console.WriteLine("unknown action " & words(0))
         End Select
@@ -160,11 +168,17 @@ Public Module Start
         Return Nothing
     End Function
 
-    ''' <summary>Prints the shown columns and rows of a table, tab-separated.</summary>
-    Private Sub Show(table As Table)
+    ''' <summary>Prints what a call returns: a row as show prints it, else the value.</summary>
+    Private Sub Print(value As Object)
+        Dim row = TryCast(value, Foxtable.DataRow)
+        If row Is Nothing Then Console.WriteLine(If(value, "(nothing)")) Else Show(New Table(row.DataTable.Name, row.DataTable), {row})
+    End Sub
+
+    ''' <summary>Prints the shown columns and rows of a table (or the rows given), tab-separated.</summary>
+    Private Sub Show(table As Table, Optional rows As IEnumerable(Of Object) = Nothing)
         Dim shown = table.Cols.Where(Function(c) c.Visible AndAlso Not c.Name.StartsWith("_")).ToList()
         Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) c.Name)))
-        For Each row In If(table.GrandTotal, table.Rows.Concat({table.GrandTotalRow}), table.Rows)
+        For Each row In If(rows, If(table.GrandTotal, table.Rows.Concat({table.GrandTotalRow}), table.Rows))
             Console.WriteLine(String.Join(vbTab, shown.Select(Function(c) If(row(c.Name), "").ToString())))
         Next
     End Sub

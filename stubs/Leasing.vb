@@ -84,7 +84,7 @@ Namespace Foxtable.WinForm
     End Class
 
     Partial Public Class TextBox
-        Private ReadOnly _errors As New SWF.ErrorProvider()
+        Private ReadOnly _errors As New SWF.ErrorProvider() With {.BlinkStyle = SWF.ErrorBlinkStyle.NeverBlink}
 
         ''' <summary>The error mark beside the box; "" for none.</summary>
         Public Property [Error] As String

@@ -535,6 +535,8 @@ Namespace Foxtable.WinForm
 
         Public Sub New()
             AddHandler BaseForm.Resize, Sub() Raise("Resize")
+            ' A shown form stays shown when it is docked in a panel (Mono hides it as its TopLevel goes False).
+            AddHandler BaseForm.ParentChanged, Sub() If _shown AndAlso BaseForm.Parent IsNot Nothing Then BaseForm.Show()
         End Sub
         Public Property TimerInterval As Integer
         Public Property TimerEnabled As Boolean
@@ -596,6 +598,7 @@ Namespace Foxtable.WinForm
             If left <> -1 AndAlso left <> Integer.MaxValue Then BaseForm.Left = left
             If top <> -1 AndAlso top <> Integer.MaxValue Then BaseForm.Top = top
             BaseForm.Show()
+            _shown = True
             Raise("AfterLoad")
         End Sub
 
@@ -607,9 +610,11 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Strips As New Dictionary(Of String, SWF.ContextMenuStrip)(StringComparer.OrdinalIgnoreCase)
 
         Private _closed As Boolean
+        Private _shown As Boolean ' opened and not closed since
 
         Public Sub Close()
             _closed = True
+            _shown = False
             Raise("BeforeClose")
             BaseForm.Hide()
             Raise("AfterClose")
