@@ -2,6 +2,7 @@
 ' its definition in Forms/<name>.xml: the form's events, each control with its properties and
 ' events, and each table with its data table and the part whose table events it raises.
 ' Controls without a place are stacked in columns; tables stack below them.
+' A button, label, check box or radio button with no Text shows its Name, as a designer gives it.
 Imports System.Reflection
 Imports SWF = System.Windows.Forms
 
@@ -25,6 +26,7 @@ Namespace Foxtable
             For Each element As Xml.XmlElement In root.SelectNodes("Control")
                 Dim control = DirectCast(Activator.CreateInstance(GetType(WinForm.Control).Assembly.GetType("Foxtable.WinForm." & element.GetAttribute("Type"), True)), WinForm.Control)
                 control.Name = element.GetAttribute("Name")
+                If TypeOf control Is WinForm.Button OrElse TypeOf control Is WinForm.Label OrElse TypeOf control Is WinForm.CheckBox OrElse TypeOf control Is WinForm.RadioButton Then control.Text = control.Name
                 control.Left = left
                 control.Top = top
                 SetProperties(control, element)
