@@ -1,7 +1,8 @@
 ' Stand-in for the host program's outer data sources (namespace Foxtable): with no Jet
 ' provider here, a data source is the DataSet XML file named in its connection string, with
 ' the extension .xml. Every stored table keys its rows on _Identify. Also the host's message and
-' input dialogs (Dialogs), and chs2py, the pinyin converter GetPY calls.
+' input dialogs (Dialogs), and chs2py, the pinyin converter GetPY calls, which reads Unihan's
+' Mandarin readings that Debian's unicode-data installs.
 Namespace Foxtable
 
     Public NotInheritable Class DataStore
@@ -116,9 +117,35 @@ Namespace Foxtable
 
 End Namespace
 
-''' <summary>Stand-in for the pinyin converter GetPY calls; it has no dictionary, so it knows no character and GetPY keeps the character.</summary>
+''' <summary>Stand-in for the pinyin converter GetPY calls: a character's first kMandarin reading in
+''' Unihan_Readings.txt.bz2 of Debian's unicode-data, in lower case with its tone mark dropped and ü kept;
+''' "" for a character with no reading, which GetPY then keeps.</summary>
 Public NotInheritable Class chs2py
+    Private Const ReadingsFile As String = "/usr/share/unicode/Unihan_Readings.txt.bz2"
+    Private Shared _readings As Dictionary(Of Char, String)
+
     Public Shared Function convert(ch As Char) As String
-        Return ""
+        If _readings Is Nothing Then _readings = ReadReadings()
+        Dim reading As String = Nothing
+        Return If(_readings.TryGetValue(ch, reading), reading, "")
+    End Function
+
+    ''' <summary>Reads every kMandarin line of the file once: "U+5F20&lt;TAB&gt;kMandarin&lt;TAB&gt;zhāng".</summary>
+    Private Shared Function ReadReadings() As Dictionary(Of Char, String)
+        Dim readings As New Dictionary(Of Char, String)
+        Using reader As New IO.StreamReader(New ICSharpCode.SharpZipLib.BZip2.BZip2InputStream(IO.File.OpenRead(ReadingsFile)))
+            Dim line = reader.ReadLine()
+            Do While line IsNot Nothing
+                Dim fields = line.Split(ControlChars.Tab)
+                Dim code As Integer
+                If fields.Length = 3 AndAlso fields(1) = "kMandarin" AndAlso Integer.TryParse(fields(0).Substring(2), Globalization.NumberStyles.HexNumber, Nothing, code) AndAlso code <= &HFFFF Then
+                    ' Decomposed, the tone mark is a combining mark of its own; the diaeresis of ü (U+0308) stays.
+                    Dim letters = fields(2).Split(" "c)(0).ToLowerInvariant().Normalize(Text.NormalizationForm.FormD).Where(Function(c) c = ChrW(&H308) OrElse Globalization.CharUnicodeInfo.GetUnicodeCategory(c) <> Globalization.UnicodeCategory.NonSpacingMark)
+                    readings(ChrW(code)) = New String(letters.ToArray()).Normalize(Text.NormalizationForm.FormC)
+                End If
+                line = reader.ReadLine()
+            Loop
+        End Using
+        Return readings
     End Function
 End Class

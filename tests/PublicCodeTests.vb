@@ -1,4 +1,4 @@
-' Jobs J1 and J2: the number, date and ID-card helpers of 003_part's global code.
+' Jobs J1 to J3: the number, date, ID-card and pinyin helpers of 003_part's global code.
 Public Class NumberWordingTests
     Inherits HostCulture
 
@@ -97,6 +97,16 @@ Public Class IdCardTests
         Assert.False(UserCode.ValidPIN("110105491231001"))
         Assert.Equal("", UserCode.ReadSex("11010519491331002X"))
         Assert.Equal(Date.MinValue, UserCode.ReadBirthDay("123"))
+    End Sub
+
+End Class
+
+Public Class PinyinTests
+    Inherits HostCulture
+
+    <Fact>
+    Public Sub ChineseCharactersAreWrittenInPinyinWithoutTones()
+        Assert.Equal("lü sanabc", UserCode.GetPY("吕三abc"))
     End Sub
 
 End Class
