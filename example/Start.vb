@@ -126,23 +126,21 @@ Public Module Start
         End Select
     End Sub
 
-    ''' <summary>Paints a control and, over it, its visible children, each at its place.</summary>
+    ''' <summary>Paints a control and, over it, its visible children, each at its place and on a picture of
+    ''' its own (Mono's ToolStrip drops the graphics' transform as it paints its items).</summary>
     Private Sub Paint(control As Windows.Forms.Control, graphics As Drawing.Graphics)
         Dim area As New Drawing.Rectangle(0, 0, control.Width, control.Height)
-        Dim state = graphics.Save()
-        graphics.SetClip(area, Drawing.Drawing2D.CombineMode.Intersect)
         For Each name In {"OnPaintBackground", "OnPaintInternal", "OnPaint"}
             Dim method = GetType(Windows.Forms.Control).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
             method?.Invoke(control, {New Windows.Forms.PaintEventArgs(graphics, area)})
         Next
         For Each child As Windows.Forms.Control In control.Controls.Cast(Of Windows.Forms.Control).Reverse()
-            If Not child.Visible Then Continue For
-            Dim inner = graphics.Save()
-            graphics.TranslateTransform(child.Left, child.Top)
-            Paint(child, graphics)
-            graphics.Restore(inner)
+            If Not child.Visible OrElse child.Width < 1 OrElse child.Height < 1 Then Continue For
+            Using picture As New Drawing.Bitmap(child.Width, child.Height), inner = Drawing.Graphics.FromImage(picture)
+                Paint(child, inner)
+                graphics.DrawImage(picture, child.Left, child.Top)
+            End Using
         Next
-        graphics.Restore(state)
     End Sub
 
     ''' <summary>A control by "form.control".</summary>

@@ -36,7 +36,7 @@ Namespace Foxtable.WinForm
     Public Class ItemStrip
         Inherits Control
         Public Sub New()
-            Me.New(New SWF.MenuStrip())
+            Me.New(New SWF.MenuStrip() With {.Dock = SWF.DockStyle.None})
         End Sub
 
         Protected Sub New(base As SWF.Control)

@@ -1,7 +1,8 @@
 ' Stand-in for the host program's form designer files (namespace Foxtable): it builds a form from
 ' its definition in Forms/<name>.xml: the form's events, each control with its properties and
 ' events, and each table with its data table and the part whose table events it raises.
-' Controls without a place are stacked in columns; tables stack below them.
+' Controls without a place are stacked in columns as wide as their widest control; tables stack
+' below the lowest control, and the form grows to hold them all.
 ' A button, label, check box or radio button with no Text shows its Name, as a designer gives it.
 Imports System.Reflection
 Imports SWF = System.Windows.Forms
@@ -23,6 +24,8 @@ Namespace Foxtable
             BindEvents(form.Handlers, root)
             Dim top = 8
             Dim left = 8
+            Dim right = 8
+            Dim bottom = 8
             For Each element As Xml.XmlElement In root.SelectNodes("Control")
                 Dim control = DirectCast(Activator.CreateInstance(GetType(WinForm.Control).Assembly.GetType("Foxtable.WinForm." & element.GetAttribute("Type"), True)), WinForm.Control)
                 control.Name = element.GetAttribute("Name")
@@ -33,12 +36,15 @@ Namespace Foxtable
                 form.Controls.Add(control)
                 BindEvents(control.Handlers, element)
                 top = Math.Max(top, control.Top + control.Height + 4)
+                right = Math.Max(right, control.Left + control.Width)
+                bottom = Math.Max(bottom, control.Top + control.Height)
                 If top > 300 Then
                     top = 8
-                    left += 160
+                    left = right + 8
                 End If
             Next
-            Dim tableTop = 310
+            form.BaseForm.ClientSize = New Drawing.Size(Math.Max(form.BaseForm.ClientSize.Width, right + 8), form.BaseForm.ClientSize.Height)
+            Dim tableTop = bottom + 8
             For Each element As Xml.XmlElement In root.SelectNodes("Table")
                 Dim source = element.GetAttribute("DataTable")
                 Dim table As New Table(element.GetAttribute("Name"), If(source = "", Nothing, OO_00oOO.DataTables(source))) With {.Form = form}
@@ -57,6 +63,7 @@ Namespace Foxtable
                 form.BaseForm.Controls.Add(table.Grid)
                 OO_00oOO.Tables.Add(table)
             Next
+            form.BaseForm.ClientSize = New Drawing.Size(form.BaseForm.ClientSize.Width, Math.Max(form.BaseForm.ClientSize.Height, tableTop + 4))
             Return form
         End Function
 
