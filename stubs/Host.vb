@@ -122,6 +122,9 @@ Namespace Foxtable
         Public Function GetDirectories(dir As String) As ObjectModel.ReadOnlyCollection(Of String)
             Return FileIO.FileSystem.GetDirectories(dir)
         End Function
+        Public Function GetFiles(dir As String) As ObjectModel.ReadOnlyCollection(Of String)
+            Return FileIO.FileSystem.GetFiles(dir)
+        End Function
         Public Function ReadAllText(file As String, Optional encoding As Text.Encoding = Nothing) As String
             Return IO.File.ReadAllText(file, If(encoding, Text.Encoding.UTF8))
         End Function

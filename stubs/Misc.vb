@@ -32,12 +32,14 @@ Namespace Foxtable
     ''' <summary>Network calls, handed on to Visual Basic's network; the host name may be pointed at this machine.</summary>
     Public Class NetworkInfo
         Private ReadOnly _network As New Microsoft.VisualBasic.Devices.Network()
-        ''' <summary>Host names that a run points elsewhere, e.g. the maker's site at 127.0.0.1:port; "*" is every host.</summary>
+        ''' <summary>Host names that a run points elsewhere, e.g. the maker's site at 127.0.0.1:port; "*" is every host.
+        ''' The site on this machine has no certificate, so an https address pointed there is asked for over http.</summary>
         Public Shared ReadOnly HostMap As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
         Public Shared Function MapAddress(address As String) As String
             For Each pair In HostMap
-                address = Text.RegularExpressions.Regex.Replace(address, "(?<=^[a-z]+://|^)" & If(pair.Key = "*", "[^/:]+(?!://)", Text.RegularExpressions.Regex.Escape(pair.Key)) & "(?=[/:]|$)", pair.Value, Text.RegularExpressions.RegexOptions.IgnoreCase)
+                Dim mapped = Text.RegularExpressions.Regex.Replace(address, "(?<=^[a-z]+://|^)" & If(pair.Key = "*", "[^/:]+(?!://)", Text.RegularExpressions.Regex.Escape(pair.Key)) & "(?=[/:]|$)", pair.Value, Text.RegularExpressions.RegexOptions.IgnoreCase)
+                If mapped <> address Then address = Text.RegularExpressions.Regex.Replace(mapped, "^https://", "http://", Text.RegularExpressions.RegexOptions.IgnoreCase)
             Next
             Return address
         End Function

@@ -189,6 +189,11 @@ Namespace Foxtable
             Return _rows.FindIndex(Function(r) matches.Contains(r.DataRow.BaseRow))
         End Function
 
+        ''' <summary>The index of the shown row that holds the data row, or -1.</summary>
+        Public Function FindRow(row As DataRow) As Integer
+            Return _rows.FindIndex(Function(r) r.DataRow Is row)
+        End Function
+
         Public Sub [Select](row As Integer, col As Integer)
             Position = row
         End Sub

@@ -382,7 +382,7 @@ Namespace Foxtable.WinForm
                 Return Bar.Value
             End Get
             Set(value As Object)
-                Bar.Value = Math.Max(Bar.Minimum, Math.Min(Bar.Maximum, CInt(value)))
+                Bar.Value = CInt(value)
             End Set
         End Property
     End Class

@@ -30,6 +30,7 @@ Public Class BuildingTests
         Assert.Equal("101,102,201,202,301,302", Names("tb_RoomInfo", "RentalStatus='未租'"))
         Assert.False(Forms("集中式楼房").Opened)
         Assert.Equal(1, Forms("房屋设置").Controls("TreeView2").Nodes.Count)
+        Assert.Equal({"添加楼房成功!"}, AddBuilding("东区", "B栋", "11"))
     End Sub
 
     <Fact>
@@ -67,7 +68,9 @@ Public Class BuildingTests
 
     <Fact>
     Public Sub TheTreeEditorAddsRenamesMovesSavesAndDeletesOnlyLeaves()
-        Dim shown = Act("open 房屋新建", "answer 东区", "click 房屋新建.AddArea", "answer 西区", "click 房屋新建.AddArea",
+        Assert.Equal({"请选择要添加楼房的区域"}, Act("open 房屋新建", "answer A栋", "click 房屋新建.AddBuilding"))
+        Assert.Equal("", Names("tb_HousGroup", "Level='楼'"))
+        Dim shown = Act("answer 东区", "click 房屋新建.AddArea", "answer 西区", "click 房屋新建.AddArea",
                         "node 房屋新建.TreeView1 东区", "answer A栋", "click 房屋新建.AddBuilding",
                         "node 房屋新建.TreeView1 A栋", "answer 1层", "click 房屋新建.AddFloor",
                         "node 房屋新建.TreeView1 1层", "answer 一层", "click 房屋新建.Rename",
@@ -138,6 +141,11 @@ Public Class BuildingTests
         Assert.Equal("新建楼层", Forms("分散式楼房").Text)
         Act("set 分散式楼房.楼房名称 一层", "click 分散式楼房.保存")
         Assert.Equal({"请选择要添加楼层的楼房", "请选择要添加楼层的楼房"}, Act("node 基础设置.TreeView2 一层", "click 基础设置.新建楼层", "node 基础设置.TreeView2 东区", "click 基础设置.新建楼层"))
+        ' a building removed while its form is open is not saved, and the form closes
+        Act("node 基础设置.TreeView2 C栋", "click 基础设置.修改")
+        DataTables("tb_HousGroup").Find("GroupName='C栋'").Delete()
+        Act("click 分散式楼房.保存")
+        Assert.False(Forms("分散式楼房").Opened)
     End Sub
 
     <Fact>

@@ -90,8 +90,6 @@ Public Class FeeTests
         Assert.True(Forms("滞纳金管理").Opened)
         Assert.Equal("True,True,True", Column("记账管理_ChTable", "select"))
         Act("close 记账管理", "open 收费计划", "add 收费计划_Table1 起始日期=2026-01-01|收费周期=3", "add 收费计划_Table1 起始日期=2026-02-01|收费周期=3", "cell 收费计划_Table1 1 操作")
-        Assert.False(Forms("记账管理").Opened)
-        Act("cell 收费计划_Table1 0 操作")
         Assert.True(Forms("记账管理").Opened)
         Dim table = Tables("收费计划_Table1")
         Using picture As New Drawing.Bitmap(10, 10), graphics = Drawing.Graphics.FromImage(picture)

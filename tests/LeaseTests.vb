@@ -229,6 +229,23 @@ Public Class LeaseTests
         Act("set 租客信息.outDay 2026-06-30")
         Assert.Equal({"合同截至日期不可以小于起始日期000!"}, Act("set 租客信息.inday 2026-07-01"))
         Assert.Equal(#6/30/2026#, Forms("租客信息").Controls("inday").Value)
+        Act("open 合同管理", "set 合同管理.inday 2026-03-01")
+        Assert.Equal({"合同截至日期不可以小于起始日期000!"}, Act("set 合同管理.outDay 2026-01-01"))
+        Assert.Equal(#3/1/2026#, Forms("合同管理").Controls("outDay").Value)
+    End Sub
+
+    <Fact>
+    Public Sub AStatusOutsideTheListedOnesIsStillDrawn()
+        Act("open 出租管理", "set 出租管理.TabControl1 1", "add 出租管理_zd_Table State=正常", "set 出租管理.TabControl1 2", "add 出租管理_ht_Table2 RentStatus=在租",
+            "open 抄表", "add 抄表_Table_抄表 状态=待定")
+        For Each cell In {"出租管理_zd_Table.State", "出租管理_ht_Table2.RentStatus", "抄表_Table_抄表.状态"}
+            Dim table = Tables(cell.Split("."c)(0)), col = table.Cols(cell.Split("."c)(1))
+            Using picture As New Drawing.Bitmap(100, 30), graphics = Drawing.Graphics.FromImage(picture)
+                Dim e As New DrawCellEventArgs(table, table.Rows.Last(), col, graphics, New Drawing.Rectangle(0, 0, 100, 30), CStr(table.Rows.Last()(col.Name)))
+                table.Raise("DrawCell", e)
+                Assert.Equal("", e.Text)
+            End Using
+        Next
     End Sub
 
     <Fact>
@@ -245,8 +262,11 @@ Public Class LeaseTests
         Act("set 入住登记.租金 1000", "add 入住登记_租金递增 递增后金额=0", "add 入住登记_租金递增 递增后金额=0", "cell 入住登记_租金递增 0 递增比例", "edit 入住登记_租金递增 0 递增比例 0.1",
             "cell 入住登记_租金递增 1 递增比例", "edit 入住登记_租金递增 1 递增比例 0.1")
         Assert.Equal("1100,1210", Shown("入住登记_租金递增", "递增后金额"))
+        ' a row that is not the current one takes its own rate and place
+        Act("edit 入住登记_租金递增 0 递增比例 0.2")
+        Assert.Equal("1200,1210", Shown("入住登记_租金递增", "递增后金额"))
         Act("click 入住登记.保存")
-        Assert.Equal("1100,1210", Column("tb_RentIncrease", "递增后金额"))
+        Assert.Equal("1200,1210", Column("tb_RentIncrease", "递增后金额"))
         Act("answer Yes", "click 入住登记.删除递增")
         Assert.Empty(Tables("入住登记_租金递增").Rows)
         Assert.Equal("", Column("tb_RentIncrease", "递增后金额"))

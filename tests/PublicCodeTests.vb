@@ -16,6 +16,7 @@ Public Class NumberWordingTests
         Assert.Equal("零元零伍分", UserCode.CUMoney("0.05"))
         Assert.Equal("壹拾贰元叁角", UserCode.CUMoney("12.30"))
         Assert.Equal("壹仟贰佰叁拾肆点伍", UserCode.CUNumber("1234.5"))
+        Assert.Equal("零点壹贰叁肆伍陆柒捌玖零壹", UserCode.CUNumber("0.12345678901"))
     End Sub
 
     <Fact>

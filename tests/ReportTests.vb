@@ -148,9 +148,12 @@ Public Class ReportTests
         Bill("租金", "收", 300, Today, paid:=False)
         Bill("租金", "收", 900, Today.AddDays(-40))
         Bill("水费", "付", -50, Today, state:="作废")
-        Act("open 待办提醒", "set 待办提醒.Rd近30天 True")
+        ' before a period is chosen, the statistics are of this month
+        Act("open 待办提醒", "click 待办提醒.tj_sx")
+        Assert.Equal(1800.0, Tables("待办提醒_Tab_收支统计").Rows.Last()("小计金额"))
+        Act("click 待办提醒.tj_sx1", "set 待办提醒.Rd近30天 True")
         Assert.Equal("近30天", Vars("tjTime"))
-        Assert.Equal({"出租,101"}, Cells("待办提醒_Tab_收支统计", "类型", "房屋名称"))
+        Assert.Equal({"出租,101", "退租,103"}, Cells("待办提醒_Tab_收支统计", "类型", "房屋名称"))
         Act("click 待办提醒.tj_sx")
         Assert.Equal({"押金/订金费用,押金,收,1000,0,1000", "押金/订金费用 小计,,,1000,0,1000", "房屋租金等费用,租金,收,500,300,800", "房屋租金等费用 小计,,,500,300,800", ",,,1500,300,1800"},
                      Cells("待办提醒_Tab_收支统计", "类型", "项目", "操作", "已进账金额", "待进账金额", "小计金额"))

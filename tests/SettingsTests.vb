@@ -86,8 +86,10 @@ Public Class SettingsTests
     <Fact>
     Public Sub BackupZipsTheDataAndRemovesOldEntries()
         Dim folder = IO.Path.Combine(_folder, "bk")
-        IO.Directory.CreateDirectory(IO.Path.Combine(folder, "bf_2020-01-01"))
-        IO.Directory.CreateDirectory(IO.Path.Combine(folder, "bf_" & Date.Today.AddDays(-29).ToString("yyyy-MM-dd")))
+        Dim kept = "BackupFile_" & Date.Today.AddDays(-29).ToString("yyyy-MM-dd") & ".zip"
+        IO.Directory.CreateDirectory(folder)
+        IO.File.WriteAllText(IO.Path.Combine(folder, "BackupFile_2020-01-01.zip"), "")
+        IO.File.WriteAllText(IO.Path.Combine(folder, kept), "")
         Dim shown = Act("open 基本设置", "answer " & folder, "click 基本设置.备份路径", "open 数据备份")
         Assert.Equal({"FolderBrowserDialog <- " & folder}, shown)
         Assert.Equal({"OpenFileDialog <- (cancelled)"}, Act("answer", "click 基本设置.打开备份"))
@@ -95,13 +97,13 @@ Public Class SettingsTests
         Using archive = IO.Compression.ZipFile.OpenRead(zip)
             Assert.Contains(archive.Entries, Function(entry) entry.FullName.Replace("\", "/") = "Data/YFData.xml")
         End Using
-        Assert.Equal({"bf_" & Date.Today.AddDays(-29).ToString("yyyy-MM-dd")}, IO.Directory.GetDirectories(folder).Select(Function(d) IO.Path.GetFileName(d)))
+        Assert.Equal({kept, IO.Path.GetFileName(zip)}, IO.Directory.GetFiles(folder).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f))
         Dim form = Forms("数据备份")
         Assert.Equal({"您从未备份数据,请及时备份!", folder, "30"}, {form.Controls("上次备份日期").Text, form.Controls("备份路径").Value, form.Controls("备份数量").Text})
         For tick = 1 To 13
             Act("event 数据备份 TimerTick")
         Next
-        Assert.Equal({"100", "数据备份完成 !"}, {CStr(form.Controls("ProgressBar1").Value), form.Controls("提示").Text})
+        Assert.Equal({"100", "数据备份完成 !", "False"}, {CStr(form.Controls("ProgressBar1").Value), form.Controls("提示").Text, CStr(form.TimerEnabled)})
         ' a second backup opens as well; the folder is copied where the user chooses
         Act("open 数据备份")
         Assert.StartsWith("上次备份时间 : ", form.Controls("上次备份日期").Text)

@@ -261,7 +261,7 @@ Public Module UserCode
         Dim pro As WinForm.ProgressBar = e.Form.Controls("ProgressBar1")
 
         pro.Minimum = 0
-        pro.Maximum = 100
+        pro.Maximum = Rowncount.Count * 10
         Dim arr As New List(Of Foxtable.Row)
         ' Floor sort order continues from the number of rows already under this building.
         Dim num2 As Integer = table.Compute("count(ID)", "ParentID='" & louRow("ID") & "'")

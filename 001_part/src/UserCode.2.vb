@@ -222,14 +222,14 @@ Partial Public Module UserCode
         ' removed.
         L = L.AddDays(-Q)
 
-        For Each bfj In FileSys.GetDirectories(ZipPath)
-            If bfj.Contains("bf_") Then                    '保存30天内的文件
+        For Each bfj In FileSys.GetFiles(ZipPath)
+            If bfj.Contains("BackupFile_") Then                    '保存30天内的文件
                 ' This keeps the text after the first underscore, and the next split keeps only
-                ' its last path segment.
+                ' its last path segment, without the .zip.
                 bfj = bfj.Split("_")(1)
-                bfj = bfj.Split("\")(bfj.Split("\").Length - 1)
+                bfj = bfj.Split("\")(bfj.Split("\").Length - 1).Replace(".zip", "")
                 If bfj <= L Then
-                    FileSys.DeleteDirectory(ZipPath & "\bf_" & bfj, FileIO.UIOption.OnlyErrorDialogs, FileIO.RecycleOption.DeletePermanently)
+                    FileSys.DeleteFile(ZipPath & "\BackupFile_" & bfj & ".zip")
                 End If
             End If
         Next
@@ -252,10 +252,11 @@ Partial Public Module UserCode
         prp.Minimum = 0
         prp.Maximum = 100
         ' Minimum and Maximum are reset on every tick, but Value carries over, so the bar advances
-        ' 8 per tick.
-        prp.Value += 8                            ' 设置进度条前进值
+        ' 8 per tick, up to Maximum, where the timer stops.
+        prp.Value = Math.Min(prp.Value + 8, prp.Maximum)                            ' 设置进度条前进值
         If prp.Value >= prp.Maximum Then      '进度条的值大于等于最大值，提示备份完成
             e.Form.Controls("提示").Text = "数据备份完成 !"
+            e.Form.TimerEnabled = False
         End If
 
     End Sub

@@ -63,15 +63,15 @@ Partial Public Module UserCode
                 ' IsHouston = 1 counts as received (实收) and 0 as receivable (应收). Each period
                 ' column applies the same cost-name filter with a different date range.
                 If lx = "实收" Then
-                    r("今天") = dtb.Compute("sum(Subtotal)", "AddDate= #" & Date.Today & "#" & " and CostName ='" & ro("CostName") & "' and IsHouston =1")
-                    r("本月") = dtb.Compute("sum(Subtotal)", bym & " and CostName ='" & ro("CostName") & "' and IsHouston =1")
-                    r("本季度") = dtb.Compute("sum(Subtotal)", bjd & " and CostName ='" & ro("CostName") & "' and IsHouston =1")
-                    r("本年") = dtb.Compute("sum(Subtotal)", bn & " and CostName ='" & ro("CostName") & "' and IsHouston =1")
+                    r("今天") = dtb.Compute("sum(Subtotal)", "AddDate= #" & Date.Today & "#" & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =1")
+                    r("本月") = dtb.Compute("sum(Subtotal)", bym & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =1")
+                    r("本季度") = dtb.Compute("sum(Subtotal)", bjd & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =1")
+                    r("本年") = dtb.Compute("sum(Subtotal)", bn & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =1")
                 Else
-                    r("今天") = dtb.Compute("sum(Subtotal)", "AddDate= #" & Date.Today & "#" & " and CostName ='" & ro("CostName") & "' and IsHouston =0")
-                    r("本月") = dtb.Compute("sum(Subtotal)", bym & " and CostName ='" & ro("CostName") & "' and IsHouston =0")
-                    r("本季度") = dtb.Compute("sum(Subtotal)", bjd & " and CostName ='" & ro("CostName") & "' and IsHouston =0")
-                    r("本年") = dtb.Compute("sum(Subtotal)", bn & " and CostName ='" & ro("CostName") & "' and IsHouston =0")
+                    r("今天") = dtb.Compute("sum(Subtotal)", "AddDate= #" & Date.Today & "#" & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =0")
+                    r("本月") = dtb.Compute("sum(Subtotal)", bym & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =0")
+                    r("本季度") = dtb.Compute("sum(Subtotal)", bjd & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =0")
+                    r("本年") = dtb.Compute("sum(Subtotal)", bn & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =0")
                 End If
 
             Next
@@ -191,7 +191,8 @@ Partial Public Module UserCode
         Dim tb As Foxtable.DataTable = OO_00oOO.DataTables("tb_Bill")
         Dim dblxns As List(Of String()) = New List(Of String())
         Dim strFilt As String = Nothing
-        Select Case OO_00oOO.Vars("tjTime")
+        ' A period not chosen yet is 本月, as on 首页.
+        Select Case If(OO_00oOO.Vars("tjTime"), "本月")
             Case "本月"
                 strFilt = ("addDate >= #" & OO_00oOO.Functions.Execute("_Dates", "本月头") & "# and AddDate <= #" & (OO_00oOO.Functions.Execute("_Dates", "本月尾")) & "#")
             Case "今天"
@@ -219,8 +220,8 @@ Partial Public Module UserCode
             r("操作") = dblxn(1)
             ' The sums filter on State = '正常' even though this pair list does not. A pair whose
             ' bills are all in another state gets a row here.
-            r("已进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName = '" & dblxn(0) & "' and BookType= '" & dblxn(1) & "' and State = '正常' and IsHouston = 1")
-            r("待进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName = '" & dblxn(0) & "' and BookType= '" & dblxn(1) & "' and State = '正常' and IsHouston = 0")
+            r("已进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName = '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常' and IsHouston = 1")
+            r("待进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName = '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常' and IsHouston = 0")
             r("小计金额") = r("已进账金额") + r("待进账金额")
         Next
         dblxns = tb.GetValues("CostName|BookType", strFilt & " and (CostName<> '押金' and CostName<> '订金') and State ='正常'", "")
@@ -229,8 +230,8 @@ Partial Public Module UserCode
             r("类型") = "房屋租金等费用"
             r("项目") = dblxn(0)
             r("操作") = dblxn(1)
-            r("已进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName= '" & dblxn(0) & "' and BookType= '" & dblxn(1) & "' and State = '正常' and IsHouston= 1")
-            r("待进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName= '" & dblxn(0) & "' and BookType= '" & dblxn(1) & "' and State = '正常' and IsHouston= 0")
+            r("已进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName= '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常' and IsHouston= 1")
+            r("待进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName= '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常' and IsHouston= 0")
             r("小计金额") = r("已进账金额") + r("待进账金额")
         Next
         t1.ResumeRedraw()

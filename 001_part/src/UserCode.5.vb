@@ -329,7 +329,7 @@ Partial Module UserCode
 
     Sub AEx1LZ8Yy4UOF2UbI(ByVal e As Foxtable.ControlEventArgs)
         With OO_00oOO.Tables(e.Form.Name & "_Table1")
-            If Not .Current Is Nothing Then
+            If Not .Current Is Nothing AndAlso .Position > 0 Then
                 ' This moves the current row up by one position.
                 .Current.Move(.Position - 1)
             End If

@@ -190,6 +190,8 @@ Partial Public Module UserCode
             Rw1 = Foxtable.Tables("基础设置_Table_房间管理").AddNew
             Rw1("ID") = Foxtable.Functions.Execute("GenerateID", "房间ID")
             Rw1("GroupID") = Foxtable.Vars.Var("build")
+        Else
+            Rw1 = Foxtable.Tables("基础设置_Table_房间管理").Current
         End If
 
         Rw1("RoomName") = e.Form.Controls("roomName").Value

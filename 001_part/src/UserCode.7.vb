@@ -183,7 +183,8 @@ Partial Module UserCode
             Next
         End With
 
-        Dim numday As Object = OO_00oOO.Vars("tjTime")
+        ' A period not chosen yet is 本月, as on 首页.
+        Dim numday As Object = If(OO_00oOO.Vars("tjTime"), "本月")
         If numday = "本月" Then
             tjdate = "tj >= #" & OO_00oOO.Functions.Execute("_Dates", "本月头") & "# and tj <= #" & OO_00oOO.Functions.Execute("_Dates", "本月尾") & "#"
         ElseIf numday = "今天" Then
@@ -200,9 +201,10 @@ Partial Module UserCode
         Dim chu As New List(Of DataRow)
         ru = OO_00oOO.DataTables("tb_RentManage").Select(tjdate.Replace("tj", "StartDate"))
         ' The "> =" written with a space in the 7- and 30-day filters is what this Replace turns
-        ' into "<=" for the EndDate query. The month, today and yesterday filters contain no "> ",
-        ' so both queries use the same comparison for them.
-        chu = OO_00oOO.DataTables("tb_RentManage").Select(tjdate.Replace("tj", "EndDate").Replace("> ", "<"))
+        ' into an upper bound of today for the EndDate query, so it takes the leases that ended in
+        ' those days. The month, today and yesterday filters contain no "> ", so both queries use
+        ' the same comparison for them.
+        chu = OO_00oOO.DataTables("tb_RentManage").Select(tjdate.Replace("tj", "EndDate").Replace("> = ", "<= #" & Date.Today & "# and EndDate >= "))
 
         ' Old rows are removed before the refill. A lease whose start and end both fall in the
         ' range is added twice, once as 出租 and once as 退租.
@@ -289,7 +291,7 @@ Partial Module UserCode
         If dattime2.Value IsNot Nothing And dattime1.Value IsNot Nothing Then
             If dattime2.Value < dattime1.Value Then
                 MessageBox.Show("合同截至日期不可以小于起始日期000!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
-                e.Sender.Value = dattime2.Value
+                e.Sender.Value = dattime1.Value
             End If
         End If
     End Sub

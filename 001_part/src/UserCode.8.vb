@@ -22,8 +22,8 @@ Partial Public Module UserCode
             row1("费用名称") = costName
             ' Vars.Var("addDate") is appended straight after the BookType test, so it must be
             ' empty or begin with " and"; otherwise the filter string is invalid.
-            row1("收入合计") = DataTables("tb_Bill").Compute("sum(Subtotal)", "CostName='" & costName & "' and BookType='收'" & Vars.Var("addDate") & " and IsHouston = 1 and State = '正常'")
-            row1("支出合计") = DataTables("tb_Bill").Compute("sum(Subtotal)", "CostName='" & costName & "' and BookType='付'" & Vars.Var("addDate") & " and IsHouston = 1 and State = '正常'")
+            row1("收入合计") = DataTables("tb_Bill").Compute("sum(Subtotal)", "CostName='" & costName.Replace("'", "''") & "' and BookType='收'" & Vars.Var("addDate") & " and IsHouston = 1 and State = '正常'")
+            row1("支出合计") = DataTables("tb_Bill").Compute("sum(Subtotal)", "CostName='" & costName.Replace("'", "''") & "' and BookType='付'" & Vars.Var("addDate") & " and IsHouston = 1 and State = '正常'")
             ' Profit is the sum of the two columns, not their difference, so it is only a profit
             ' if 付 subtotals are stored negative: 500 income and -200 spending give 300.
             row1("利润合计") = row1("收入合计") + row1("支出合计")

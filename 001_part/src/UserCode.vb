@@ -245,7 +245,7 @@ Partial Public Module UserCode
     Sub TreeView1_MouseDoubleClick(ByVal e As Foxtable.ControlEventArgs)
         Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
         Dim t = tree.SelectedNode
-        t.MoveRight()
+        If t IsNot Nothing Then t.MoveRight()
     End Sub
 
     Sub 表格字号_ValueChanged(ByVal e As Foxtable.ControlEventArgs)

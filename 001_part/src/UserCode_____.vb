@@ -256,7 +256,7 @@ Partial Public Module UserCode
     Public Sub MoveNodeUp_Click(ByVal e As Foxtable.ControlEventArgs)
         Dim treeView1 As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView1")
         Dim treeNode1 As Foxtable.WinForm.TreeNode = treeView1.SelectedNode
-        treeNode1.MoveUp()
+        If treeNode1 IsNot Nothing Then treeNode1.MoveUp()
     End Sub
 
     Public Sub SaveLockTime_Click(ByVal e As Foxtable.ControlEventArgs)
@@ -317,6 +317,10 @@ Partial Public Module UserCode
         Dim strGroupName As String = ""
         Dim tvwHouse As Foxtable.WinForm.TreeView
         Dim drNewGroup As Foxtable.DataRow
+        If e.Form.Controls("TreeView1").SelectedNode Is Nothing Then
+            MessageBox.Show("请选择要添加楼房的区域")
+            Return
+        End If
         If InputValue(strGroupName, "楼房管理", "请输入楼房名称:") Then
             tvwHouse = e.Form.Controls("TreeView1")
             drNewGroup = DataTables("tb_HousGroup").AddNew(1)

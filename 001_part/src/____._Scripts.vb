@@ -34,8 +34,8 @@ Partial Module UserCode
                 dr("BuildingAddress") = e.Form.Controls("楼房地址").Value
                 dr("Owner") = e.Form.Controls("业主名称").Value
                 dr("Remarks") = e.Form.Controls("备注").Value
+                dr.Save()
             End If
-            dr.Save()
             '************************刷新主菜单
             If Forms("基础设置").Opened = True Then
                 ' Tree nodes are added only for the exact values 新建楼房 (root level) and 新建楼层 (under
@@ -123,11 +123,8 @@ Partial Module UserCode
     Public Sub A4rVrbbgyqr2vaTLO(ByVal e As Foxtable.ControlEventArgs)
         '将在 出租方式 下拉列表上的下拉打开事件中编写代码
         e.Sender.ComboList = Functions.Execute("Config", "与租户关系", "", 2) & "|管理..." '设置下拉列表项
-        ' OldValue is shared by every dropdown. Here it is kept only when the box has a value, so
-        ' an empty box leaves the last dropdown's value in place.
-        If e.Sender.Value <> "" Then
-            Vars("OldValue") = e.Sender.Value '记录列表项改变
-        End If
+        ' OldValue is shared by every dropdown, so it is set each time, an empty box too.
+        Vars("OldValue") = e.Sender.Value '记录列表项改变
     End Sub
 #End Region
 

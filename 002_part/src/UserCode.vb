@@ -179,7 +179,7 @@ Function OpenHelpFile(ByVal Args() As Object)
   If Not IsInsideFolder(mydir, Files) Then
     Return Nothing
   End If
-  Dim readPath As String = "http://www.lorvedex.com/sour/helpFile/"
+  Dim readPath As String = "https://www.lorvedex.com/sour/helpFile/"
   If Foxtable.TryConnectHost("www.lorvedex.com") = True Then
     If Not Network.Ping("www.lorvedex.com") Then
       Return Nothing

@@ -498,6 +498,8 @@ Public Module UserCode
         Else
             If Val(ValStr) = 0 Then '0值
                 Return "零"
+            ElseIf ValStr.StartsWith("-") Then '负数
+                Return "负" & CUNumber(ValStr.Substring(1))
             Else '不为0的数值
                 lngVal = Int(Val(ValStr))
 
@@ -564,7 +566,9 @@ CL:
                         ret = ret & "零".PadLeft(j, "零"c)
                     End If
 
-                    ret = ret & CUNUM(CInt(xiaoshu))
+                    For Each ch As Char In xiaoshu.Substring(j)
+                        ret = ret & CUDigit(ch)
+                    Next
                 End If
 
                 Return ret
@@ -803,7 +807,7 @@ CL:
             Result = Result & ConvertDigit(Right(MyTens, 1))
         End If
 
-        ConvertTens = Result
+        ConvertTens = Trim(Result)
 
     End Function
 

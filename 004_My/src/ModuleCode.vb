@@ -9,8 +9,6 @@ Public Module UserCode
     Public Sub Click(ByVal e As Foxtable.CellClickEventArgs) '添加自定义代码处理Click事件
         
 		If e.Col.Name ="操作" Then	
-			' Only the first row, index 0, opens the form; clicks on any other row return here.
-			If e.Row.Index > 0 Then return
 			Forms("记账管理").Open(Int32.MaxValue, Int32.MaxValue)
 		End If
     End Sub

@@ -37,6 +37,9 @@ Public Module UserCode
                         Case "退租"
                             pe = New Pen(Color.DimGray, 2)
                             br = New SolidBrush(Color.DimGray)
+                        Case Else
+                            pe = New Pen(Color.Gray, 2)
+                            br = New SolidBrush(Color.Gray)
                     End Select
                     Dim f As StringFormat = New StringFormat()
                     f.Alignment = StringAlignment.Center
@@ -46,6 +49,7 @@ Public Module UserCode
                     ' at the same centre because the inset is symmetric.
                     Dim rt As Rectangle = New Rectangle(e.X, e.Y, e.Width, e.Height)
                     e.Graphics.DrawString(e.Text, ft, br, rt, f)
+                    ft.Dispose() : pe.Dispose() : br.Dispose() : f.Dispose()
                     ' Clearing the text before EndDraw keeps the status from being drawn a second
                     ' time over the label.
                     e.Text = ""

@@ -69,6 +69,9 @@ Public Module UserCode
                             Case "未记账"
                                 aPen = New Pen(Color.LimeGreen, 2)
                                 aBrush = New SolidBrush(Color.LimeGreen)
+                            Case Else
+                                aPen = New Pen(Color.Gray, 2)
+                                aBrush = New SolidBrush(Color.Gray)
                         End Select
 
                         Dim sFormat As New StringFormat()
@@ -76,6 +79,7 @@ Public Module UserCode
                         sFormat.LineAlignment = StringAlignment.Center
                         e.Graphics.DrawRectangle(aPen, aLineLeft, aLineTop, aLineWidth, aLineHeight)
                         e.Graphics.DrawString(strStatus, aFont, aBrush, New Rectangle(e.X, e.Y, e.Width, e.Height), sFormat)
+                        aFont.Dispose() : aPen.Dispose() : aBrush.Dispose() : sFormat.Dispose()
                         ' Clearing the text stops the default drawing from writing over the badge.
                         e.Text = ""
                         e.EndDraw()

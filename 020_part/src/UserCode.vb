@@ -25,6 +25,7 @@ Public Module UserCode
                     brush = New SolidBrush(Color.Red)
 
                     e.Graphics.DrawString(e.Text, font, brush, New Rectangle(e.X, e.Y, e.Width, e.Height), stringFormat)
+                    font.Dispose() : brush.Dispose()
                     '清空单元格中的文字
                     e.Text = ""
                 End If
@@ -71,10 +72,14 @@ Public Module UserCode
                         Case "待记"
                             pen = New Pen(Color.LimeGreen, 2)
                             brush = New SolidBrush(Color.LimeGreen)
+                        Case Else
+                            pen = New Pen(Color.Gray, 2)
+                            brush = New SolidBrush(Color.Gray)
                     End Select
 
                     e.Graphics.DrawRectangle(pen, locationX, locationY, width, height)
                     e.Graphics.DrawString(_StrState, font, brush, New Rectangle(e.X, e.Y, e.Width, e.Height), stringFormat)
+                    font.Dispose() : pen.Dispose() : brush.Dispose()
 
                     '清空单元格中的文字
                     e.Text = ""
@@ -95,7 +100,7 @@ Public Module UserCode
                 Functions.Execute("DrawCellButton", e, "Cell_dayin.gif", "Cell_dayin_.gif")
 
         End Select
-
+        stringFormat.Dispose()
     End Sub
 
     ''' <summary>
