@@ -178,8 +178,7 @@ Namespace Foxtable
 
         Public Function AddNew(Optional count As Integer = 1) As Row
             Dim row = _dataTable.AddNew(count)
-            Dim index = _rows.FindIndex(Function(r) r.DataRow Is row)
-            Position = index
+            Position = FindRow(row)
             Return Current
         End Function
 
