@@ -11,8 +11,8 @@ Public Module UserCode
     Public Sub AXjjLDJ7Ye6QGmGS6(ByVal e As Foxtable.ControlEventArgs)
         ' The tree is rebuilt before the icon button is clicked, so icons are generated for the
         ' new nodes.
-        OO_00oOO.Functions.Execute("BuildTree", OO_00oOO.Forms("出租管理").Controls("TreeView1"), True)
-        Dim Sender As WinForm.Button = OO_00oOO.Forms("出租管理").Controls("btn_生成图标")
+        Functions.Execute("BuildTree", Forms("出租管理").Controls("TreeView1"), True)
+        Dim Sender As WinForm.Button = Forms("出租管理").Controls("btn_生成图标")
         Sender.PerformClick()
 
     End Sub
@@ -20,8 +20,8 @@ Public Module UserCode
     Public Sub Aw9W5gjNLe58ISbmc(ByVal e As Foxtable.ControlEventArgs)
         Dim newrow As Foxtable.DataRow
 
-        Dim table As Table = OO_00oOO.Tables(e.Form.Name + "_Table_收费项目")
-        Dim Table_CostItem As Foxtable.DataTable = OO_00oOO.DataTables("tb_CostItem")
+        Dim table As Table = Tables(e.Form.Name + "_Table_收费项目")
+        Dim Table_CostItem As Foxtable.DataTable = DataTables("tb_CostItem")
 
         For Each row As Row In table.Rows
 
@@ -71,10 +71,10 @@ Public Module UserCode
     Public Sub AAmwN9gK5lTqGH6pr(ByVal e As Foxtable.ControlEventArgs)
         ' The value is persisted through Config and also mirrored into Vars for use during this
         ' session.
-        OO_00oOO.Functions.Execute("Config", e.Sender.Name, e.Sender.Value, 0)
+        Functions.Execute("Config", e.Sender.Name, e.Sender.Value, 0)
 
 
-        OO_00oOO.Vars("合同逾期") = e.Sender.Value
+        Vars("合同逾期") = e.Sender.Value
     End Sub
 
     Public Sub AleVNtbPWOyZEFK8S(ByVal e As Foxtable.ControlEventArgs)
@@ -82,7 +82,7 @@ Public Module UserCode
     End Sub
 
     Public Sub AWvbrA3srfMkUAQkK(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Functions.Execute("Config", e.Sender.Name, e.Sender.Checked, 0)
+        Functions.Execute("Config", e.Sender.Name, e.Sender.Checked, 0)
     End Sub
 
     Public Sub AuoG9Dn0Ae4LYXeJ9(ByVal e As Foxtable.ControlEventArgs)
@@ -94,9 +94,9 @@ Public Module UserCode
         Dim Rows As List(Of Foxtable.DataRow)
         Dim newrow As Foxtable.Row
 
-        Dim chTable As Table = OO_00oOO.Tables("记账管理_ChTable")
+        Dim chTable As Table = Tables("记账管理_ChTable")
 
-        Dim Table_CostItem As Table = OO_00oOO.Tables(e.Form.Name + "_Table_收费项目")
+        Dim Table_CostItem As Table = Tables(e.Form.Name + "_Table_收费项目")
         Rows = Table_CostItem.DataTable.Select("")
 
         For Each row As Foxtable.DataRow In Rows
@@ -156,8 +156,8 @@ Public Module UserCode
             e.Form.Controls("入账").Checked = True
             ' Marks every bill row sharing the current Serial as closed, not just the selected
             ' one.
-            OO_00oOO.DataTables("tb_Bill").ReplaceFor("IsOK", True, "Serial='" & OO_00oOO.Vars("Serial") & "'")
-            OO_00oOO.DataTables("tb_Bill").Save()
+            DataTables("tb_Bill").ReplaceFor("IsOK", True, "Serial='" & Vars("Serial") & "'")
+            DataTables("tb_Bill").Save()
 
             Sender = e.Form.Controls("刷新")
             Sender.PerformClick()
@@ -177,8 +177,8 @@ Public Module UserCode
         Dim sbFloor As WinForm.NumericComboBox = e.Form.Controls("Num_lcNum")
         Dim sbRoom As WinForm.NumericComboBox = e.Form.Controls("Num_fjNum")
         Dim tabCtrl As WinForm.TabControl = e.Form.Controls("TabControl")
-        Dim table As Table = OO_00oOO.Tables("tb_HousGroup")
-        Dim table1 As Table = OO_00oOO.Tables("tb_RoomInfo")
+        Dim table As Table = Tables("tb_HousGroup")
+        Dim table1 As Table = Tables("tb_RoomInfo")
 
 
         If sbQu.Value Is Nothing Then
@@ -207,7 +207,7 @@ Public Module UserCode
             End If
         End If
 
-        Dim table_temp As Table = OO_00oOO.Tables(e.Form.Name & "_Table1")
+        Dim table_temp As Table = Tables(e.Form.Name & "_Table1")
 
         Dim Rowncount As New List(Of Integer)
 
@@ -244,7 +244,7 @@ Public Module UserCode
         If qurow Is Nothing Then
             qurow = table.DataTable.AddNew(1)
             qurow("ParentID") = 0
-            qurow("ID") = OO_00oOO.Functions.Execute("GenerateID", "楼房ID")
+            qurow("ID") = Functions.Execute("GenerateID", "楼房ID")
             qurow("GroupName") = sbQu.Value
             qurow("Level") = "区"
             qurow("GroupSort") = table.Compute("count(ID)", "Level='区' or Level='默'")
@@ -253,7 +253,7 @@ Public Module UserCode
 
         Dim louRow As Row = table.AddNew()
         louRow("ParentID") = qurow("ID")
-        louRow("ID") = OO_00oOO.Functions.Execute("GenerateID", "楼房ID")
+        louRow("ID") = Functions.Execute("GenerateID", "楼房ID")
         louRow("GroupName") = txtLouName.Value
         louRow("Level") = "楼"
         louRow("GroupSort") = table.Compute("count(ID)", "Level='楼'")
@@ -271,7 +271,7 @@ Public Module UserCode
         For i = 0 To Rowncount.Count - 1
 
             row = table.AddNew
-            row("ID") = OO_00oOO.Functions.Execute("GenerateID", "楼房ID")
+            row("ID") = Functions.Execute("GenerateID", "楼房ID")
             row("GroupSort") = num2
             num2 = num2 + 1
             row("ParentID") = louRow("ID")
@@ -284,7 +284,7 @@ Public Module UserCode
                 roomRow = table1.AddNew
                 arr.Add(roomRow)
 
-                roomRow("ID") = OO_00oOO.Functions.Execute("GenerateID", "房间ID")
+                roomRow("ID") = Functions.Execute("GenerateID", "房间ID")
                 roomRow("GroupID") = row("ID")
 
                 ' Room names are floor number plus a two-digit room number: floor 3, room 5 gives
@@ -305,11 +305,11 @@ Public Module UserCode
         table1.DataTable.Save()
 
         ' Trees are rebuilt only on forms that are open.
-        If OO_00oOO.Forms("房屋设置").Opened Then
-            OO_00oOO.Functions.Execute("BuildTree", OO_00oOO.Forms("房屋设置").Controls("TreeView2"))
+        If Forms("房屋设置").Opened Then
+            Functions.Execute("BuildTree", Forms("房屋设置").Controls("TreeView2"))
         End If
-        If OO_00oOO.Forms("出租管理").Opened Then
-            OO_00oOO.Functions.Execute("BuildTree", OO_00oOO.Forms("出租管理").Controls("TreeView1"))
+        If Forms("出租管理").Opened Then
+            Functions.Execute("BuildTree", Forms("出租管理").Controls("TreeView1"))
         End If
 
         MessageBox.Show("添加楼房成功!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -325,8 +325,8 @@ Public Module UserCode
 
     Public Sub AoO4L0tFvLOCyeJPm(ByVal e As Foxtable.ControlEventArgs)
         ' Runs only when a column name is held in stol; it is used as the total column.
-        If OO_00oOO.Vars("stol") > "" Then
-            Dim table As Table = OO_00oOO.Tables("账单管理_Table_已收账单")
+        If Vars("stol") > "" Then
+            Dim table As Table = Tables("账单管理_Table_已收账单")
             ' Existing groups are cleared so repeated clicks do not stack totals.
             table.SubtotalGroups.Clear()
             table.GroupAboveData = False
@@ -336,7 +336,7 @@ Public Module UserCode
             group.Aggregate = AggregateEnum.Sum
             ' Grouping on "*" yields one grand-total row over all rows.
             group.GroupOn = "*"
-            group.TotalOn = OO_00oOO.Vars("stol")
+            group.TotalOn = Vars("stol")
             group.Caption = "总计"
             table.SubtotalGroups.Add(group)
             table.Subtotal(False)
@@ -346,8 +346,8 @@ Public Module UserCode
     Public Sub ANQiylEuAWozaHbfg(ByVal e As Foxtable.ControlEventArgs)
         Dim newrow As Foxtable.DataRow
 
-        Dim table As Table = OO_00oOO.Tables(e.Form.Name + "_Table_收费项目")
-        Dim Table_CostItem As Foxtable.DataTable = OO_00oOO.DataTables("tb_CostItem")
+        Dim table As Table = Tables(e.Form.Name + "_Table_收费项目")
+        Dim Table_CostItem As Foxtable.DataTable = DataTables("tb_CostItem")
 
         For Each row As Row In table.Rows
 
@@ -381,7 +381,7 @@ Public Module UserCode
         Table_CostItem.Save()
 
         ' Clicks 初始化 on 房屋设置 after saving so that form reloads the catalogue.
-        Dim sender1 As WinForm.Button = OO_00oOO.Forms("基础设置").Controls("初始化")
+        Dim sender1 As WinForm.Button = Forms("基础设置").Controls("初始化")
         sender1.PerformClick()
 
         MessageBox.Show("保存成功!")

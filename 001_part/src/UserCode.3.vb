@@ -12,9 +12,9 @@ Partial Public Module UserCode
         If e.Sender.SelectedIndex = 2 Then
             ' This runs only for the third template (index 2). Other choices leave these fields
             ' unchanged.
-            e.Form.Controls("收款人").Value = OO_00oOO.Functions.Execute("Config", "收款人", "收款人", 2)
-            e.Form.Controls("收款单位").Value = OO_00oOO.Functions.Execute("Config", "收款单位", "收款单位", 2)
-            e.Form.Controls("收据备注").Value = OO_00oOO.Functions.Execute("Config", "收据备注", "收据备注内容", 2)
+            e.Form.Controls("收款人").Value = Functions.Execute("Config", "收款人", "收款人", 2)
+            e.Form.Controls("收款单位").Value = Functions.Execute("Config", "收款单位", "收款单位", 2)
+            e.Form.Controls("收据备注").Value = Functions.Execute("Config", "收据备注", "收据备注内容", 2)
         End If
     End Sub
 
@@ -47,21 +47,21 @@ Partial Public Module UserCode
         ' Exactly three levels are walked, and each node's Name is used as the row ID in the
         ' filter. GroupSort takes the node's zero-based position among its siblings.
         For Each rootNode In mTreeView.Nodes
-            OO_00oOO.DataTables("tb_HousGroup").ReplaceFor("GroupName", rootNode.Text, "ID='" & rootNode.Name & "'")
-            OO_00oOO.DataTables("tb_HousGroup").ReplaceFor("GroupSort", rootNode.Index, "ID='" & rootNode.Name & "'")
+            DataTables("tb_HousGroup").ReplaceFor("GroupName", rootNode.Text, "ID='" & rootNode.Name & "'")
+            DataTables("tb_HousGroup").ReplaceFor("GroupSort", rootNode.Index, "ID='" & rootNode.Name & "'")
             For Each node2 In rootNode.Nodes
-                OO_00oOO.DataTables("tb_HousGroup").ReplaceFor("ParentID", rootNode.Name, "ID='" & node2.Name & "'")
-                OO_00oOO.DataTables("tb_HousGroup").ReplaceFor("GroupName", node2.Text, "ID='" & node2.Name & "'")
-                OO_00oOO.DataTables("tb_HousGroup").ReplaceFor("GroupSort", node2.Index, "ID='" & node2.Name & "'")
+                DataTables("tb_HousGroup").ReplaceFor("ParentID", rootNode.Name, "ID='" & node2.Name & "'")
+                DataTables("tb_HousGroup").ReplaceFor("GroupName", node2.Text, "ID='" & node2.Name & "'")
+                DataTables("tb_HousGroup").ReplaceFor("GroupSort", node2.Index, "ID='" & node2.Name & "'")
                 For Each node3 In node2.Nodes
-                    OO_00oOO.DataTables("tb_HousGroup").ReplaceFor("ParentID", node2.Name, "ID='" & node3.Name & "'")
-                    OO_00oOO.DataTables("tb_HousGroup").ReplaceFor("GroupName", node3.Text, "ID='" & node3.Name & "'")
-                    OO_00oOO.DataTables("tb_HousGroup").ReplaceFor("GroupSort", node3.Index, "ID='" & node3.Name & "'")
+                    DataTables("tb_HousGroup").ReplaceFor("ParentID", node2.Name, "ID='" & node3.Name & "'")
+                    DataTables("tb_HousGroup").ReplaceFor("GroupName", node3.Text, "ID='" & node3.Name & "'")
+                    DataTables("tb_HousGroup").ReplaceFor("GroupSort", node3.Index, "ID='" & node3.Name & "'")
                 Next
             Next
         Next
         ' The save runs once, after every ReplaceFor, and the message shows after it returns.
-        OO_00oOO.DataTables("tb_HousGroup").Save()
+        DataTables("tb_HousGroup").Save()
 
         MessageBox.Show("保存成功!")
     End Sub
@@ -89,7 +89,7 @@ Partial Public Module UserCode
     ''' </summary>
     ''' <param name="e">事件参数，可通过此参数得到当前窗体等信息</param>    
     Sub A17wwlVL29cAs0svY(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Forms("用户注册").Open(Int32.MaxValue, Int32.MaxValue)
+        Forms("用户注册").Open(Int32.MaxValue, Int32.MaxValue)
     End Sub
 
     ''' <summary>
@@ -100,9 +100,9 @@ Partial Public Module UserCode
         If e.Sender.SelectedValue = "管理..." Then
             ' The previous selection is put back so "管理..." never stays as the value. zdName
             ' records which control opened the dictionary form.
-            e.Sender.Text = OO_00oOO.Vars("OldValue")
-            OO_00oOO.Vars("zdName") = e.Sender.Name
-            OO_00oOO.Forms("字典管理").Open(Int32.MaxValue, Int32.MaxValue)
+            e.Sender.Text = Vars("OldValue")
+            Vars("zdName") = e.Sender.Name
+            Forms("字典管理").Open(Int32.MaxValue, Int32.MaxValue)
         End If
     End Sub
 
@@ -111,10 +111,10 @@ Partial Public Module UserCode
     ''' 记录当前值；修改下拉框，增加一行--管理...
     ''' </summary>
     Sub ANYgK8NeY8nwI8hsu(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Vars("OldValue") = e.Sender.Value
+        Vars("OldValue") = e.Sender.Value
         ' The list is rebuilt before each drop-down, so "管理..." is appended once per opening.
         ' OldValue is recorded first so that choosing "管理..." can restore it.
-        e.Sender.ComboList = (OO_00oOO.Functions.Execute("Config", e.Sender.Name, "", 2)) & "|管理..."
+        e.Sender.ComboList = (Functions.Execute("Config", e.Sender.Name, "", 2)) & "|管理..."
     End Sub
 
     ''' <summary>
@@ -122,11 +122,11 @@ Partial Public Module UserCode
     ''' </summary>
     Sub Am3PbxFgH5d5z7uJ6(ByVal e As Foxtable.ControlEventArgs)
         '写Config表
-        OO_00oOO.Functions.Execute("Config", e.Sender.Name, e.Sender.Checked, 0)
+        Functions.Execute("Config", e.Sender.Name, e.Sender.Checked, 0)
         '调用刷新
-        OO_00oOO.Forms("出租管理").Controls("zd_btn_初始化").PerformClick()
+        Forms("出租管理").Controls("zd_btn_初始化").PerformClick()
         ' Initialisation is clicked before refresh.
-        OO_00oOO.Forms("出租管理").Controls("ht_btn_刷新").PerformClick()
+        Forms("出租管理").Controls("ht_btn_刷新").PerformClick()
     End Sub
 
     Sub AIG7jpDqjF5KFVVn2(ByVal e As Foxtable.ControlEventArgs)
@@ -140,7 +140,7 @@ Partial Public Module UserCode
     ''' </summary>
     ''' <param name="e">事件参数，可通过此参数得到当前窗体等信息</param>    
     Sub A5ruYa8XwKpWCuOTP(ByVal e As Foxtable.ControlEventArgs)
-        Dim mDataTable As Foxtable.DataTable = OO_00oOO.DataTables("tb_CostItem")
+        Dim mDataTable As Foxtable.DataTable = DataTables("tb_CostItem")
         Dim btn1 As Foxtable.WinForm.Button
         Dim table2, table3 As Foxtable.Table
         Dim Rows As List(Of Foxtable.DataRow)
@@ -169,8 +169,8 @@ Partial Public Module UserCode
             .AddDef("isChange", GetType(Boolean), "", "是否修改")
         End With
         Dim mTitle As String = e.Form.Name & "_Table_收费标准"
-        table2 = OO_00oOO.Tables(mTitle)
-        table3 = OO_00oOO.Tables("tb_CostItem")
+        table2 = Tables(mTitle)
+        table3 = Tables("tb_CostItem")
 
         With table2
             '数据源
@@ -189,7 +189,7 @@ Partial Public Module UserCode
             .Cols("CostUnit").ComboList = table3.Cols("CostUnit").ComboList
             .Cols("CostCycle").DataMap = table3.Cols("CostCycle").DataMap
             .Cols("Precision").DataMap = table3.Cols("Precision").DataMap
-            OO_00oOO.Functions.Execute("DrowTable", e.Form.Name & "_Table_收费标准")
+            Functions.Execute("DrowTable", e.Form.Name & "_Table_收费标准")
             .SetHeaderRowHeight(26, 0)
             .DefaultRowHeight = 36
             .ExtendLastCol = False
@@ -217,7 +217,7 @@ Partial Public Module UserCode
         Dim tree_楼房费用 As Foxtable.WinForm.TreeView
         tree_楼房费用 = e.Form.Controls("tree_楼房费用")
         '生成楼房费用树状节点
-        OO_00oOO.Functions.Execute("BuildTree", tree_楼房费用)
+        Functions.Execute("BuildTree", tree_楼房费用)
 
         '调用 生成费用流水表
         btn1 = e.Form.Controls("生成费用列表")
@@ -262,20 +262,20 @@ Partial Public Module UserCode
 
     Sub AuTzFtDrFvBP7TBCk(ByVal e As Foxtable.ControlEventArgs)
         '保存
-        OO_00oOO.Tables(e.Form.Name & "_Table1").DataTable.Save()
+        Tables(e.Form.Name & "_Table1").DataTable.Save()
         MessageBox.Show("保存成功!")
     End Sub
 
     Sub A7EGfvxRhvYlfXAOQ(ByVal e As Foxtable.ControlEventArgs)
         ' The entered value is kept in bzs, and the box is then emptied.
-        OO_00oOO.Vars("bzs") = e.Sender.Value
+        Vars("bzs") = e.Sender.Value
 
         e.Sender.Value = ""
     End Sub
 
     Sub ALQQDQn0MoccO0RW7(ByVal e As Foxtable.ControlEventArgs)
         '写Config表
-        OO_00oOO.Functions.Execute("Config", e.Sender.Name, e.Sender.Value, 0)
+        Functions.Execute("Config", e.Sender.Name, e.Sender.Value, 0)
 
     End Sub
 
@@ -293,7 +293,7 @@ Partial Public Module UserCode
         End If
         Dim mtable As Foxtable.Table
         Dim i0 As Integer
-        mtable = OO_00oOO.Tables(e.Form.Name & "_Table1")
+        mtable = Tables(e.Form.Name & "_Table1")
         '先删除再加入
         mtable.DataTable.DeleteFor("")
         For i0 = 0 To e.Sender.Value - 1

@@ -19,10 +19,10 @@ Partial Public Module UserCode
             .AddDef("本季度", GetType(Double))
             .AddDef("本年", GetType(Double))
         End With
-        Dim dt As Foxtable.Table = OO_00oOO.Tables(e.Form.Name + "_Table1")
+        Dim dt As Foxtable.Table = Tables(e.Form.Name + "_Table1")
         With dt
             .DataSource = dtgd.BuildDataSource()
-            OO_00oOO.Functions.Execute("DrowTable", .Name)
+            Functions.Execute("DrowTable", .Name)
             .ExtendLastCol = False
             .SetColVisibleWidth("类型|120|费用名称|200|今天|220|本月|220|本季度|220|本年|220")
             .Theme = "VS2013Green"
@@ -30,7 +30,7 @@ Partial Public Module UserCode
         End With
 
         Dim rows As List(Of Foxtable.DataRow) = New List(Of Foxtable.DataRow)
-        rows = OO_00oOO.DataTables("tb_CostItem").Select("")
+        rows = DataTables("tb_CostItem").Select("")
         Dim dblx As String() = {"实收", "应收"}
         Dim yy, jd, mth As Integer
         yy = Date.Today.Year
@@ -59,7 +59,7 @@ Partial Public Module UserCode
                 Dim r As Foxtable.Row = dt.AddNew
                 r("类型") = lx
                 r("费用名称") = ro("CostName")
-                Dim dtb As Foxtable.DataTable = OO_00oOO.DataTables("tb_Bill")
+                Dim dtb As Foxtable.DataTable = DataTables("tb_Bill")
                 ' IsHouston = 1 counts as received (实收) and 0 as receivable (应收). Each period
                 ' column applies the same cost-name filter with a different date range.
                 If lx = "实收" Then
@@ -114,10 +114,10 @@ Partial Public Module UserCode
 
     Public Sub AdrvK8svmC02O475p(ByVal e As Foxtable.ControlEventArgs)
         If e.Sender.Checked = True Then
-            With OO_00oOO.DataTables("tb_Bill")
+            With DataTables("tb_Bill")
                 ' Runs only when the box becomes checked, and only bills with the current Serial
                 ' are set to 正常. Unchecking changes nothing. Save writes the change back.
-                .ReplaceFor("State", "正常", "Serial='" & OO_00oOO.Vars("Serial") & "'")
+                .ReplaceFor("State", "正常", "Serial='" & Vars("Serial") & "'")
                 .Save()
             End With
         End If
@@ -153,7 +153,7 @@ Partial Public Module UserCode
         If e.Sender.Checked = True Then
             ' Only the checked state writes the lock mode. Unchecking leaves the setting as it
             ' was.
-            OO_00oOO.Functions.Execute("Config", "锁屏方式", "手动锁屏", 0)
+            Functions.Execute("Config", "锁屏方式", "手动锁屏", 0)
 
         End If
     End Sub
@@ -163,8 +163,8 @@ Partial Public Module UserCode
 
     '组合_统计时间.SelectedIndexChanged事件代码
     Public Sub Ai6xA8lI3QNYcHkJU(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Vars("lx") = e.Sender.Text()
-        Dim t1 As Foxtable.Table = OO_00oOO.Tables(e.Form.Name + "_Tab_收支统计")
+        Vars("lx") = e.Sender.Text()
+        Dim t1 As Foxtable.Table = Tables(e.Form.Name + "_Tab_收支统计")
         Dim dt As DataTableBuilder = New DataTableBuilder("收支")
         With dt
             .AddDef("类型", GetType(String), "", "类型")
@@ -175,7 +175,7 @@ Partial Public Module UserCode
             .AddDef("小计金额", GetType(Double), "", "小计金额")
         End With
         With t1
-            OO_00oOO.Functions.Execute("DrowTable", .Name)
+            Functions.Execute("DrowTable", .Name)
             .DataSource = dt.BuildDataSource
             .SetColVisibleWidth("项目|300|操作|200|已进账金额|200|待进账金额|200|小计金额|200")
             .MergeMode = 2
@@ -188,13 +188,13 @@ Partial Public Module UserCode
             Next
         End With
 
-        Dim tb As Foxtable.DataTable = OO_00oOO.DataTables("tb_Bill")
+        Dim tb As Foxtable.DataTable = DataTables("tb_Bill")
         Dim dblxns As List(Of String()) = New List(Of String())
         Dim strFilt As String = Nothing
         ' A period not chosen yet is 本月, as on 首页.
-        Select Case If(OO_00oOO.Vars("tjTime"), "本月")
+        Select Case If(Vars("tjTime"), "本月")
             Case "本月"
-                strFilt = ("addDate >= #" & OO_00oOO.Functions.Execute("_Dates", "本月头") & "# and AddDate <= #" & (OO_00oOO.Functions.Execute("_Dates", "本月尾")) & "#")
+                strFilt = ("addDate >= #" & Functions.Execute("_Dates", "本月头") & "# and AddDate <= #" & (Functions.Execute("_Dates", "本月尾")) & "#")
             Case "今天"
                 strFilt = "addDate = #" & Date.Today & "# "
             Case "昨天"
@@ -236,7 +236,7 @@ Partial Public Module UserCode
         Next
         t1.ResumeRedraw()
 
-        With OO_00oOO.Tables("待办提醒_Tab_收支统计")
+        With Tables("待办提醒_Tab_收支统计")
             .SubtotalGroups.Clear()
             .GroupAboveData = False
             .TreeVisible = True
@@ -267,7 +267,7 @@ Partial Public Module UserCode
 
     '按钮_帮助.Click事件代码
     Public Sub AdOwZvdmHkBoo90Cp(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Forms("在线帮助").Open(Integer.MaxValue, Integer.MaxValue)
+        Forms("在线帮助").Open(Integer.MaxValue, Integer.MaxValue)
     End Sub
 #End Region
 #Region "字典"
@@ -278,18 +278,18 @@ Partial Public Module UserCode
         ' record which combo asked, because the dictionary form reads zdName as its title and
         ' config key.
         If e.Sender.SelectedValue = "管理..." Then
-            e.Sender.Text = OO_00oOO.Vars("OldValue")
-            OO_00oOO.Vars("zdName") = e.Sender.Name
-            OO_00oOO.Forms("字典管理").Open(Integer.MaxValue, Integer.MaxValue)
+            e.Sender.Text = Vars("OldValue")
+            Vars("zdName") = e.Sender.Name
+            Forms("字典管理").Open(Integer.MaxValue, Integer.MaxValue)
         End If
     End Sub
 
     '组合_账单费用.DropDown事件代码
     Public Sub AXeLrRJdNkpiC6UGA(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Vars("OldValue") = e.Sender.Value
+        Vars("OldValue") = e.Sender.Value
         ' The list is rebuilt on every drop-down, so entries edited in the dictionary form show up
         ' the next time it opens. 管理... is always appended last.
-        e.Sender.ComboList = OO_00oOO.Functions.Execute("Config", e.Sender.Name, "", 2) & "|管理..."
+        e.Sender.ComboList = Functions.Execute("Config", e.Sender.Name, "", 2) & "|管理..."
     End Sub
 #End Region
 #Region "客户信息"
@@ -319,10 +319,10 @@ Partial Public Module UserCode
             .AddDef("EndDate", GetType(Date), "", "退房日期")
 
         End With
-        With OO_00oOO.Tables(e.Form.Name & "_kh_Table")
+        With Tables(e.Form.Name & "_kh_Table")
             .DataSource = dtb.BuildDataSource
             .SetColVisibleWidth("GroupName|120|RoomName|120|CustNum|80|CustName|100|IDNumber|150|IDAddress|150|Sex|40|Age|40|Tell|100|CustIdentity|80|CustRelation|80|CustType|80|CarNumber|100|StartDate|100|IsIn|70|zuqi|100|EndDate|100")
-            OO_00oOO.Functions.Execute("DrowTable", .Name)
+            Functions.Execute("DrowTable", .Name)
             .ExtendLastCol = 0
             .AllowClickSort = True
         End With
@@ -349,8 +349,8 @@ Partial Public Module UserCode
 
     Public Sub AVPjKgp3u2iiDcNqH(ByVal e As Foxtable.ControlEventArgs)
         ' Both the saved login list and the default account are reset to empty.
-        OO_00oOO.Functions.Execute("Config", "登录名单", "", 0)
-        OO_00oOO.Functions.Execute("Config", "默认账号", "", 0)
+        Functions.Execute("Config", "登录名单", "", 0)
+        Functions.Execute("Config", "默认账号", "", 0)
         MessageBox.Show("清空成功!")
 
     End Sub
@@ -358,20 +358,20 @@ Partial Public Module UserCode
 
     '按钮_打印.Click事件代码
     Public Sub AkbT7RSyU3fMiRctX(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Functions.Execute("PrintTable", OO_00oOO.Tables(e.Form.Name + "_Table1"), "", "")
+        Functions.Execute("PrintTable", Tables(e.Form.Name + "_Table1"), "", "")
     End Sub
 
     '窗体.Opened事件代码
     Public Sub ApZKWVY3J7ubdeeNd(ByVal e As Foxtable.FormEventArgs)
         ' zdName is set by the combo that chose 管理..., and it is used as both the window title and
         ' the config key.
-        e.Form.Text = OO_00oOO.Vars("zdName")
-        e.Form.Controls("TextBox1").Value = OO_00oOO.Functions.Execute("Config", e.Form.Text, "", 2)
+        e.Form.Text = Vars("zdName")
+        e.Form.Controls("TextBox1").Value = Functions.Execute("Config", e.Form.Text, "", 2)
     End Sub
 
     '窗体.Opening事件代码
     Public Sub AyQCCnHPDHrOxfKww(ByVal e As Foxtable.FormEventArgs)
-        OO_00oOO.Vars("允许刷新") = False
+        Vars("允许刷新") = False
     End Sub
 
 
@@ -382,7 +382,7 @@ Partial Public Module UserCode
 
     '树视图_字典条目.NodeCheckChanged事件代码
     Public Sub A0sQ0f4EOmfNa1OQX(ByVal e As Foxtable.TreeViewEventArgs)
-        OO_00oOO.Functions.Execute("TreeCheckNode", e.Node, e.Sender)
+        Functions.Execute("TreeCheckNode", e.Node, e.Sender)
     End Sub
 
     '窗体.Opened事件代码

@@ -9,7 +9,7 @@ Partial Module UserCode
         Case "刷新"
       
         Case "打印"
-            OO_00oOO.Functions.Execute("PrintTable", OO_00oOO.Tables(e.Form.Name & "_Table1"), "", "")
+            Functions.Execute("PrintTable", Tables(e.Form.Name & "_Table1"), "", "")
         Case "查找"
           
     End Select
@@ -32,7 +32,7 @@ Partial Module UserCode
         Dim s As DialogResult = MessageBox.Show("您确认删除该账单吗?" & vbCrLf & "删除后该账单将无法恢复,请谨慎操作!", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If s = DialogResult.No Then Exit Sub
         ' This removes every tb_Bill row that shares the current Serial, not just one line item.
-        OO_00oOO.DataTables("tb_Bill").DeleteFor("Serial='" & OO_00oOO.Vars.Var("Serial") & "'")
+        DataTables("tb_Bill").DeleteFor("Serial='" & Vars.Var("Serial") & "'")
     End Sub
 
     Sub AAmUjIqUJqllndzCq(ByVal e As Foxtable.ControlEventArgs)
@@ -40,7 +40,7 @@ Partial Module UserCode
     End Sub
 
     Sub AVJppvLPNxYQOn6Ll(ByVal e As Foxtable.ControlEventArgs)
-        Dim tbFee As Table = OO_00oOO.Tables(e.Form.Name & "_Table_收费标准")
+        Dim tbFee As Table = Tables(e.Form.Name & "_Table_收费标准")
         Select Case e.Sender.Value
             Case "全部房间"
                 tbFee.Filter = ""
@@ -62,28 +62,28 @@ Partial Module UserCode
     Sub AIpOMvwWmhAdrcJrr(ByVal e As Foxtable.ControlEventArgs)
         Dim d As DialogResult = MessageBox.Show("您确定删除这条数据吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         If d <> DialogResult.Yes Then Exit Sub
-        Dim tbLease As Table = OO_00oOO.Tables(e.Form.Name & "_Table1")
+        Dim tbLease As Table = Tables(e.Form.Name & "_Table1")
         Dim rw As Row = tbLease.Current
         If rw Is Nothing Then Exit Sub
         ' The room is located by the lease row's ID and marked as no longer in use before the
         ' lease row is removed.
-        OO_00oOO.DataTables("tb_RoomInfo").ReplaceFor("IsUseing", False, "ID='" & rw("ID") & "'")
+        DataTables("tb_RoomInfo").ReplaceFor("IsUseing", False, "ID='" & rw("ID") & "'")
         rw.Remove()
-        OO_00oOO.DataTables("tb_RoomInfo").Save()
+        DataTables("tb_RoomInfo").Save()
         MessageBox.Show("删除成功")
     End Sub
 
     Sub A5WVgIGtksgqwB3Aw(ByVal e As Foxtable.ControlEventArgs)
         Dim Pwd As String
-        If OO_00oOO.User.Type = UserTypeEnum.Developer Then
+        If User.Type = UserTypeEnum.Developer Then
             '开发者可直接打开
-            OO_00oOO.Forms("发版前设置").Open()
+            Forms("发版前设置").Open()
         Else
             ' Non-developers reach the password prompt only while Ctrl is held.
-            If OO_00oOO.ModifierKey = Keys.Control Then
-                If OO_00oOO.InputPassword(Pwd, "提示", "请输入密码:") Then
+            If ModifierKey = Keys.Control Then
+                If InputPassword(Pwd, "提示", "请输入密码:") Then
                     If Pwd = "<PASSWORD>" Then
-                          OO_00oOO.Forms("发版前设置").Open()   
+                          Forms("发版前设置").Open()   
                     End If
                 End If
             End If
@@ -92,8 +92,8 @@ Partial Module UserCode
     End Sub
 
     Sub ARQpQDugbXe8GKRqw(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Forms("快速入门").Show()
-        OO_00oOO.MainTable = OO_00oOO.Tables("设备参数")
+        Forms("快速入门").Show()
+        MainTable = Tables("设备参数")
     End Sub
 
     Sub A8Uv16mm6B7ICuqlY(ByVal e As Foxtable.FormEventArgs)
@@ -119,13 +119,13 @@ Partial Module UserCode
     End Sub
 
     Sub AMTfEbUIrIdnfwhCy(ByVal e As Foxtable.FormEventArgs)
-        e.Form.Text = OO_00oOO.Vars.Var("JLCs")
+        e.Form.Text = Vars.Var("JLCs")
         ' The label changes to "楼层名称" only when the title text mentions a floor.
-        e.Form.Controls("Label1").Text = IIf(OO_00oOO.Vars.Var("JLCs").contains("层"), "楼层名称", e.Form.Controls("Label1").Text)
-        If OO_00oOO.Vars.Var("JLCs").contains("修改") Then
+        e.Form.Controls("Label1").Text = IIf(Vars.Var("JLCs").contains("层"), "楼层名称", e.Form.Controls("Label1").Text)
+        If Vars.Var("JLCs").contains("修改") Then
             ' In edit mode the fields are filled from the building group with the stored ID. If no
             ' group matches, the fields stay empty.
-            Dim RoomGroup As Foxtable.DataRow = OO_00oOO.DataTables("tb_HousGroup").Find("ID='" & OO_00oOO.Vars.Var("build") & "'")
+            Dim RoomGroup As Foxtable.DataRow = DataTables("tb_HousGroup").Find("ID='" & Vars.Var("build") & "'")
             If RoomGroup Is Nothing Then Exit Sub
             e.Form.Controls("楼房名称").Value = RoomGroup("GroupName")
             e.Form.Controls("楼房类型").Value = RoomGroup("BuildingType")
@@ -141,43 +141,43 @@ Partial Module UserCode
     End Sub
 
     Sub AACigq31VfZ2XIPg6(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Functions.Execute("Tosite", "")
+        Functions.Execute("Tosite", "")
 
     End Sub
 
     Sub AQAzGYzMoCG8gAvhF(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Forms("账户管理").Open()
+        Forms("账户管理").Open()
     End Sub
 
     Sub AfMoFA9ObmcWdHUDn(ByVal e As Foxtable.ControlEventArgs)
-        Dim tbItem As Table = OO_00oOO.Tables(e.Form.Name & "_Table_收费项目")
+        Dim tbItem As Table = Tables(e.Form.Name & "_Table_收费项目")
         Dim rwItem As Row = tbItem.AddNew()
         ' The new fee item gets its ID from GenerateID as soon as the row is added.
-        rwItem("ID") = OO_00oOO.Functions.Execute("GenerateID", "费用项目ID")
+        rwItem("ID") = Functions.Execute("GenerateID", "费用项目ID")
 
     End Sub
    
     Sub A0QlktNyyYffDxNpz(ByVal e As Foxtable.ControlEventArgs)
         ' When Yanshi returns True, the building form is not opened.
-        If OO_00oOO.Functions.Execute("Yanshi") Then Exit Sub
-        OO_00oOO.Forms("集中式楼房").Open()
+        If Functions.Execute("Yanshi") Then Exit Sub
+        Forms("集中式楼房").Open()
     End Sub
 
     Sub AvfjEhzJqEzqBKJgo(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Functions.Execute("Config", "展开第一栋", e.Sender.Checked, 0)
+        Functions.Execute("Config", "展开第一栋", e.Sender.Checked, 0)
     End Sub
 
     Sub A7iBBw5sn3CpHhfQv(ByVal e As Foxtable.ControlEventArgs)
         '如果 只有一个抬头项目,并且是押金,则直接打印,不打印单号标题和日期 
-        Dim tbCh As table = OO_00oOO.Tables(e.Form.Name & "_ChTable")
+        Dim tbCh As table = Tables(e.Form.Name & "_ChTable")
         ' The deposit-only printout is used only when the table holds exactly one row.
         If tbCh.DataTable.DataRows.Count = 1 Then
             If tbCh.Current("CostName") = "押金" Then
-                OO_00oOO.Functions.Execute("PrintYaJin")
+                Functions.Execute("PrintYaJin")
                 Exit Sub
             End If
         End If
-        OO_00oOO.Functions.Execute("PrintOneTick", True)
+        Functions.Execute("PrintOneTick", True)
     End Sub
 
     Sub AGNDuBWJl5tFvfkMh(ByVal e As Foxtable.TreeViewEventArgs)
@@ -189,7 +189,7 @@ Partial Module UserCode
     End Sub
 
     Sub AGpVsgKSvtWTE5avw(ByVal e As Foxtable.ControlEventArgs)
-        Dim tbTip As Table = OO_00oOO.Tables(e.Form.Name & "_Tab_待办提醒")
+        Dim tbTip As Table = Tables(e.Form.Name & "_Tab_待办提醒")
 
         Dim tbTip1 As DataTableBuilder = New DataTableBuilder("收支")
         With tbTip1
@@ -199,7 +199,7 @@ Partial Module UserCode
         End With
 
         With tbTip
-            OO_00oOO.Functions.Execute("DrowTable", .Name)
+            Functions.Execute("DrowTable", .Name)
             .DataSource = tbTip1.BuildDataSource
             .SetColVisibleWidth("提醒项目|100|数量|60")
         End With
@@ -209,24 +209,24 @@ Partial Module UserCode
         Rw("提醒项目") = "总房屋数"
         ' All counts include only rooms with IsUseing = 1. The rented, unrented and overdue rows
         ' count only those three statuses, so they need not add up to the total.
-        Rw("数量") = OO_00oOO.DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1 ")
+        Rw("数量") = DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1 ")
         Rw = tbTip.AddNew
         Rw("类型") = ""
         Rw("提醒项目") = "已租房屋"
-        Rw("数量") = OO_00oOO.DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1  and RentalStatus = '已租'")
+        Rw("数量") = DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1  and RentalStatus = '已租'")
         Rw = tbTip.AddNew
         Rw("类型") = ""
         Rw("提醒项目") = "未租房屋"
-        Rw("数量") = OO_00oOO.DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1 and RentalStatus = '未租'")
+        Rw("数量") = DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1 and RentalStatus = '未租'")
         Rw = tbTip.AddNew
         Rw("类型") = ""
         Rw("提醒项目") = "合同到期"
-        Rw("数量") = OO_00oOO.DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1 and RentalStatus = '逾期'")
+        Rw("数量") = DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1 and RentalStatus = '逾期'")
         Rw = tbTip.AddNew
         Rw("类型") = ""
         Rw("提醒项目") = "标记房屋"
         ' A room counts as marked whenever FlagType has any value.
-        Rw("数量") = OO_00oOO.DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1 and FlagType Is not null")
+        Rw("数量") = DataTables("tb_RoomInfo").Compute("Count(RoomName)", "IsUseing = 1 and FlagType Is not null")
 
         Dim chart1 As WinForm.Chart = e.Form.Controls("Chart1")
 
@@ -253,12 +253,12 @@ Partial Module UserCode
     End Sub
 
     Sub ArWN1ZpFEH408Pzq1(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Functions.Execute("PrintTable", OO_00oOO.Tables(e.Form.Name & "_kh_Table"), "", "")
+        Functions.Execute("PrintTable", Tables(e.Form.Name & "_kh_Table"), "", "")
     End Sub
 
     Sub AzrNLzP68BXyDeKOs(ByVal e As Foxtable.TreeViewEventArgs)
         If Not e.Sender.CheckBoxes Then
-            OO_00oOO.Functions.Execute("SelectRoomTree", e.Sender)
+            Functions.Execute("SelectRoomTree", e.Sender)
             Dim btn As WinForm.Button = e.Form.Controls("制表")
 
             btn.PerformClick()
@@ -298,13 +298,13 @@ Partial Module UserCode
 
 
             Case "个性报表定制"
-                OO_00oOO.Forms("在线帮助").Open()
+                Forms("在线帮助").Open()
             Case "流水明细报表"
-                OO_00oOO.Forms("账单明细报表").Open()
+                Forms("账单明细报表").Open()
             Case "应收实收汇总报表"
-                OO_00oOO.Forms("应收实收汇总报表").Open()
+                Forms("应收实收汇总报表").Open()
             Case "经手人统计报表"
-                OO_00oOO.Forms("经手人统计报表").Open()
+                Forms("经手人统计报表").Open()
 
         End Select
     End Sub
@@ -314,10 +314,10 @@ Partial Module UserCode
             Dim s As DialogResult = MessageBox.Show("您确认作废该账单吗,作废的账单将无法统计到报表", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 
             If s = DialogResult.Yes Then
-                With OO_00oOO.DataTables("tb_Bill")
+                With DataTables("tb_Bill")
                     ' Every row of this Serial is marked as voided and saved at once. Unticking
                     ' the box does nothing here, so a void is not undone.
-                    .ReplaceFor("State", "作废", "Serial='" & OO_00oOO.Vars.Var("Serial") & "'")
+                    .ReplaceFor("State", "作废", "Serial='" & Vars.Var("Serial") & "'")
                     .Save
 
                 End With
@@ -328,7 +328,7 @@ Partial Module UserCode
     End Sub
 
     Sub AEx1LZ8Yy4UOF2UbI(ByVal e As Foxtable.ControlEventArgs)
-        With OO_00oOO.Tables(e.Form.Name & "_Table1")
+        With Tables(e.Form.Name & "_Table1")
             If Not .Current Is Nothing AndAlso .Position > 0 Then
                 ' This moves the current row up by one position.
                 .Current.Move(.Position - 1)
@@ -337,9 +337,9 @@ Partial Module UserCode
     End Sub
 
     Sub AspFRf7HWwll4YIhU(ByVal e As Foxtable.ControlEventArgs)
-        OO_00oOO.Vars.Var("JLCs") = "字典管理"
-        OO_00oOO.Vars.Var("build") = "0"
-        With OO_00oOO.Forms("分散式楼房")
+        Vars.Var("JLCs") = "字典管理"
+        Vars.Var("build") = "0"
+        With Forms("分散式楼房")
             .Open()
 
 
@@ -370,8 +370,8 @@ Partial Module UserCode
             Case "退租合同"
                 Filter += " and RentStatus='退租'"
         End Select
-        OO_00oOO.Tables(e.Form.Name & "_ht_Table2").Filter = Filter
+        Tables(e.Form.Name & "_ht_Table2").Filter = Filter
 
-        OO_00oOO.Functions.Execute("TopicLinkICO", e.Sender, e.Link)
+        Functions.Execute("TopicLinkICO", e.Sender, e.Link)
     End Sub
 End Module

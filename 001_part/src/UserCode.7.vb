@@ -25,11 +25,11 @@ Partial Module UserCode
                 .AddDef("caozuoDY", GetType(String), "", "管理_打印")
             End With
 
-            Dim grd As Table = OO_00oOO.Tables(e.Form.Name & "_ht_Table2")
+            Dim grd As Table = Tables(e.Form.Name & "_ht_Table2")
             With grd
                 .DataSource = gt.BuildDataSource
                 .SetColVisibleWidth("RentStatus|75|GroupName|120|RoomName|120|RoomArea|90|CustName|110|RentType|90|YafuType|80|yajin|90|zujin|90|StartDate|110|EndDate|110|caozuoXQ|70|caozuoDY|70")
-                OO_00oOO.Functions.Execute("DrowTable", grd.Name)
+                Functions.Execute("DrowTable", grd.Name)
                 .ExtendLastCol = False
                 .Sort = "RentStatus DESC"
                 .AllowClickSort = True
@@ -49,7 +49,7 @@ Partial Module UserCode
         Dim topbar As TopicBar = e.Form.Controls("ht_TopicBar3")
         ' Both the owner-contract page and the summary page follow this single switch, which
         ' defaults to off.
-        Dim flag As Boolean = OO_00oOO.Functions.Execute("Config", "开启二房东管理模式", False, 2)
+        Dim flag As Boolean = Functions.Execute("Config", "开启二房东管理模式", False, 2)
         If flag = True Then
             topbar.Pages("业主合同").Visible = True
             topbar.Pages("汇总").Visible = True
@@ -86,7 +86,7 @@ Partial Module UserCode
     Public Sub AlcxfYqUiXHyPTVv4(ByVal e As FormEventArgs)
         e.Form.BaseForm.WindowState = FormWindowState.Maximized        '设置窗体最大化
 
-        Dim tb_Bill As DataTable = OO_00oOO.DataTables("tb_Bill")
+        Dim tb_Bill As DataTable = DataTables("tb_Bill")
         Dim lis As New List(Of String())
         Dim cmbFast_Com_栋号 As ComboBox = e.Form.Controls("Comb_sdlf")
         Dim dro As DataRow = cmbFast_Com_栋号.SelectedItem
@@ -114,7 +114,7 @@ Partial Module UserCode
             .AddDef("合计", GetType(Double))
         End With
 
-        Dim tb_show As Table = OO_00oOO.Tables("财务中心_Table_时段")
+        Dim tb_show As Table = Tables("财务中心_Table_时段")
         With tb_show
             .DataSource = dtb.BuildDataSource
             ' AddCol_zhichu starts with "|", so it joins straight after "房间名称|120". 楼房名称 is left
@@ -138,7 +138,7 @@ Partial Module UserCode
             .AllowMerge = True
             .ListMode = True
 
-            OO_00oOO.Functions.Execute("DrowTable", .Name)
+            Functions.Execute("DrowTable", .Name)
             .ExtendLastCol = False
         End With
 
@@ -146,12 +146,12 @@ Partial Module UserCode
 
     ' 出租管理"时段统计"标签双击事件
     Public Sub A8IZo6SKqVHfzihte(ByVal e As ControlEventArgs)
-        OO_00oOO.Vars("lx") = e.Sender.Text
+        Vars("lx") = e.Sender.Text
         Dim tab As TabControl = e.Form.Controls("TabControl1")
         tab.SelectedIndex = 0
 
         Dim tjdate As String
-        Dim cmbsel_Charge As Table = OO_00oOO.Tables(e.Form.Name & "_Tab_收支统计")       '时段统计.表格控件
+        Dim cmbsel_Charge As Table = Tables(e.Form.Name & "_Tab_收支统计")       '时段统计.表格控件
 
         Dim dtb As New DataTableBuilder("租赁")
         With dtb
@@ -163,7 +163,7 @@ Partial Module UserCode
         End With
 
         With cmbsel_Charge
-            OO_00oOO.Functions.Execute("DrowTable", .Name)
+            Functions.Execute("DrowTable", .Name)
             .DataSource = dtb.BuildDataSource()
             .SetColVisibleWidth("类型|200|房屋名称|200|租户名称|200|入住日期|200|退房日期|200")
 
@@ -184,9 +184,9 @@ Partial Module UserCode
         End With
 
         ' A period not chosen yet is 本月, as on 首页.
-        Dim numday As Object = If(OO_00oOO.Vars("tjTime"), "本月")
+        Dim numday As Object = If(Vars("tjTime"), "本月")
         If numday = "本月" Then
-            tjdate = "tj >= #" & OO_00oOO.Functions.Execute("_Dates", "本月头") & "# and tj <= #" & OO_00oOO.Functions.Execute("_Dates", "本月尾") & "#"
+            tjdate = "tj >= #" & Functions.Execute("_Dates", "本月头") & "# and tj <= #" & Functions.Execute("_Dates", "本月尾") & "#"
         ElseIf numday = "今天" Then
             tjdate = "tj = #" & Date.Today & "# "
         ElseIf numday = "昨天" Then
@@ -199,12 +199,12 @@ Partial Module UserCode
 
         Dim ru As New List(Of DataRow)
         Dim chu As New List(Of DataRow)
-        ru = OO_00oOO.DataTables("tb_RentManage").Select(tjdate.Replace("tj", "StartDate"))
+        ru = DataTables("tb_RentManage").Select(tjdate.Replace("tj", "StartDate"))
         ' The "> =" written with a space in the 7- and 30-day filters is what this Replace turns
         ' into an upper bound of today for the EndDate query, so it takes the leases that ended in
         ' those days. The month, today and yesterday filters contain no "> ", so both queries use
         ' the same comparison for them.
-        chu = OO_00oOO.DataTables("tb_RentManage").Select(tjdate.Replace("tj", "EndDate").Replace("> = ", "<= #" & Date.Today & "# and EndDate >= "))
+        chu = DataTables("tb_RentManage").Select(tjdate.Replace("tj", "EndDate").Replace("> = ", "<= #" & Date.Today & "# and EndDate >= "))
 
         ' Old rows are removed before the refill. A lease whose start and end both fall in the
         ' range is added twice, once as 出租 and once as 退租.
@@ -215,8 +215,8 @@ Partial Module UserCode
         For Each row As DataRow In ru
             RowDef = cmbsel_Charge.AddNew()
             RowDef.Item("类型") = "出租"
-            RowDef.Item("房屋名称") = OO_00oOO.DataTables("tb_RoomInfo").Find("ID='" & row.Item("RoomID") & "'")("RoomName")
-            RowDef.Item("租户名称") = OO_00oOO.DataTables("tb_CustInfo").Find("ID='" & row.Item("CustID") & "'")("CustName")
+            RowDef.Item("房屋名称") = DataTables("tb_RoomInfo").Find("ID='" & row.Item("RoomID") & "'")("RoomName")
+            RowDef.Item("租户名称") = DataTables("tb_CustInfo").Find("ID='" & row.Item("CustID") & "'")("CustName")
             RowDef.Item("入住日期") = row.Item("StartDate")
             RowDef.Item("退房日期") = row.Item("EndDate")
 
@@ -225,8 +225,8 @@ Partial Module UserCode
         For Each rowc As DataRow In chu
             RowDef = cmbsel_Charge.AddNew()
             RowDef.Item("类型") = "退租"
-            RowDef.Item("房屋名称") = OO_00oOO.DataTables("tb_RoomInfo").Find("ID='" & rowc.Item("RoomID") & "'")("RoomName")
-            RowDef.Item("租户名称") = OO_00oOO.DataTables("tb_CustInfo").Find("ID='" & rowc.Item("CustID") & "'")("CustName")
+            RowDef.Item("房屋名称") = DataTables("tb_RoomInfo").Find("ID='" & rowc.Item("RoomID") & "'")("RoomName")
+            RowDef.Item("租户名称") = DataTables("tb_CustInfo").Find("ID='" & rowc.Item("CustID") & "'")("CustName")
             RowDef.Item("入住日期") = rowc.Item("StartDate")
             RowDef.Item("退房日期") = rowc.Item("EndDate")
         Next
@@ -262,17 +262,17 @@ Partial Module UserCode
     Public Sub AQHdSj53TAozrfKEC(ByVal e As ControlEventArgs)
         ' The checked state is stored under the menu item's name, so renaming the item changes
         ' which setting it writes.
-        OO_00oOO.Functions.Execute("Config", e.Sender.Name, e.Sender.Checked, 0)
+        Functions.Execute("Config", e.Sender.Name, e.Sender.Checked, 0)
     End Sub
 
     ' 出租管理 "刷新关联树" 创建菜单项 之 单击事件
     Public Sub A4FMUoDwzGabAaInY(ByVal e As ControlEventArgs)
-        OO_00oOO.Functions.Execute("BuildTree", OO_00oOO.Forms("出租管理").Controls("TreeView1"), True)
+        Functions.Execute("BuildTree", Forms("出租管理").Controls("TreeView1"), True)
     End Sub
 
     '类型控件改变时触发的事件
     Public Sub Ajanulz1qEQjR4vLi(ByVal e As ControlEventArgs)
-        OO_00oOO.Vars("custype") = e.Sender.Value
+        Vars("custype") = e.Sender.Value
         ' The type is stored before the clicks, so the handlers they trigger read the new value.
         e.Form.Controls("空置管理").PerformClick()
         e.Form.Controls("btn_关联刷新").PerformClick()
@@ -298,7 +298,7 @@ Partial Module UserCode
 
     ' 二房东管理"入账保证金应收"创建菜单项 之 单击事件
     Public Sub AmzPwev0KS1NRlThw(ByVal e As ControlEventArgs)
-        OO_00oOO.Functions.Execute("Config", e.Sender.Name, e.Sender.Checked, 0)
+        Functions.Execute("Config", e.Sender.Name, e.Sender.Checked, 0)
     End Sub
 
     ' 费用设置界面 收缩页面 之 单击事件
@@ -310,7 +310,7 @@ Partial Module UserCode
     Public Sub AAB1sEVFSYXXeObJw(ByVal e As ControlEventArgs)
         ' The form title is the setting key, so changing the title stores the value under a new
         ' key.
-        OO_00oOO.Functions.Execute("Config", e.Form.Text, e.Form.Controls("TextBox1").Value, 0)
+        Functions.Execute("Config", e.Form.Text, e.Form.Controls("TextBox1").Value, 0)
         MessageBox.Show("保存成功!")
     End Sub
 
@@ -323,7 +323,7 @@ Partial Module UserCode
             .Rows.Clear()
             .Images.Clear()
             .View = View.LargeIcon
-            tb = OO_00oOO.DataTables("sys_Report")
+            tb = DataTables("sys_Report")
         End With
 
         Dim value As String
@@ -354,7 +354,7 @@ Partial Module UserCode
 
     ' 年度统计表 "打印" 创建菜单项 之 单击事件
     Public Sub Aku6BmOEXwyep8zY4(ByVal e As ControlEventArgs)
-        OO_00oOO.Functions.Execute("PrintTable", OO_00oOO.Tables(e.Form.Name & "_Table1"), "", "")
+        Functions.Execute("PrintTable", Tables(e.Form.Name & "_Table1"), "", "")
     End Sub
 
     ' 账单管理"车辆收费管理"创建菜单项 之 单击事件

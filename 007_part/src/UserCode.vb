@@ -15,7 +15,7 @@ Public Module UserCode
                                                                  "Multiple", "CostSort"}
                     ' Copies this standard's value into every fee row whose ItemID equals this
                     ' row's ID. The ID is inserted into the filter text between quotes.
-                    OO_00oOO.Tables("基础设置_Table_收费标准").DataTable.ReplaceFor(sDataColName, e.Row(sDataColName), "ItemID='" & e.Row("ID") & "'")
+                    Tables("基础设置_Table_收费标准").DataTable.ReplaceFor(sDataColName, e.Row(sDataColName), "ItemID='" & e.Row("ID") & "'")
                 Next
             ' Clicking the delete column does nothing here, and unlike other columns it does not
             ' start editing.
@@ -98,9 +98,9 @@ Public Module UserCode
     Public Sub DrawCell(ByVal e As DrawCellEventArgs)
         Select Case e.Col.Name
             Case "同步"
-                OO_00oOO.Functions.Execute("DrawCellButton", e, "同步.png", "同步1.png")
+                Functions.Execute("DrawCellButton", e, "同步.png", "同步1.png")
             Case "删除"
-                OO_00oOO.Functions.Execute("DrawCellButton", e, "删除.png", "删除1.png")
+                Functions.Execute("DrawCellButton", e, "删除.png", "删除1.png")
         End Select
     End Sub
 

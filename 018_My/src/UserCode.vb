@@ -25,7 +25,7 @@ Public Module UserCode
         '备用： 重新分布事件委托
         '警告！除非你完全理解了重新分布事件委托的逻辑，否则不要调用此过程
         Dim DataTable As Foxtable.DataTable
-        For Each DataTable In Foxtable.OO_00oOO.DataTables
+        For Each DataTable In Foxtable.DataTables
             DataTable.GlobalHandler.DataRowAdding = True
             DataTable.GlobalHandler.DataRowAdded = True
             DataTable.GlobalHandler.BeforeAddDataRow = True
