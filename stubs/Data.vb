@@ -311,7 +311,7 @@ Namespace Foxtable
 
         ''' <summary>Registers the table under the builder's name, so DataTables(name) reaches it.</summary>
         Public Sub Build(Optional replace As Boolean = False)
-            OO_00oOO.DataTables.Add(New DataTable(_table.Copy()))
+            Host.DataTables.Add(New DataTable(_table.Copy()))
         End Sub
 
         ''' <summary>The built table, for a Table's DataSource, which names and registers it.</summary>

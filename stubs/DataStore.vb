@@ -14,7 +14,7 @@ Namespace Foxtable
             Dim source = Text.RegularExpressions.Regex.Match(connectionString, "Data Source=([^;]+)", Text.RegularExpressions.RegexOptions.IgnoreCase)
             If Not source.Success Then Throw New ArgumentException("No data source in " & connectionString)
             Dim file = source.Groups(1).Value.Trim().Replace("\"c, IO.Path.DirectorySeparatorChar)
-            Return IO.Path.ChangeExtension(IO.Path.Combine(OO_00oOO.ProjectPath, file), ".xml")
+            Return IO.Path.ChangeExtension(IO.Path.Combine(Host.ProjectPath, file), ".xml")
         End Function
 
         ''' <summary>Opens a data source and returns its tables.</summary>

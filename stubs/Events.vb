@@ -195,7 +195,7 @@ Namespace Foxtable
         ''' <summary>The form whose table shows this data table, if any.</summary>
         Public ReadOnly Property Form As WinForm.Form
             Get
-                Return If(OO_00oOO.Tables.Contains(DataTable.Name), OO_00oOO.Tables(DataTable.Name).Form, Nothing)
+                Return If(Host.Tables.Contains(DataTable.Name), Host.Tables(DataTable.Name).Form, Nothing)
             End Get
         End Property
     End Class

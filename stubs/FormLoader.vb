@@ -47,9 +47,9 @@ Namespace Foxtable
             Dim tableTop = bottom + 8
             For Each element As Xml.XmlElement In root.SelectNodes("Table")
                 Dim source = element.GetAttribute("DataTable")
-                Dim table As New Table(element.GetAttribute("Name"), If(source = "", Nothing, OO_00oOO.DataTables(source))) With {.Form = form}
+                Dim table As New Table(element.GetAttribute("Name"), If(source = "", Nothing, Host.DataTables(source))) With {.Form = form}
                 ' A form's copy of a data table: DataTables(name) reaches it too.
-                If source <> "" AndAlso Not OO_00oOO.DataTables.Contains(table.Name) Then OO_00oOO.DataTables.Add(table.Name, table.DataTable)
+                If source <> "" AndAlso Not Host.DataTables.Contains(table.Name) Then Host.DataTables.Add(table.Name, table.DataTable)
                 SetProperties(table, element)
                 Dim part = element.GetAttribute("Part")
                 If part <> "" Then
@@ -61,7 +61,7 @@ Namespace Foxtable
                 table.Grid.SetBounds(8, tableTop, form.BaseForm.ClientSize.Width - 16, 200)
                 tableTop += 204
                 form.BaseForm.Controls.Add(table.Grid)
-                OO_00oOO.Tables.Add(table)
+                Host.Tables.Add(table)
             Next
             form.BaseForm.ClientSize = New Drawing.Size(form.BaseForm.ClientSize.Width, Math.Max(form.BaseForm.ClientSize.Height, tableTop + 4))
             Return form

@@ -5,7 +5,7 @@ Imports System.Windows.Forms
 
 Namespace Foxtable
 
-    Public Module OO_00oOO
+    Public Module Host
         Public ReadOnly DataTables As New DataTableCollection()
         Public ReadOnly Tables As New TableCollection()
         Public ReadOnly Forms As New FormCollection()
@@ -148,13 +148,13 @@ Namespace Foxtable
     ''' <summary>Project commands of the host: reload from the project's folder, and the two menus.</summary>
     Public Class ProjectCommands
         Public Sub Load()
-            Global.Foxtable.Project.Open(OO_00oOO.ProjectPath)
+            Global.Foxtable.Project.Open(Host.ProjectPath)
         End Sub
         Public Sub OpenUserMenu()
-            OO_00oOO.SystemMenu = False
+            Host.SystemMenu = False
         End Sub
         Public Sub OpenSystemMenu()
-            OO_00oOO.SystemMenu = True
+            Host.SystemMenu = True
         End Sub
     End Class
 

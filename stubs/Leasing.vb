@@ -23,8 +23,8 @@ Namespace Foxtable
 
         Private Sub Requery()
             Dim parts = Text.RegularExpressions.Regex.Match(_query, "^select (.+?) from \{(.+?)\}(?: where (.+?))?(?: group by (.+))?$")
-            Dim source = OO_00oOO.DataTables(parts.Groups(2).Value).BaseTable
-            Dim filter = Text.RegularExpressions.Regex.Replace(parts.Groups(3).Value, "@(\w+)", Function(m) "'" & CStr(If(OO_00oOO.Vars(m.Groups(1).Value), "")).Replace("'", "''") & "'")
+            Dim source = Host.DataTables(parts.Groups(2).Value).BaseTable
+            Dim filter = Text.RegularExpressions.Regex.Replace(parts.Groups(3).Value, "@(\w+)", Function(m) "'" & CStr(If(Host.Vars(m.Groups(1).Value), "")).Replace("'", "''") & "'")
             Dim matches As New HashSet(Of System.Data.DataRow)(source.Select(filter))
             Dim rows = source.Rows.Cast(Of System.Data.DataRow).Where(Function(r) matches.Contains(r))
             Dim groups = If(parts.Groups(4).Success, rows.GroupBy(Function(r) r(parts.Groups(4).Value)).Select(Function(g) g.ToArray()), rows.Select(Function(r) {r})).ToList()

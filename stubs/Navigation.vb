@@ -120,7 +120,7 @@ Namespace Foxtable.WinForm
                     Dim e As New BeforeGetImageEventArgs(Form, Me, ImageFile)
                     Raise("BeforeGetImage", e)
                     ImageFile = e.File
-                    DirectCast(BaseControl, SWF.PictureBox).Image = OO_00oOO.GetImage(ImageFile)
+                    DirectCast(BaseControl, SWF.PictureBox).Image = Host.GetImage(ImageFile)
                 End Sub
         End Sub
     End Class

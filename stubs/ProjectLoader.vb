@@ -10,21 +10,21 @@ Namespace Foxtable
 
         ''' <summary>Opens the project in the folder, in place of any open one.</summary>
         Public Shared Sub Open(folder As String)
-            OO_00oOO.ProjectPath = IO.Path.GetFullPath(folder)
-            OO_00oOO.DataTables.Clear()
-            OO_00oOO.Tables.Clear()
-            For Each shown In OO_00oOO.Forms
+            Host.ProjectPath = IO.Path.GetFullPath(folder)
+            Host.DataTables.Clear()
+            Host.Tables.Clear()
+            For Each shown In Host.Forms
                 shown.BaseForm.Dispose()
             Next
-            OO_00oOO.Forms.Clear()
+            Host.Forms.Clear()
             Dim definition As New Xml.XmlDocument()
-            definition.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Project.xml"))
+            definition.Load(IO.Path.Combine(Host.ProjectPath, "Project.xml"))
             Dim root = definition.DocumentElement
             RibbonMenu.Definition = DirectCast(root.SelectSingleNode("Menu"), Xml.XmlElement)
             _events = PartModule(root.SelectSingleNode("Events").Attributes("Part").Value)
-            OO_00oOO.Functions.Register(PartModule(root.SelectSingleNode("Functions").Attributes("Part").Value))
+            Host.Functions.Register(PartModule(root.SelectSingleNode("Functions").Attributes("Part").Value))
             For Each source As Xml.XmlElement In root.SelectNodes("DataSource")
-                Dim e As New BeforeConnectOuterDataSourceEventArgs(source.GetAttribute("Name"), source.GetAttribute("ConnectionString"), OO_00oOO.ProjectPath)
+                Dim e As New BeforeConnectOuterDataSourceEventArgs(source.GetAttribute("Name"), source.GetAttribute("ConnectionString"), Host.ProjectPath)
                 RaiseEvent_("BeforeConnectOuterDataSource", e)
                 For Each stored As Data.DataTable In DataStore.Open(e.Name, e.ConnectionString).Tables
                     Dim loaded = stored.Clone()
@@ -32,11 +32,11 @@ Namespace Foxtable
                     loaded.Columns("_Identify").AutoIncrementStep = -1
                     Dim table As New DataTable(loaded) With {.Store = stored}
                     table.Load()
-                    OO_00oOO.DataTables.Add(table)
+                    Host.DataTables.Add(table)
                 Next
             Next
-            For Each file In IO.Directory.GetFiles(IO.Path.Combine(OO_00oOO.ProjectPath, "Forms"), "*.xml")
-                OO_00oOO.Forms.Add(FormLoader.Load(file))
+            For Each file In IO.Directory.GetFiles(IO.Path.Combine(Host.ProjectPath, "Forms"), "*.xml")
+                Host.Forms.Add(FormLoader.Load(file))
             Next
         End Sub
 

@@ -43,7 +43,7 @@ Namespace Foxtable.WinForm
 
         Private Sub LoadRows()
             Box.Items.Clear()
-            For Each row In OO_00oOO.DataTables(_rowSource(0)).Select(_rowSource(1))
+            For Each row In Host.DataTables(_rowSource(0)).Select(_rowSource(1))
                 Box.Items.Add(row)
             Next
             If Box.Items.Count > 0 Then Box.SelectedIndex = 0

@@ -11,13 +11,13 @@ Namespace Foxtable
         ''' <summary>A form's table by name, or the main table of a data table of that name.</summary>
         Default Public Overrides ReadOnly Property Item(name As String) As Table
             Get
-                If Not Items.ContainsKey(name) AndAlso OO_00oOO.DataTables.Contains(name) Then Add(New Table(name, OO_00oOO.DataTables(name)))
+                If Not Items.ContainsKey(name) AndAlso Host.DataTables.Contains(name) Then Add(New Table(name, Host.DataTables(name)))
                 Return MyBase.Item(name)
             End Get
         End Property
 
         Public Overrides Function Contains(name As String) As Boolean
-            Return MyBase.Contains(name) OrElse OO_00oOO.DataTables.Contains(name)
+            Return MyBase.Contains(name) OrElse Host.DataTables.Contains(name)
         End Function
     End Class
 
@@ -62,7 +62,7 @@ Namespace Foxtable
             End Get
             Set(value As DataTable)
                 value.BaseTable.TableName = Name
-                OO_00oOO.DataTables.Add(value)
+                Host.DataTables.Add(value)
                 Bind(value)
             End Set
         End Property

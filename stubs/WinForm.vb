@@ -519,12 +519,12 @@ Namespace Foxtable.WinForm
         End Sub
         Public Sub OpenDropDown()
             If DropDownForm = "" Then Return
-            OO_00oOO.Forms(DropDownForm).DropDownBox = Me
-            OO_00oOO.Forms(DropDownForm).Open()
+            Host.Forms(DropDownForm).DropDownBox = Me
+            Host.Forms(DropDownForm).Open()
         End Sub
 
         Public Sub CloseDropdown()
-            If DropDownForm <> "" Then OO_00oOO.Forms(DropDownForm).Close()
+            If DropDownForm <> "" Then Host.Forms(DropDownForm).Close()
         End Sub
     End Class
 
@@ -586,13 +586,13 @@ Namespace Foxtable.WinForm
             If _closed Then
                 ' A closed form is built anew from its definition, as the host does; its old tables raise nothing more.
                 _closed = False
-                For Each table In OO_00oOO.Tables.Where(Function(t) t.Form Is Me)
+                For Each table In Host.Tables.Where(Function(t) t.Form Is Me)
                     table.Handlers.Clear()
                 Next
                 Handlers.Clear()
                 Controls.Clear()
                 Strips.Clear()
-                FormLoader.Load(IO.Path.Combine(OO_00oOO.ProjectPath, "Forms", Name & ".xml"), Me)
+                FormLoader.Load(IO.Path.Combine(Host.ProjectPath, "Forms", Name & ".xml"), Me)
             End If
             Raise("BeforeOpen")
             If left <> -1 AndAlso left <> Integer.MaxValue Then BaseForm.Left = left

@@ -13,13 +13,13 @@ Public Class FunctionTests
     Public Sub OnlyADemoLoginIsStoppedWithANotice()
         Dialogs.Watch()
         Dialogs.Shown.Clear()
-        OO_00oOO.User.Name = "admin"
+        Host.User.Name = "admin"
         Assert.False(Functions.Execute("Yanshi"))
-        OO_00oOO.User.Name = "demo"
+        Host.User.Name = "demo"
         Try
             Assert.True(Functions.Execute("Yanshi"))
         Finally
-            OO_00oOO.User.Name = "User"
+            Host.User.Name = "User"
         End Try
         Assert.Equal(1, Dialogs.Shown.Count)
     End Sub
