@@ -359,8 +359,8 @@ Partial Public Module UserCode
 
     Public Sub AqDhfu2BQDgjw5JQX(ByVal e As Foxtable.ControlEventArgs)
         Dim cal1, cal2 As Foxtable.WinForm.Calendar
-        cal1 = CType(e.Form.Controls("Calendar1"), Foxtable.WinForm.Calendar)
-        cal2 = CType(e.Form.Controls("Calendar2"), Foxtable.WinForm.Calendar)
+        cal1 = e.Form.Controls("Calendar1")
+        cal2 = e.Form.Controls("Calendar2")
         ' When the start is after the end, only the message is shown and nothing is filtered.
         If cal1.Value > cal2.Value Then
             MessageBox.Show("开始日期不可大于结束日期")

@@ -1005,33 +1005,33 @@ CL:
     Public Sub MoveForm()
         '通过函数模拟拖动标题栏,使窗体获得移动功能
         ReleaseCapture()
-        SendMessage(myform.Handle, UserCode.WM_NCLBUTTONDOWN, UserCode.HTCAPTION, 0)
+        SendMessage(myform.Handle, WM_NCLBUTTONDOWN, HTCAPTION, 0)
     End Sub
     '重新计算窗体大小
-    Public Sub ResizeForm(ByVal direction As UserCode.ResizeDirection)
+    Public Sub ResizeForm(ByVal direction As ResizeDirection)
         Dim hitresult As Integer = -1
         Select Case direction
-            Case UserCode.ResizeDirection.Left
-                hitresult = UserCode.HTLEFT
-            Case UserCode.ResizeDirection.TopLeft
-                hitresult = UserCode.HTTOPLEFT
-            Case UserCode.ResizeDirection.Top
-                hitresult = UserCode.HTTOP
-            Case UserCode.ResizeDirection.TopRight
-                hitresult = UserCode.HTTOPRIGHT
-            Case UserCode.ResizeDirection.Right
-                hitresult = UserCode.HTRIGHT
-            Case UserCode.ResizeDirection.BottomRight
-                hitresult = UserCode.HTBOTTOMRIGHT
-            Case UserCode.ResizeDirection.Bottom
-                hitresult = UserCode.HTBOTTOM
-            Case UserCode.ResizeDirection.BottomLeft
-                hitresult = UserCode.HTBOTTOMLEFT
+            Case ResizeDirection.Left
+                hitresult = HTLEFT
+            Case ResizeDirection.TopLeft
+                hitresult = HTTOPLEFT
+            Case ResizeDirection.Top
+                hitresult = HTTOP
+            Case ResizeDirection.TopRight
+                hitresult = HTTOPRIGHT
+            Case ResizeDirection.Right
+                hitresult = HTRIGHT
+            Case ResizeDirection.BottomRight
+                hitresult = HTBOTTOMRIGHT
+            Case ResizeDirection.Bottom
+                hitresult = HTBOTTOM
+            Case ResizeDirection.BottomLeft
+                hitresult = HTBOTTOMLEFT
         End Select
         If hitresult <> -1 Then
             '通过函数模拟拖动边框,使窗体获得伸缩功能
             ReleaseCapture()
-            SendMessage(myform.Handle, UserCode.WM_NCLBUTTONDOWN, hitresult, 0)
+            SendMessage(myform.Handle, WM_NCLBUTTONDOWN, hitresult, 0)
         End If
     End Sub
     Public Sub myform_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
@@ -1045,24 +1045,24 @@ CL:
 
     '鼠标移动事件实现鼠标形状改变提示拖动框大小
     Public Sub myform_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-        If e.Location.X < 6 And e.Location.Y < 6 Then
-            resizeDir = UserCode.ResizeDirection.TopLeft
-        ElseIf e.Location.X < 6 And e.Location.Y > myform.Height - 6 Then
-            resizeDir = UserCode.ResizeDirection.BottomLeft
-        ElseIf e.Location.X > myform.Width - 6 And e.Location.Y > myform.Height - 6 Then
-            resizeDir = UserCode.ResizeDirection.BottomRight
-        ElseIf e.Location.X > myform.Width - 6 And e.Location.Y < 6 Then
-            resizeDir = UserCode.ResizeDirection.TopRight
-        ElseIf e.Location.X < 6 Then
-            resizeDir = UserCode.ResizeDirection.Left
-        ElseIf e.Location.X > myform.Width - 6 Then
-            resizeDir = UserCode.ResizeDirection.Right
-        ElseIf e.Location.Y < 6 Then
-            resizeDir = UserCode.ResizeDirection.Top
-        ElseIf e.Location.Y > myform.Height - 6 Then
-            resizeDir = UserCode.ResizeDirection.Bottom
+        If e.Location.X < BorderWidth And e.Location.Y < BorderWidth Then
+            resizeDir = ResizeDirection.TopLeft
+        ElseIf e.Location.X < BorderWidth And e.Location.Y > myform.Height - BorderWidth Then
+            resizeDir = ResizeDirection.BottomLeft
+        ElseIf e.Location.X > myform.Width - BorderWidth And e.Location.Y > myform.Height - BorderWidth Then
+            resizeDir = ResizeDirection.BottomRight
+        ElseIf e.Location.X > myform.Width - BorderWidth And e.Location.Y < BorderWidth Then
+            resizeDir = ResizeDirection.TopRight
+        ElseIf e.Location.X < BorderWidth Then
+            resizeDir = ResizeDirection.Left
+        ElseIf e.Location.X > myform.Width - BorderWidth Then
+            resizeDir = ResizeDirection.Right
+        ElseIf e.Location.Y < BorderWidth Then
+            resizeDir = ResizeDirection.Top
+        ElseIf e.Location.Y > myform.Height - BorderWidth Then
+            resizeDir = ResizeDirection.Bottom
         Else
-            resizeDir = UserCode.ResizeDirection.None
+            resizeDir = ResizeDirection.None
         End If
 
 
