@@ -1,4 +1,4 @@
-' Issue 15: charge lines, booking, meter readings, the bill detail's state and the bill list's total, driven as the start drives them.
+' Charge lines, booking, meter readings, the bill detail's state and the bill list's total, driven as the start drives them.
 Imports Foxtable
 
 <Collection("project")>

@@ -1,4 +1,4 @@
-' Jobs A1-A5: buildings, floors and rooms, driven through the forms as the start drives them.
+' Buildings, floors and rooms, driven through the forms as the start drives them.
 Imports Foxtable
 
 <Collection("project")>
@@ -14,7 +14,7 @@ Public Class BuildingTests
         Return String.Join(",", DataTables(table).Select(filter, column).Select(Function(r) r(column)))
     End Function
 
-    ''' <summary>A1 through the start: area 东区, building A栋 with 3 floors of 2 rooms.</summary>
+    ''' <summary>Through the start: area 东区, building A栋 with 3 floors of 2 rooms.</summary>
     Private Shared Function AddBuilding(area As String, name As String, floors As String) As List(Of String)
         Return Act("open 集中式楼房", "set 集中式楼房.Com_quyu " & area, "set 集中式楼房.Txt_lfName " & name,
                    "set 集中式楼房.Num_lcNum " & floors, "set 集中式楼房.TabControl 1", "set 集中式楼房.Num_fjNum 2", "click 集中式楼房.btnAdd")

@@ -1,4 +1,4 @@
-' Jobs B1-B3 (fee items, fee standards) and C1-C5 (bookkeeping), driven as the start drives them.
+' Fee items, fee standards and bookkeeping, driven as the start drives them.
 Imports Foxtable
 
 <Collection("project")>
@@ -164,7 +164,7 @@ Public Class FeeTests
         Assert.False(Tables("记账管理_Table_账单").Editing)
         Try
             Act("edit 记账管理_Table_账单 0 经手人 管理...")
-        Catch ex As Exception ' 字典管理 is another issue's form; only the list chosen is checked here
+        Catch ex As Exception ' 字典管理 is another test's form; only the list chosen is checked here
         End Try
         Assert.Equal("经手人", Vars("zdName"))
         Act("edit 记账管理_Table_账单 0 账单类型 收款")

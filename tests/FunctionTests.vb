@@ -1,4 +1,4 @@
-' Issue jobs through Functions.Execute, as the handlers call the global functions of 002_part.
+' Global functions run through Functions.Execute, as the handlers call the global functions of 002_part.
 Imports Foxtable
 
 <Collection("project")>

@@ -1,4 +1,4 @@
-' Jobs D1-D2 and E1-E5: bills, the rental-management form and lease entry, driven as the start drives them.
+' Bills, the rental-management form and lease entry, driven as the start drives them.
 Imports Foxtable
 
 <Collection("project")>

@@ -1,4 +1,4 @@
-' Jobs H1-H5 (navigation, menu, web) and J3-J5. The maker's site is a listener on this machine;
+' Navigation, menu, web and help, the borderless window and the functions no part calls. The maker's site is a listener on this machine;
 ' links and files open with a recording opener.
 Imports System.Drawing
 Imports System.Windows.Forms

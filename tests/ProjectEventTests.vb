@@ -1,4 +1,4 @@
-' Jobs I1-I3: the project events of 018_My, raised as the project opens, saves and right-clicks.
+' The project events of 018_My, raised as the project opens, saves and right-clicks.
 Imports Foxtable
 
 <Collection("project")>

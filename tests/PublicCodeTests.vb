@@ -1,4 +1,4 @@
-' Jobs J1 to J3: the number, date, ID-card and pinyin helpers of 003_part's global code.
+' The number, date, ID-card and pinyin helpers of 003_part's global code.
 Public Class NumberWordingTests
     Inherits HostCulture
 

@@ -1,4 +1,4 @@
-' Jobs F1-F5: statistics, reports and printing, on rooms, leases and bills made in each test.
+' Statistics, reports and printing, on rooms, leases and bills made in each test.
 Imports Foxtable
 
 <Collection("project")>

@@ -1,4 +1,4 @@
-' Jobs G1-G7: dictionary lists, options saved by name, lock, backup, start with the system,
+' Dictionary lists, options saved by name, lock, backup, start with the system,
 ' login helpers and developer switches, driven through the forms as the start drives them.
 Imports Foxtable
 

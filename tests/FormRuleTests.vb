@@ -1,10 +1,10 @@
-' Job rules that hold only as the host runs the forms: a form opened again starts anew (D2), the tree
-' editor moves the chosen floor and saves a name edited in place (A3), a deleted room stays unused (A4), the
-' bill list totals the rows a filter leaves (D1), and the case report button hides the second page (H3).
+' Rules that hold only as the host runs the forms: a form opened again starts anew, the tree editor
+' moves the chosen floor and saves a name edited in place, a deleted room stays unused, the bill list
+' totals the rows a filter leaves, and the case report button hides the second page.
 Imports Foxtable
 
 <Collection("project")>
-Public Class JobRuleTests
+Public Class FormRuleTests
     Inherits HostCulture
 
     Private ReadOnly _folder As String = TestProject.OpenCopy()
