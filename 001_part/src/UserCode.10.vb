@@ -12,8 +12,8 @@ Public Module UserCode
         ' The tree is rebuilt before the icon button is clicked, so icons are generated for the
         ' new nodes.
         Functions.Execute("BuildTree", Forms("出租管理").Controls("TreeView1"), True)
-        Dim Sender As WinForm.Button = Forms("出租管理").Controls("btn_生成图标")
-        Sender.PerformClick()
+        Dim btn As WinForm.Button = Forms("出租管理").Controls("btn_生成图标")
+        btn.PerformClick()
 
     End Sub
 
@@ -64,8 +64,8 @@ Public Module UserCode
     End Sub
 
     Public Sub ALN9b8GNusBaEyDkO(ByVal e As Foxtable.ControlEventArgs)
-        Dim Sender As WinForm.Button = e.Form.Controls("刷新")
-        Sender.PerformClick()
+        Dim btn As WinForm.Button = e.Form.Controls("刷新")
+        btn.PerformClick()
     End Sub
 
     Public Sub AAmwN9gK5lTqGH6pr(ByVal e As Foxtable.ControlEventArgs)
@@ -138,7 +138,7 @@ Public Module UserCode
 
     Public Sub AIXVSiGJ8BG7Ls1uG(ByVal e As Foxtable.ControlEventArgs)
         Dim isjiezhang As System.Windows.Forms.DialogResult
-        Dim Sender As WinForm.Button
+        Dim btn As WinForm.Button
 
         If e.Form.Controls("入账").Checked = False Then
 
@@ -159,8 +159,8 @@ Public Module UserCode
             DataTables("tb_Bill").ReplaceFor("IsOK", True, "Serial='" & Vars("Serial") & "'")
             DataTables("tb_Bill").Save()
 
-            Sender = e.Form.Controls("刷新")
-            Sender.PerformClick()
+            btn = e.Form.Controls("刷新")
+            btn.PerformClick()
 
         Else
             e.Sender.Checked = False
@@ -264,7 +264,7 @@ Public Module UserCode
         pro.Maximum = Rowncount.Count * 10
         Dim arr As New List(Of Foxtable.Row)
         ' Floor sort order continues from the number of rows already under this building.
-        Dim num2 As Integer = table.Compute("count(ID)", "ParentID='" & louRow("ID") & "'")
+        Dim floorSort As Integer = table.Compute("count(ID)", "ParentID='" & louRow("ID") & "'")
         ' Redraw stays off during the bulk adds and is resumed before saving.
         table.StopRedraw()
         table1.StopRedraw()
@@ -272,8 +272,8 @@ Public Module UserCode
 
             row = table.AddNew
             row("ID") = Functions.Execute("GenerateID", "楼房ID")
-            row("GroupSort") = num2
-            num2 = num2 + 1
+            row("GroupSort") = floorSort
+            floorSort = floorSort + 1
             row("ParentID") = louRow("ID")
             row("GroupName") = "第" & i + 1 & "层"
             row("Level") = "层"
@@ -318,8 +318,8 @@ Public Module UserCode
 
 
     Public Sub Aep3CZEgWigUGuWUN(ByVal e As Foxtable.FormEventArgs)
-        Dim Sender As WinForm.Button = e.Form.Controls("刷新")
-        Sender.PerformClick()
+        Dim btn As WinForm.Button = e.Form.Controls("刷新")
+        btn.PerformClick()
     End Sub
 
 
@@ -380,9 +380,9 @@ Public Module UserCode
 
         Table_CostItem.Save()
 
-        ' Clicks 初始化 on 房屋设置 after saving so that form reloads the catalogue.
-        Dim sender1 As WinForm.Button = Forms("基础设置").Controls("初始化")
-        sender1.PerformClick()
+        ' Clicks 初始化 on 基础设置 after saving so that form reloads the catalogue.
+        Dim btn As WinForm.Button = Forms("基础设置").Controls("初始化")
+        btn.PerformClick()
 
         MessageBox.Show("保存成功!")
 
