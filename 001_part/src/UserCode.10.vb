@@ -96,8 +96,8 @@ Public Module UserCode
 
         Dim chTable As Table = Tables("记账管理_ChTable")
 
-        Dim Table_CostItem As Table = Tables(e.Form.Name + "_Table_收费项目")
-        Rows = Table_CostItem.DataTable.Select("")
+        Dim itemGrid As Table = Tables(e.Form.Name + "_Table_收费项目")
+        Rows = itemGrid.DataTable.Select("")
 
         For Each row As Foxtable.DataRow In Rows
 

@@ -23,15 +23,15 @@ Partial Public Module UserCode
     ''' </summary>
     ''' <param name="e">事件参数，可通过此参数得到当前窗体等信息</param>    
     Sub AU2VREFpvjc12wqLc(ByVal e As Foxtable.ControlEventArgs)
-        Dim btn1, btn2 As Foxtable.WinForm.Calendar
-        btn1 = e.Form.Controls("Calendar1")
-        btn2 = e.Form.Controls("Calendar2")
-        Dim day1 As Date = btn2.Value()
+        Dim cal1, cal2 As Foxtable.WinForm.Calendar
+        cal1 = e.Form.Controls("Calendar1")
+        cal2 = e.Form.Controls("Calendar2")
+        Dim day1 As Date = cal2.Value()
         ' The range is 30 days back from Calendar2's date, not one calendar month. For example, an
         ' end date of 31 March gives a start of 1 March. Calendar2 is not moved. The label
         ' hard-codes "(30天内)", so it must change together with -30.
-        btn1.Value = day1.AddDays(-30)
-        e.Form.DropDownBox.Value = "日期范围: " & Format(btn1.Value(), "yyyy 年 MM 月 dd 日") & " 至 " & Format(btn2.Value(), "yyyy 年 MM 月 dd 日") & " (30天内)"
+        cal1.Value = day1.AddDays(-30)
+        e.Form.DropDownBox.Value = "日期范围: " & Format(cal1.Value(), "yyyy 年 MM 月 dd 日") & " 至 " & Format(cal2.Value(), "yyyy 年 MM 月 dd 日") & " (30天内)"
     End Sub
 
     ''' <summary>
@@ -73,9 +73,9 @@ Partial Public Module UserCode
     Sub AhRuCNradcPvPDT0z(ByVal e As Foxtable.ControlEventArgs)
         Dim date11, date2 As DateTime
         Dim ts31 As TimeSpan
-        Dim btn1 As Foxtable.WinForm.DateTimePicker
-        btn1 = e.Form.Controls("开始日期")
-        date11 = btn1.Value()
+        Dim startPicker As Foxtable.WinForm.DateTimePicker
+        startPicker = e.Form.Controls("开始日期")
+        date11 = startPicker.Value()
 
         date2 = DateTime.Today
         ' Only whole days are counted. A start of 10:00 yesterday gives 0. A future start date
@@ -142,7 +142,7 @@ Partial Public Module UserCode
     Sub A5ruYa8XwKpWCuOTP(ByVal e As Foxtable.ControlEventArgs)
         Dim mDataTable As Foxtable.DataTable = DataTables("tb_CostItem")
         Dim btn1 As Foxtable.WinForm.Button
-        Dim table2, table3 As Foxtable.Table
+        Dim tbFee, tbCostItem As Foxtable.Table
         Dim Rows As List(Of Foxtable.DataRow)
         Dim drowNode As Foxtable.DataRow
 
@@ -169,10 +169,10 @@ Partial Public Module UserCode
             .AddDef("isChange", GetType(Boolean), "", "是否修改")
         End With
         Dim mTitle As String = e.Form.Name & "_Table_收费标准"
-        table2 = Tables(mTitle)
-        table3 = Tables("tb_CostItem")
+        tbFee = Tables(mTitle)
+        tbCostItem = Tables("tb_CostItem")
 
-        With table2
+        With tbFee
             '数据源
             .DataSource = gebuilder.BuildDataSource
             '设置可见列及列宽
@@ -180,15 +180,15 @@ Partial Public Module UserCode
             ' Choices are copied from the tb_CostItem columns so both grids offer the same values.
             ' CostType and FeeAging accept only listed entries because direct typing is turned
             ' off.
-            .Cols("CostName").ComboList = table3.Cols("CostName").ComboList
+            .Cols("CostName").ComboList = tbCostItem.Cols("CostName").ComboList
             .Cols("CostType").AllowDirectType = False
-            .Cols("CostType").ComboList = table3.Cols("CostType").ComboList
+            .Cols("CostType").ComboList = tbCostItem.Cols("CostType").ComboList
             .Cols("FeeAging").AllowDirectType = False
-            .Cols("FeeAging").ComboList = table3.Cols("FeeAging").ComboList
-            .Cols("CalCost").ComboList = table3.Cols("CalCost").ComboList
-            .Cols("CostUnit").ComboList = table3.Cols("CostUnit").ComboList
-            .Cols("CostCycle").DataMap = table3.Cols("CostCycle").DataMap
-            .Cols("Precision").DataMap = table3.Cols("Precision").DataMap
+            .Cols("FeeAging").ComboList = tbCostItem.Cols("FeeAging").ComboList
+            .Cols("CalCost").ComboList = tbCostItem.Cols("CalCost").ComboList
+            .Cols("CostUnit").ComboList = tbCostItem.Cols("CostUnit").ComboList
+            .Cols("CostCycle").DataMap = tbCostItem.Cols("CostCycle").DataMap
+            .Cols("Precision").DataMap = tbCostItem.Cols("Precision").DataMap
             Functions.Execute("DrowTable", e.Form.Name & "_Table_收费标准")
             .SetHeaderRowHeight(26, 0)
             .DefaultRowHeight = 36

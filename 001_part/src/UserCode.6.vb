@@ -4,10 +4,10 @@ Partial Public Module UserCode
 
     Public Sub AMyEzXSaP3le3VqeU(ByVal e As Foxtable.ControlEventArgs)
         '列选择
-        Dim _SQL As String = "select"
+        Dim colName As String = "select"
         ' Every row's select column is set to the checkbox state, so one checkbox checks or clears
         ' the whole column.
-        Foxtable.DataTables(e.Form.Name & "_ChTable").ReplaceFor(_SQL, e.Sender.Checked, "")
+        Foxtable.DataTables(e.Form.Name & "_ChTable").ReplaceFor(colName, e.Sender.Checked, "")
     End Sub
 
     Public Sub AWjJxMaRXS6Sd8reb(ByVal e As Foxtable.ControlEventArgs)

@@ -49,8 +49,8 @@ Partial Module UserCode
         Dim topbar As TopicBar = e.Form.Controls("ht_TopicBar3")
         ' Both the owner-contract page and the summary page follow this single switch, which
         ' defaults to off.
-        Dim flag As Boolean = Functions.Execute("Config", "开启二房东管理模式", False, 2)
-        If flag = True Then
+        Dim landlordMode As Boolean = Functions.Execute("Config", "开启二房东管理模式", False, 2)
+        If landlordMode = True Then
             topbar.Pages("业主合同").Visible = True
             topbar.Pages("汇总").Visible = True
         Else
@@ -151,7 +151,7 @@ Partial Module UserCode
         tab.SelectedIndex = 0
 
         Dim tjdate As String
-        Dim cmbsel_Charge As Table = Tables(e.Form.Name & "_Tab_收支统计")       '时段统计.表格控件
+        Dim tbStat As Table = Tables(e.Form.Name & "_Tab_收支统计")       '时段统计.表格控件
 
         Dim dtb As New DataTableBuilder("租赁")
         With dtb
@@ -162,7 +162,7 @@ Partial Module UserCode
             .AddDef("退房日期", GetType(DateTime), "", "退房日期")
         End With
 
-        With cmbsel_Charge
+        With tbStat
             Functions.Execute("DrowTable", .Name)
             .DataSource = dtb.BuildDataSource()
             .SetColVisibleWidth("类型|200|房屋名称|200|租户名称|200|入住日期|200|退房日期|200")
@@ -184,16 +184,16 @@ Partial Module UserCode
         End With
 
         ' A period not chosen yet is 本月, as on 首页.
-        Dim numday As Object = If(Vars("tjTime"), "本月")
-        If numday = "本月" Then
+        Dim chosenPeriod As Object = If(Vars("tjTime"), "本月")
+        If chosenPeriod = "本月" Then
             tjdate = "tj >= #" & Functions.Execute("_Dates", "本月头") & "# and tj <= #" & Functions.Execute("_Dates", "本月尾") & "#"
-        ElseIf numday = "今天" Then
+        ElseIf chosenPeriod = "今天" Then
             tjdate = "tj = #" & Date.Today & "# "
-        ElseIf numday = "昨天" Then
+        ElseIf chosenPeriod = "昨天" Then
             tjdate = "tj = #" & Date.Today.AddDays(-1) & "# "
-        ElseIf numday = "近7天" Then
+        ElseIf chosenPeriod = "近7天" Then
             tjdate = "tj > = #" & Date.Today.AddDays(-7) & "# "
-        ElseIf numday = "近30天" Then
+        ElseIf chosenPeriod = "近30天" Then
             tjdate = "tj > = #" & Date.Today.AddDays(-30) & "# "
         End If
 
@@ -208,12 +208,12 @@ Partial Module UserCode
 
         ' Old rows are removed before the refill. A lease whose start and end both fall in the
         ' range is added twice, once as 出租 and once as 退租.
-        cmbsel_Charge.DataTable.DataRows.Clear(True)
+        tbStat.DataTable.DataRows.Clear(True)
         Dim RowDef As Row
         ' Redraw stays off until both loops have added their rows.
-        cmbsel_Charge.StopRedraw()
+        tbStat.StopRedraw()
         For Each row As DataRow In ru
-            RowDef = cmbsel_Charge.AddNew()
+            RowDef = tbStat.AddNew()
             RowDef.Item("类型") = "出租"
             RowDef.Item("房屋名称") = DataTables("tb_RoomInfo").Find("ID='" & row.Item("RoomID") & "'")("RoomName")
             RowDef.Item("租户名称") = DataTables("tb_CustInfo").Find("ID='" & row.Item("CustID") & "'")("CustName")
@@ -223,14 +223,14 @@ Partial Module UserCode
         Next
 
         For Each rowc As DataRow In chu
-            RowDef = cmbsel_Charge.AddNew()
+            RowDef = tbStat.AddNew()
             RowDef.Item("类型") = "退租"
             RowDef.Item("房屋名称") = DataTables("tb_RoomInfo").Find("ID='" & rowc.Item("RoomID") & "'")("RoomName")
             RowDef.Item("租户名称") = DataTables("tb_CustInfo").Find("ID='" & rowc.Item("CustID") & "'")("CustName")
             RowDef.Item("入住日期") = rowc.Item("StartDate")
             RowDef.Item("退房日期") = rowc.Item("EndDate")
         Next
-        cmbsel_Charge.ResumeRedraw()
+        tbStat.ResumeRedraw()
     End Sub
 
     Public Sub Aw960me1cfo1gKLeI(ByVal e As ControlEventArgs)
