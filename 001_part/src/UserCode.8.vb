@@ -112,7 +112,6 @@ Partial Public Module UserCode
             table2.Rows(1).item(col.Name) = IIf(vv Is Nothing, 0, vv)
             day1 = day1.AddDays(1)
         Next
-        Dim table2_total = table2
 
         Dim chart2 As Foxtable.WinForm.Chart
         chart2 = e.Form.Controls("Chart_按天")
@@ -123,12 +122,12 @@ Partial Public Module UserCode
         Dim s2 = chart2.SeriesList.Add
         ' With 7 day columns the series has 8 points, and the loop fills indices 1 to 7.
         s2.Length = table2.Cols.Count + 1
-        For i As Integer = 0 To table2_total.Cols.Count - 1
+        For i As Integer = 0 To table2.Cols.Count - 1
             s2.X(i + 1) = i
             ' CInt rounds to a whole number with banker's rounding, so a day total of 12.5 plots
             ' and labels as 12.
-            s2.Y(i + 1) = CInt(table2_total.Rows(1).item(i))
-            chart2.AxisX.SetValueLabel(i, table2_total.Rows(0).item(i))
+            s2.Y(i + 1) = CInt(table2.Rows(1).item(i))
+            chart2.AxisX.SetValueLabel(i, table2.Rows(0).item(i))
         Next
         s2.DataLabelText = "{#YVAL}"
         chart2.AxisX.AnnoWithLabels = True

@@ -123,9 +123,9 @@ End Function
 
 '功能：自动生成ID号函数
 Function GenerateID(ByVal Args() As Object)
-  Dim tabName = Args(0)
+  Dim idKind = Args(0)
 
-  Select Case tabName
+  Select Case idKind
     Case "用户ID"
       Return "user-" & Rand.NextString(3) & "-" & Rand.NextString(3) & "-" & Format(Date.Now, "yyyyMMdd") & "-" & Format(Args(1), "0000")
     Case "楼房ID"
@@ -460,10 +460,10 @@ Function AiPLTFGslLXyYO8V9(ByVal Args() As Object) 'args(0)=房间ID
   Dim MyTable As Foxtable.DataTable = DataTables("tb_RoomInfo")
   Dim MyTable2 As Foxtable.DataTable = DataTables("tb_HousGroup")
 
-  Dim ID2 As String = Args(0)
+  Dim roomID As String = Args(0)
 
   Dim Myrow As Foxtable.DataRow
-  Myrow = DataTables("tb_RoomInfo").Find("ID='" & ID2 & "'") '获取对象房间名称
+  Myrow = DataTables("tb_RoomInfo").Find("ID='" & roomID & "'") '获取对象房间名称
   Dim Mystr As String = Myrow("RoomName")
 
   '获取对象所属楼房
@@ -539,8 +539,8 @@ Function Au4XI9aSDCCXe3tZ0(ByVal Args() As Object)
   Bottom = Args(0).Height - 1
 
   '如果有滚动条
-  If Args(0).ScrollBarsVisible = 1 _
-  OrElse Args(0).ScrollBarsVisible = 3 Then
+  If Args(0).ScrollBarsVisible = ScrollBars.Horizontal _
+  OrElse Args(0).ScrollBarsVisible = ScrollBars.Both Then
     Bottom = Bottom - 19
   End If
   '获取表格控件指向，
@@ -548,7 +548,7 @@ Function Au4XI9aSDCCXe3tZ0(ByVal Args() As Object)
     My2Grid = New C1.Win.C1FlexGrid.C1FlexGrid '定义汇总表格对象
     With My2Grid
       .Name = "Myhuizong"
-      .BorderStyle = 0
+      .BorderStyle = C1.Win.C1FlexGrid.Util.BaseControls.BorderStyleEnum.None
       .Cols.Count = Args(0).Cols.Count
       .Rows.Count = 2
       .Rows(0).Height = 0  '隐藏第一行
@@ -559,8 +559,8 @@ Function Au4XI9aSDCCXe3tZ0(ByVal Args() As Object)
 
   End If
   Mygrid = Args(0).Controls("Myhuizong")
-  If Args(0).ScrollBarsVisible = 0 _
-  OrElse Args(0).ScrollBarsVisible = 2 Then
+  If Args(0).ScrollBarsVisible = ScrollBars.None _
+  OrElse Args(0).ScrollBarsVisible = ScrollBars.Vertical Then
     Mygrid.ScrollBars = ScrollBars.Vertical  '如果父控件不显示滚动条，那么子控件显示垂直滚动条
   Else
     Mygrid.ScrollBars = ScrollBars.None  '取消底部的滚动条

@@ -396,7 +396,7 @@ Public Module UserCode
             Return ""
         Else
             Dim separate() As Char = New Char(0) {}
-            separate(0) = CChar(".")
+            separate(0) = "."c
             Dim sArr() As String = Nothing
             sArr = Str.Split(separate)
             If sArr(0).Length > 0 And Position >= 0 Then
