@@ -60,7 +60,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F1FinancialReportSumsByFeePaymentAndDayOverTheLast30Days()
+    Public Sub FinancialReportSumsByFeePaymentAndDayOverTheLast30Days()
         Costs("水费", "租金")
         Bill("租金", "收", 500, Today)
         Bill("水费", "付", -200, Today.AddDays(-1), payment:="微信")
@@ -82,7 +82,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F1ARangeStartingAfterItsEndIsRefusedAndOneOver30DaysCut()
+    Public Sub ARangeStartingAfterItsEndIsRefusedAndOneOver30DaysCut()
         Costs("租金")
         Bill("租金", "收", 500, Today.AddDays(-40))
         Act("open 财务报表", "click 财务报表.DropBox1")
@@ -105,7 +105,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F2HomeListsTheLeasesInAndOutOfTheMonthAndCountsTheRooms()
+    Public Sub HomeListsTheLeasesInAndOutOfTheMonthAndCountsTheRooms()
         Rooms()
         Act("open 首页")
         Assert.Equal({"出租,101,张三", "退租,103,李四"}, Cells("首页_Tab_收支统计", "类型", "房屋名称", "租户名称"))
@@ -117,7 +117,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F2SumsEachFeeByTodayMonthQuarterAndYearWithSubtotals()
+    Public Sub SumsEachFeeByTodayMonthQuarterAndYearWithSubtotals()
         Costs("租金", "水费")
         Dim quarter = New Date(Today.Year, 3 * ((Today.Month - 1) \ 3) + 1, 1)
         Dim days = {Today, New Date(Today.Year, Today.Month, 1), New Date(Today.Year, Today.Month, 1).AddMonths(1).AddDays(-1), quarter, quarter.AddMonths(3).AddDays(-1),
@@ -141,7 +141,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F2FeeAndLeaseStatisticsFollowTheChosenPeriod()
+    Public Sub FeeAndLeaseStatisticsFollowTheChosenPeriod()
         Rooms()
         Bill("押金", "收", 1000, Today)
         Bill("租金", "收", 500, Today)
@@ -165,7 +165,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F3IncomeAndExpenseColumnsPerFeeOfTheChosenBuilding()
+    Public Sub IncomeAndExpenseColumnsPerFeeOfTheChosenBuilding()
         AddRow("tb_HousGroup", "ID", "lou1", "GroupName", "A栋", "Level", "楼", "IsUseing", True)
         AddRow("tb_HousGroup", "ID", "lou2", "GroupName", "B栋", "Level", "楼", "IsUseing", True)
         Bill("租金", "收费", 500, Today)
@@ -182,7 +182,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F4TheReportListOpensReportFormsOnTheLast30Days()
+    Public Sub TheReportListOpensReportFormsOnTheLast30Days()
         AddRow("tb_HousGroup", "ID", "qu1", "ParentID", "0", "GroupName", "东区", "Level", "区", "IsUseing", True)
         Act("open 报表中心")
         Dim list As WinForm.ListView = Forms("报表中心").Controls("ListView1")
@@ -203,7 +203,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F5PrintTablePutsTheTitleHeaderRowsAndTotalsOnThePage()
+    Public Sub PrintTablePutsTheTitleHeaderRowsAndTotalsOnThePage()
         Costs("租金")
         Bill("租金", "收", 500, Today)
         Bill("租金", "收", 200, Today, paid:=False)
@@ -220,7 +220,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F4BillDetailAndManagerReportsTakeTheNormalBillsOfTheRangeAndTheChosenRooms()
+    Public Sub BillDetailAndManagerReportsTakeTheNormalBillsOfTheRangeAndTheChosenRooms()
         Building()
         Bill("租金", "收", 1500, Today, room:="r101", manager:="王五", serial:="S1")
         Bill("押金", "收", 1000, Today, room:="r101", manager:="王五", serial:="S1")
@@ -237,7 +237,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F4LeaseExpiryListsTheLeasesOfTheChosenRoomsEndingInTheRange()
+    Public Sub LeaseExpiryListsTheLeasesOfTheChosenRoomsEndingInTheRange()
         Building()
         Lease("r101", Today.AddYears(-1), Today.AddDays(-30))
         Lease("r102", Today.AddYears(-1), Today)
@@ -250,7 +250,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F4IncomePerRoomAndFeeAndDueAndReceivedPerFeeWithTheirTotals()
+    Public Sub IncomePerRoomAndFeeAndDueAndReceivedPerFeeWithTheirTotals()
         Building()
         Bill("租金", "收", 1500, Today, room:="r101")
         Bill("水费", "收", 80, Today, room:="r101")
@@ -265,7 +265,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F4TheMainMenuOpensTheBillsOfThisOrLastMonthOrAll()
+    Public Sub TheMainMenuOpensTheBillsOfThisOrLastMonthOrAll()
         Dim month = New Date(Today.Year, Today.Month, 1)
         Bill("租金", "收", 500, month)
         Bill("水费", "收", 80, month.AddDays(-1))
@@ -280,7 +280,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F3EachRoomOfTheBuildingGetsItsPostedSumPerFeeColumn()
+    Public Sub EachRoomOfTheBuildingGetsItsPostedSumPerFeeColumn()
         Building()
         Bill("租金", "收费", 500, Today, room:="r101")
         Bill("租金", "收费", 200, Today, paid:=False, room:="r101")
@@ -291,7 +291,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F4TheYearTableSumsEachMonthOfTheDataThatExecuteNames()
+    Public Sub TheYearTableSumsEachMonthOfTheDataThatExecuteNames()
         Dim jan = New Date(Today.Year, 1, 15), dec = New Date(Today.Year, 12, 15)
         Bill("租金", "收", 1000, jan)
         Bill("租金", "收", 500, dec)
@@ -309,7 +309,7 @@ Public Class ReportTests
     End Sub
 
     <Fact>
-    Public Sub F2HomeCountsTheLeasesBegunAndEndedPerMonthOrYear()
+    Public Sub HomeCountsTheLeasesBegunAndEndedPerMonthOrYear()
         Building()
         Dim y = Today.Year
         Lease("r101", New Date(y, 1, 10), New Date(y, 12, 20))
