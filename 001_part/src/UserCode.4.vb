@@ -60,18 +60,19 @@ Partial Public Module UserCode
                 r("类型") = lx
                 r("费用名称") = ro("CostName")
                 Dim dtb As Foxtable.DataTable = DataTables("tb_Bill")
+                Dim costFilter As String = " and CostName ='" & ro("CostName").Replace("'", "''") & "'"
                 ' IsHouston = 1 counts as received (实收) and 0 as receivable (应收). Each period
                 ' column applies the same cost-name filter with a different date range.
                 If lx = "实收" Then
-                    r("今天") = dtb.Compute("sum(Subtotal)", "AddDate= #" & Date.Today & "#" & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =1")
-                    r("本月") = dtb.Compute("sum(Subtotal)", bym & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =1")
-                    r("本季度") = dtb.Compute("sum(Subtotal)", bjd & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =1")
-                    r("本年") = dtb.Compute("sum(Subtotal)", bn & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =1")
+                    r("今天") = dtb.Compute("sum(Subtotal)", "AddDate= #" & Date.Today & "#" & costFilter & " and IsHouston =1")
+                    r("本月") = dtb.Compute("sum(Subtotal)", bym & costFilter & " and IsHouston =1")
+                    r("本季度") = dtb.Compute("sum(Subtotal)", bjd & costFilter & " and IsHouston =1")
+                    r("本年") = dtb.Compute("sum(Subtotal)", bn & costFilter & " and IsHouston =1")
                 Else
-                    r("今天") = dtb.Compute("sum(Subtotal)", "AddDate= #" & Date.Today & "#" & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =0")
-                    r("本月") = dtb.Compute("sum(Subtotal)", bym & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =0")
-                    r("本季度") = dtb.Compute("sum(Subtotal)", bjd & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =0")
-                    r("本年") = dtb.Compute("sum(Subtotal)", bn & " and CostName ='" & ro("CostName").Replace("'", "''") & "' and IsHouston =0")
+                    r("今天") = dtb.Compute("sum(Subtotal)", "AddDate= #" & Date.Today & "#" & costFilter & " and IsHouston =0")
+                    r("本月") = dtb.Compute("sum(Subtotal)", bym & costFilter & " and IsHouston =0")
+                    r("本季度") = dtb.Compute("sum(Subtotal)", bjd & costFilter & " and IsHouston =0")
+                    r("本年") = dtb.Compute("sum(Subtotal)", bn & costFilter & " and IsHouston =0")
                 End If
 
             Next
@@ -218,10 +219,11 @@ Partial Public Module UserCode
             r("类型") = "押金/订金费用"
             r("项目") = dblxn(0)
             r("操作") = dblxn(1)
+            Dim pairFilter As String = strFilt & " and CostName = '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常'"
             ' The sums filter on State = '正常' even though this pair list does not. A pair whose
             ' bills are all in another state gets a row here.
-            r("已进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName = '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常' and IsHouston = 1")
-            r("待进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName = '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常' and IsHouston = 0")
+            r("已进账金额") = tb.Compute("Sum(Subtotal)", pairFilter & " and IsHouston = 1")
+            r("待进账金额") = tb.Compute("Sum(Subtotal)", pairFilter & " and IsHouston = 0")
             r("小计金额") = r("已进账金额") + r("待进账金额")
         Next
         dblxns = tb.GetValues("CostName|BookType", strFilt & " and (CostName<> '押金' and CostName<> '订金') and State ='正常'", "")
@@ -230,8 +232,9 @@ Partial Public Module UserCode
             r("类型") = "房屋租金等费用"
             r("项目") = dblxn(0)
             r("操作") = dblxn(1)
-            r("已进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName= '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常' and IsHouston= 1")
-            r("待进账金额") = tb.Compute("Sum(Subtotal)", strFilt & " and CostName= '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常' and IsHouston= 0")
+            Dim pairFilter As String = strFilt & " and CostName= '" & dblxn(0).Replace("'", "''") & "' and BookType= '" & dblxn(1).Replace("'", "''") & "' and State = '正常'"
+            r("已进账金额") = tb.Compute("Sum(Subtotal)", pairFilter & " and IsHouston= 1")
+            r("待进账金额") = tb.Compute("Sum(Subtotal)", pairFilter & " and IsHouston= 0")
             r("小计金额") = r("已进账金额") + r("待进账金额")
         Next
         t1.ResumeRedraw()
